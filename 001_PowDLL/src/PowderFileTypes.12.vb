@@ -1,0 +1,100 @@
+Imports System.IO
+
+Partial Public Class PowderFileTypes
+
+
+#Region "XY File Type"
+    ''' <summary>
+    ''' One scan read from a single row of values. The wavelength fields always take the defaults,
+    ''' not values from the file.
+    ''' </summary>
+    Private Structure fileXY
+        Dim LStart As Decimal
+        Dim LStop As Decimal
+        Dim LStep As Decimal
+        Dim YValues() As Decimal
+        Dim Alpha1 As Single
+        Dim Alpha2 As Single
+        Dim Ratio As Single
+
+        ''' <summary>
+        ''' Returns 0 on success and 1 on any exception. Returns 2 or 4 when the data row fails to
+        ''' parse, depending on FlipXY.
+        ''' </summary>
+        Function FromFileToObject(ByVal Fname As String, _
+        Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
+            Dim t() As Decimal
+            Dim ah() As Decimal
+            Try
+
+                ' process an xy file.
+
+                Dim sr As StreamReader = File.OpenText(Fname)
+
+
+                Dim Str As String = ""
+                ' Reads and discards the header lines so the next ReadLine lands on the data row.
+                If LinesToIgnoreXY Then
+                    For i As Integer = 1 To LinesToIgnoreXY
+                        Str += sr.ReadLine
+                    Next
+                End If
+
+                If FlipXY = False Then
+                    If Funcs.LoadLine(sr.ReadLine, t) = False Then
+                        sr.Close()
+                        Return 2
+                    End If
+                    LStart = t(0)
+                    LStop = t(t.Length - 1)
+                    Alpha1 = DefaultAlpha1 'Default Value
+                    Alpha2 = DefaultAlpha2
+                    Ratio = DefaultRatio
+                    ' The upper bound is t.Length, so YValues has one slot more than the values
+                    ' read, and the last slot stays zero. With 5 values there are 6 slots and
+                    ' LStep = (LStop - LStart) / 5.
+                    ReDim YValues(CInt(t.Length - 1) \ 1 + 1)
+                    LStep = ((LStop - LStart) / CDec(YValues.Length - 1))
+                    Dim j As Integer = 0
+                    For i As Integer = 0 To t.Length - 1
+                        YValues(j) = t(i)
+                        j += 1
+                    Next
+                Else
+
+                    'Reads X coordinates in columns
+
+                    If Funcs.LoadLine(sr.ReadLine, ah) = False Then
+                        sr.Close()
+                        Return 4
+                    End If
+                    LStart = ah(0)
+                    LStop = ah(ah.Length - 1)
+                    Alpha1 = DefaultAlpha1
+                    Alpha2 = DefaultAlpha2
+                    Ratio = DefaultRatio
+                    ReDim YValues(CInt(ah.Length - 1) \ 1 + 1)
+                    LStep = ((LStop - LStart) / CDec(YValues.Length - 1))
+                    Dim j As Integer = 0
+                    For i As Integer = 0 To ah.Length - 1
+                        YValues(j) = ah(i)
+                        j += 1
+                    Next
+
+                End If
+                sr.Close()
+
+            Catch ex As Exception
+                ' Returns 1 whether or not the message is shown.
+                If sh = ShowErrors.ShowErr Then
+                    MsgBox(ex.Message)
+                End If
+                Return 1
+            End Try
+            Return 0
+        End Function
+
+    End Structure
+#End Region
+
+End Class

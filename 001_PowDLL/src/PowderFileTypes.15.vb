@@ -1,0 +1,273 @@
+Option Explicit On
+Imports System.Math
+
+Partial Public Class PowderFileTypes
+    Partial Private Structure fileDBW
+        ''' <summary>
+        ''' Returns 1 when the file was written and 0 on any exception. The message box appears only
+        ''' when sh is ShowErrors.Show.
+        ''' </summary>
+        Function FromObjectToFile(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
+            Try
+
+                ' CreateText replaces any existing file of that name.
+                Dim sb As IO.StreamWriter = IO.File.CreateText(Fname)
+                Dim start, second As Decimal
+                start = LStart
+                Dim lastcount As Decimal = LStop
+                Dim stepx As Decimal = LStep
+                ' The loops below run 0 To icount, so icount is used as the last index of Samples,
+                ' not as its count.
+                Dim icount = CheckEqualLengths(Samples)
+                ' second is Decimal, so repeated adding of the step keeps decimal steps exact. For
+                ' example, start 5 and step 0.02 give xsfak(3) = 5.06 with no binary drift.
+                second = start
+                Dim ysfak(), yorig(), xsfak() As Double
+                Dim newy(), newx() As Double
+                Dim numelements As Integer
+                Dim j As Integer
+                For j = 0 To icount
+                    ReDim Preserve ysfak(j)
+                    ReDim Preserve xsfak(j)
+                    ysfak(j) = CDbl(second)
+                    ' xsfak keeps the original angle grid for the LP correction below, while ysfak
+                    ' may be replaced.
+                    xsfak(j) = CDbl(second)
+                    second += stepx
+                    ReDim Preserve yorig(j)
+                    yorig(j) = CDbl(Samples(j))
+                Next
+                If [Transform] Then
+                    'First do the resampling
+                    If xmin > 0 Then
+                        LStart = CDec(xmin)
+                    Else
+                        LStart = start
+                    End If
+                    If xmax > 0 Then
+                        LStop = CDec(xmax)
+                    Else
+                        LStop = lastcount
+                    End If
+                    If DeltaX > 0 Then
+                        LStep = CDec(DeltaX)
+                    Else
+                        LStep = stepx
+                    End If
+                    '
+                    newy = Linspace(LStart, LStop, LStep, numelements)
+                    ' Here newy holds the new angle grid and newx the intensities resampled onto
+                    ' it.
+                    newx = ResampleY(ysfak, yorig, icount, newy, numelements) ' resample y-values
+
+                    ' any transform?
+                    For j = 0 To numelements - 1
+                        Select Case itype
+                            Case PowderFileTypes.TransformType.aaXRD
+                                newx(j) = fwhm2aa(newx(j))
+                            Case PowderFileTypes.TransformType.d
+                                newx(j) = aa2d(newx(j))
+                            ' Any other itype leaves the resampled intensities unchanged.
+                            Case Else
+                                newx(j) = newx(j)
+                        End Select
+                    Next
+                    ' ysfak now holds the resampled grid, so an anode change below starts from
+                    ' these angles.
+                    ReDim ysfak(numelements - 1)
+                    For j = 0 To numelements - 1
+                        ysfak(j) = newy(j)
+                    Next
+                    'Now we can reset the values in Y
+                    ReDim Samples(numelements - 1)
+                    For j = 0 To numelements - 1
+                        Samples(j) = CDec(newx(j))
+                    Next
+                End If
+                ' if any changes happened, then updated Y, LStart and .. .
+                If iAnodeTypeFrom <> iAnodeTypeTo And DoChangeAnode = True Then
+                    Select Case iAnodeTypeFrom
+                        Case 0
+                            If iAnodeTypeTo = 1 Then
+                                For j = 0 To icount
+                                    ysfak(j) = convCu2Mo * Cos(convCu2Mo * Asin(CDbl(ysfak(j) / convCu2Mo * convCu2Mo))) * convCu2Mo
+                                Next
+                                Alpha1 = CSng(CDec(CuKa1))
+                                Alpha2 = CSng(CDec(CuKa2))
+                            ElseIf iAnodeTypeTo = 2 Then
+                                For j = 0 To icount
+                                    ysfak(j) = convCu2Mo * Cos(convCu2Mo * Asin(CDbl(ysfak(j) / convCu2Mo * convCu2Mo)))
+                                Next
+                                Alpha1 = CSng(CDec(MoKa1))
+                                Alpha2 = CSng(CDec(MoKa2))
+                            End If
+                        Case 1
+                            If iAnodeTypeTo = 0 Then
+                                For j = 0 To icount
+                                    ysfak(j) = convCu2Mo * Cos(convCu2Mo * Asin(CDbl(ysfak(j) / convCu2Mo * convCu2Mo))) * convCu2Mo
+                                Next
+                                Alpha1 = CSng(CDec(CuKa1))
+                                Alpha2 = CSng(CDec(CuKa2))
+                                ' Ratio is assigned only in some branches; the other branches
+                                ' leave its previous value in place.
+                                Ratio = .5
+                            ElseIf iAnodeTypeTo = 2 Then
+                                For j = 0 To icount
+                                    ysfak(j) = convCu2Mo * Cos(convCu2Mo * Asin(CDbl(ysfak(j) / convCu2Mo * convCu2Mo))) * convCu2Mo
+                                Next
+                                Alpha1 = CSng(CDec(CrKa1))
+                                Alpha2 = CSng(CDec(CrKa2))
+                            End If
+
+                        Case 2
+                            If iAnodeTypeTo = 0 Then
+                                For j = 0 To icount
+                                    ysfak(j) = convCu2Mo * Cos(convCu2Mo * Asin(CDbl(ysfak(j) / convCu2Mo * convCu2Mo))) * convCu2Mo
+                                Next
+                                Alpha1 = CSng(CDec(CuKa1))
+                                Alpha2 = CSng(CDec(CuKa2))
+                                Ratio = .51
+                            ElseIf iAnodeTypeTo = 1 Then
+                                For j = 0 To icount
+                                    ysfak(j) = convCu2Mo * Cos(convCu2Mo * Asin(CDbl(ysfak(j) / convCu2Mo * convCu2Mo))) * convCu2Mo
+                                Next
+                                Alpha1 = CSng(CDec(MoKa1))
+                                Alpha2 = CSng(CDec(MoKa2))
+                            End If
+                        Case 3
+                            If iAnodeTypeTo = 0 Then
+                                For j = 0 To icount
+                                    ysfak(j) = convCu2Mo * Cos(convCu2Mo * Asin(CDbl(ysfak(j) / convCu2Mo * convCu2Mo))) * convCu2Mo
+                                Next
+                                Alpha1 = CSng(CDec(CuKa1))
+                                Alpha2 = CSng(CDec(CuKa2))
+                                Ratio = .55
+                            ElseIf iAnodeTypeTo = 1 Then
+                                For j = 0 To icount
+                                    ysfak(j) = convCu2Mo * Cos(convCu2Mo * Asin(CDbl(ysfak(j) / convCu2Mo * convCu2Mo))) * convCu2Mo
+                                Next
+                                Alpha1 = CSng(CDec(CrKa1))
+                                Alpha2 = CSng(CDec(CrKa2))
+                            ElseIf iAnodeTypeTo = 2 Then
+                                For j = 0 To icount
+                                    ysfak(j) = convCu2Mo * Cos(convCu2Mo * Asin(CDbl(ysfak(j) / convCu2Mo * convCu2Mo))) * convCu2Mo
+                                Next
+                                Alpha1 = CSng(CDec(MoKa1))
+                                Alpha2 = CSng(CDec(MoKa2))
+                            End If
+                        Case 5
+                            ' anode 'Other'
+                            If iAnodeTypeTo = 0 Then
+                                For j = 0 To icount
+                                    ' The 'Other' source anode divides by lAnodeTypeFromOther, so
+                                    ' that value must be nonzero.
+                                    ysfak(j) = convCu2Mo * Cos(convCu2Mo / CDbl(lAnodeTypeFromOther) * Asin(CDbl(ysfak(j) / convCu2Mo * convCu2Mo))) * convCu2Mo
+                                Next
+                                Alpha1 = CSng(CDec(CuKa1))
+                                Alpha2 = CSng(CDec(CuKa2))
+                                Ratio = .5
+                            ElseIf iAnodeTypeTo = 1 Then
+                                For j = 0 To icount
+                                    ysfak(j) = convCu2Mo * Cos(convCu2Mo / CDbl(lAnodeTypeFromOther) * Asin(CDbl(ysfak(j) / convCu2Mo * convCu2Mo))) * convCu2Mo
+                                Next
+                                Alpha1 = CSng(CDec(CrKa1))
+                                Alpha2 = CSng(CDec(CrKa2))
+                            ElseIf iAnodeTypeTo = 2 Then
+                                For j = 0 To icount
+                                    ysfak(j) = convCu2Mo * Cos(convCu2Mo / CDbl(lAnodeTypeFromOther) * Asin(CDbl(ysfak(j) / convCu2Mo * convCu2Mo))) * convCu2Mo
+                                Next
+                                Alpha1 = CSng(CDec(MoKa1))
+                                Alpha2 = CSng(CDec(MoKa2))
+                            End If
+                    End Select
+                    ' find new LStart, Last and step
+                    LStart = CDec(ysfak(0))
+                    LStop = CDec(ysfak(icount))
+                    ' step2 collects differences between neighbouring converted angles. These are
+                    ' shifted down one place, the array is trimmed, and the new step is their
+                    ' mean. For example, differences 0.5 and 0.6 give LStep 0.55.
+                    Dim step2(icount + 1) As Decimal
+                    For j = icount To 2 Step -1
+                        step2(j) = CDec(ysfak(j) - ysfak(j - 1))
+                    Next
+                    Dim nnn = getLength(step2, 1)
+                    For j = 2 To nnn
+                        step2(j - 1) = step2(j)
+                    Next
+                    ReDim Preserve step2(getLength(step2, 1) - 1)
+                    Dim asum As Decimal = 0
+                    For j = 0 To step2.Length - 1
+                        asum += step2(j)
+                    Next
+                    LStep = asum / step2.Length
+                    ' resample the newy in the new regime
+                    newy = Linspace(LStart, LStop, LStep, numelements)
+                    newx = ResampleY(ysfak, yorig, icount, newy, numelements) ' resample y-values
+                    ' if the LPCorrection is on, then remove this correction
+                    If LPCorrection = True Then
+                        Dim lpOld(), lpNew() As Double
+                        For j = 0 To icount
+                            ReDim Preserve lpOld(j)
+                            ReDim Preserve lpNew(j)
+                            lpOld(j) = (1 + 1 / Sin(xsfak(j) * 0.5 * pi / 180) * Cos(xsfak(j) * pi / 180) ^ 2) / Sin(xsfak(j) * pi / 180)
+                            lpNew(j) = (1 + 1 / Sin(newy(j) * 0.5 * pi / 180) * Cos(newy(j) * pi / 180) ^ 2) / Sin(newy(j) * pi / 180)
+                            newx(j) = newx(j) * (lpNew(j) / lpOld(j))
+                        Next
+                    End If
+                    ' Samples is rebuilt with icount + 1 entries, the same number it had on entry.
+                    ReDim Samples(icount)
+                    For j = 0 To icount
+                        Samples(j) = CDec(newx(j))
+                    Next
+                End If
+                ' A TimePerStep of zero skips the conversion and avoids dividing by zero. If both
+                ' flags are set, each value is divided and then multiplied again.
+                If TimePerStep <> 0 Then
+                    For k As Integer = 0 To CheckEqualLengths(Samples)
+                        If COUNTS2CPS Then
+                            Samples(k) = CDec(Samples(k) / TimePerStep)
+                        End If
+                        If CPS2COUNTS Then
+                            Samples(k) = CDec(Samples(k) * TimePerStep)
+                        End If
+                    Next
+                End If
+                ' The header is written in the order start, step, stop.
+                Dim xx(2) As Decimal
+                xx(0) = LStart
+                xx(1) = LStep
+                xx(2) = LStop
+                sb.Write(fileFormatID(CByte(1), CByte(2), xx) & vbCrLf)
+                Dim nn As Boolean = False
+                Dim i, ipos, j2 As Integer
+                Dim strout As String = String.Empty
+                i = CheckEqualLengths(Samples)
+                ipos = 0
+                ' Values go eight to a row, each followed by a space. When the value count is a
+                ' multiple of eight, the last pass writes an empty line.
+                While nn = False
+                    j2 = 0
+                    Do
+                        If ipos > i Then
+                            nn = True
+                            Exit Do
+                        End If
+                        strout = strout & fileFormatID(CByte(0), CByte(0), Samples(ipos)) & " "
+                        ipos += 1
+                        j2 += 1
+                    Loop While j2 <= 7
+                    sb.Write(strout & vbCrLf)
+                    strout = ""
+                End While
+                ' Closing flushes the buffered text, so the file is complete only after this call.
+                sb.Close()
+            Catch ex As Exception
+                If sh = ShowErrors.Show Then
+                    MsgBox(ex.Message, MsgBoxStyle.Exclamation)
+                End If
+                Return 0
+            End Try
+            Return 1
+        End Function
+    End Structure
+End Class

@@ -1,0 +1,281 @@
+Imports System.IO
+Imports C1.C1Excel
+Imports System.Math
+Imports PowDLL.nsGlobalRoutines
+
+Partial Public Class PowderFileTypes
+
+#Region "PRIVATE DATA TYPES"
+    Partial Private Structure fileXDD
+        ''' <summary>
+        ''' Returns noErrors on success and 1 on any exception. A message box appears only when sh
+        ''' is ShowErr.
+        ''' </summary>
+        Public Function FromObjectToFile(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
+            Dim lunit As StreamWriter
+            Dim I, j, IMAX As Integer
+            Dim XX() As Double
+            Dim lambda() As Double
+            Dim Intens() As Double
+            Dim el1() As Double, el2() As Double, srt() As Double
+            Dim KK As Integer
+            Dim srt2() As Double
+            Dim S2 As String
+            Dim bb As Boolean, ii As Integer, k As Integer, iLast As Integer
+
+            ' These are set before any conversion. The anode branches overwrite them only when a
+            ' conversion happens.
+            Call SetAlphaDefaults(Alpha1, Alpha2, Ratio, DefaultAlpha1, DefaultAlpha2, DefaultRatio)
+
+            Try
+                lunit = New StreamWriter(Fname)
+                'CALCULATE THE POINTS (from object)
+                Dim La As Decimal = LStart
+                Dim Lb As Decimal = LStop
+                Dim de As Decimal = LStep
+                IMAX = UBound(YValues)
+                Dim xj As Decimal
+                ' Positions are built by repeated Decimal addition from LStart, so a step such as
+                ' 0.02 adds up without binary rounding drift. LStop is not used to generate the
+                ' points.
+                xj = La
+                For I = 0 To IMAX 'CALCULATE OBS_2th, h, Intens POINTS
+                    ReDim Preserve XX(I), lambda(I)
+                    XX(I) = xj
+                    ' Keeps a copy of the original 2-theta, because XX is overwritten by the anode
+                    ' conversion and the correction below needs both angles.
+                    lambda(I) = xj
+                    xj += de
+                    ReDim Preserve Intens(I)
+                    Intens(I) = YValues(I)
+                Next I
+                If Transform Then
+                    ' Zero or negative settings keep the original start, stop and step.
+                    If xmin > 0 Then LStart = xmin Else LStart = La
+                    If xmax > 0 Then LStop = xmax Else LStop = Lb
+                    If DeltaX > 0 Then LStep = DeltaX Else LStep = de
+                    srt = XRDMath.VBtoXY(CDbl(LStart), CDbl(LStop), CDbl(LStep), KK)
+                    srt2 = InterpolateDatatoGrid(XX, Intens, IMAX, srt, KK)
+                    For j = 0 To KK - 1
+                        Select Case itype
+                            Case 1 'sqrt
+                                srt2(j) = Sqrt(srt2(j))
+                            Case 2 'ln
+                                ' Zero or negative intensities give -Infinity or NaN, which CDec
+                                ' cannot hold. The write then ends in the Catch and returns 1.
+                                srt2(j) = Log(srt2(j))
+                            Case Else
+                                srt2(j) = srt2(j)
+                        End Select
+                    Next
+                    ReDim XX(KK - 1)
+                    For j = 0 To KK - 1
+                        XX(j) = srt(j)
+                    Next
+                    ReDim YValues(KK - 1)
+                    For j = 0 To KK - 1
+                        YValues(j) = CDec(srt2(j))
+                    Next
+                End If
+
+                If (iAnodeTypeFrom = iAnodeTypeTo) = False And DoChangeAnode Then
+                    Dim Wavelengths() As Decimal
+                    Dim av As Decimal
+                    Select Case iAnodeTypeFrom
+                        Case AnodeSource.CuKA
+                            If iAnodeTypeTo = AnodeSource.CrKA Then
+                                For j = 0 To IMAX
+                                    ' Bragg's law at a fixed d-spacing: sin(theta) scales with the
+                                    ' wavelength ratio. With a ratio of 1.2, 30 degrees becomes
+                                    ' 2*asin(1.2*sin 15) = 36.19 degrees. Where ratio*sin exceeds
+                                    ' 1, Asin returns NaN, and the later CDec then fails the whole
+                                    ' write.
+                                    XX(j) = 2 * ASin(CrKa / CuKa1 * Sin(XX(j) / 2 * DTR)) * RTD
+                                Next
+                                Alpha1 = CrKa
+                                Alpha2 = CrKa2
+                            ElseIf iAnodeTypeTo = AnodeSource.CoKA Then
+                                For j = 0 To IMAX
+                                    XX(j) = 2 * RTD * ASin(CoKa1 / CuKa1 * Sin(XX(j) / 2 * DTR))
+                                Next
+                                Alpha1 = CoKa1
+                                Alpha2 = CoKa2
+                            End If
+                        Case AnodeSource.CrKA
+                            If iAnodeTypeTo = AnodeSource.CuKA Then 'convert to Cu
+                                For j = 0 To IMAX
+                                    XX(j) = 2 * ASin(CuKa1 / CrKa * Sin(XX(j) / 2 * DTR)) * RTD
+                                Next
+                                Alpha1 = CuKa1
+                                Alpha2 = CuKa2
+                                ' Ratio is reset only when the target is Cu. Other targets keep
+                                ' the current Ratio.
+                                Ratio = 0.5
+                            ElseIf iAnodeTypeTo = AnodeSource.CoKA Then
+                                For j = 0 To IMAX
+                                    XX(j) = 2 * ASin(CoKa1 / CrKa * Sin(XX(j) / 2 * DTR)) * RTD
+                                Next
+                                Alpha1 = CoKa1
+                                Alpha2 = CoKa2
+                            End If
+                        Case AnodeSource.CoKA
+                            If iAnodeTypeTo = AnodeSource.CuKA Then 'convert to Cu
+                                For j = 0 To IMAX
+                                    XX(j) = 2 * ASin(CuKa1 / CoKa1 * Sin(XX(j) / 2 * DTR)) * RTD
+                                Next
+                                Alpha1 = CuKa1
+                                Alpha2 = CuKa2
+                                Ratio = 0.5
+                            ElseIf iAnodeTypeTo = AnodeSource.CrKA Then
+                                For j = 0 To IMAX
+                                    XX(j) = 2 * ASin(CrKa / CoKa1 * Sin(XX(j) / 2 * DTR)) * RTD
+                                Next
+                                Alpha1 = CrKa
+                                Alpha2 = CrKa2
+                            End If
+                        Case AnodeSource.FeKA
+                            If iAnodeTypeTo = AnodeSource.CuKA Then 'convert to Cu
+                                For j = 0 To IMAX
+                                    XX(j) = 2 * ASin(CuKa1 / FeKa1 * Sin(XX(j) / 2 * DTR)) * RTD
+                                Next
+                                Alpha1 = CuKa1
+                                Alpha2 = CuKa2
+                                Ratio = 0.5
+                            ElseIf iAnodeTypeTo = AnodeSource.CrKA Then
+                                For j = 0 To IMAX
+                                    XX(j) = 2 * ASin(CrKa / FeKa1 * Sin(XX(j) / 2 * DTR)) * RTD
+                                Next
+                                Alpha1 = CrKa
+                                Alpha2 = CrKa2
+                            ElseIf iAnodeTypeTo = AnodeSource.CoKA Then
+                                For j = 0 To IMAX
+                                    XX(j) = 2 * ASin(CoKa1 / FeKa1 * Sin(XX(j) / 2 * DTR)) * RTD
+                                Next
+                                Alpha1 = CoKa1
+                                Alpha2 = CoKa2
+                            End If
+                        Case AnodeSource.Other
+                            If iAnodeTypeTo = AnodeSource.CuKA Then 'convert to Cu
+                                For j = 0 To IMAX
+                                    XX(j) = 2 * ASin(CuKa1 / CDbl(lAnodeTypeFromOther) * Sin(XX(j) / 2 * DTR)) * RTD
+                                Next
+                                Alpha1 = CuKa1
+                                Alpha2 = CuKa2
+                                Ratio = 0.5
+                            ElseIf iAnodeTypeTo = AnodeSource.CrKA Then
+                                For j = 0 To IMAX
+                                    XX(j) = 2 * ASin(CrKa / CDbl(lAnodeTypeFromOther) * Sin(XX(j) / 2 * DTR)) * RTD
+                                Next
+                                Alpha1 = CrKa
+                                Alpha2 = CrKa2
+                            ElseIf iAnodeTypeTo = AnodeSource.CoKA Then
+                                For j = 0 To IMAX
+                                    XX(j) = 2 * ASin(CoKa1 / CDbl(lAnodeTypeFromOther) * Sin(XX(j) / 2 * DTR)) * RTD
+                                Next
+                                Alpha1 = CoKa1
+                                Alpha2 = CoKa2
+                            End If
+                    End Select
+                    'change step size if needed
+                    LStart = XX(0) : LStop = XX(IMAX)
+                    ReDim Wavelengths(IMAX)
+                    ' These are the gaps between neighbouring converted 2-theta values, not
+                    ' wavelengths. Converting the angles makes the spacing uneven, so the new step
+                    ' is the mean gap.
+                    For j = IMAX To 1 Step -1
+                        Wavelengths(j) = XX(j) - XX(j - 1)
+                    Next
+                    For j = 1 To UBound(Wavelengths)
+                        Wavelengths(j - 1) = Wavelengths(j)
+                    Next
+                    ' After the shift down, the last slot is a copy, so it is dropped. That leaves
+                    ' IMAX gaps. For example, 10, 10.5, 11.2 gives gaps 0.5 and 0.7, and a mean
+                    ' step of 0.6, which equals (LStop - LStart) / IMAX.
+                    ReDim Preserve Wavelengths(UBound(Wavelengths) - 1)
+                    av = 0
+                    For j = 0 To Wavelengths.Length - 1
+                        av = av + Wavelengths(j)
+                    Next
+                    LStep = av / Wavelengths.Length
+                    ' Regrids onto evenly spaced points at the mean step, so the file can be
+                    ' described by start, step and stop alone.
+                    srt = XRDMath.VBtoXY(CDbl(LStart), CDbl(LStop), CDbl(LStep), KK)
+                    srt2 = InterpolateDatatoGrid(XX, Intens, IMAX, srt, KK)
+
+                    If LPCorrection Then 'do Lorenz-polarization  correction
+                        For j = 0 To IMAX
+                            ReDim Preserve el1(j), el2(j)
+                            ' The correction is the ratio of the factor at the new grid angle to
+                            ' the factor at the original angle, so intensities are rescaled rather
+                            ' than replaced.
+                            el1(j) = (1 + 1 / Sin(lambda(j) * 0.5 * Pi / 180) *
+                               Cos((lambda(j) * Pi / 180) ^ 2)) / Sin(lambda(j) * Pi / 360)
+                            el2(j) = (1 + 1 / Sin(srt(j) * 0.5 * Pi / 180) *
+                               Cos((srt(j) * Pi / 180) ^ 2)) / Sin(srt(j) * Pi / 360)
+                            srt2(j) = srt2(j) * (el2(j) / el1(j))
+                        Next
+                    End If
+                    ReDim YValues(IMAX)
+                    For I = 0 To IMAX
+                        YValues(I) = CDec(srt2(I))
+                    Next
+                End If
+
+                ' A zero TimePerStep skips both conversions, which avoids dividing by zero. If
+                ' both flags are set, the divide and the multiply cancel apart from rounding.
+                If TimePerStep <> 0 Then
+                    For j = 0 To UBound(YValues)
+                        If COUNTS2CPS Then YValues(j) = CDec(CDbl(YValues(j)) / TimePerStep)
+                        If CPS2COUNTS Then YValues(j) = CDec(CDbl(YValues(j)) * TimePerStep)
+                    Next
+                End If
+                Dim sq(12) As String
+                sq(0) = "Alpha1="
+                sq(1) = Format(Alpha1, "")
+                sq(2) = ""
+                sq(3) = Format(Alpha2, "")
+                sq(4) = ""
+                sq(5) = Format(Ratio, "")
+                sq(6) = ""
+                ' Uses LStart, LStep and LStop after any regridding, so the header matches the
+                ' points written.
+                sq(7) = AddRange_2theta_Step(5, 1, LStart, LStep, LStop)
+                sq(8) = ""
+                sq(9) = Format(FileDateTime, "")
+                sq(10) = ""
+                sq(11) = Format(Now, "")
+                sq(12) = ""
+                S2 = ConcatenateWithSep(sq)
+                WriteLine(lunit, S2)
+                WriteLine(lunit, AddRange_2theta_Step(5, 1, LStart, LStep, LStop) + "")
+                S2 = ""
+                bb = 0 : iLast = UBound(YValues) : ii = 0
+                Do Until bb
+                    ' iMaxEntriesPerLine must be at least 1, otherwise ii never advances and the
+                    ' loop does not end. When the count is an exact multiple, one empty line is
+                    ' written last.
+                    For k = 0 To iMaxEntriesPerLine - 1
+                        If ii > iLast Then
+                            bb = True
+                            Exit For
+                        End If
+                        S2 = S2 + AddRange_2theta_Step(5, 1, YValues(ii))
+                        ii += 1
+                    Next
+                    WriteLine(lunit, S2)
+                    S2 = ""
+                Loop
+                lunit.Close()
+            Catch ex As Exception
+                If sh = ShowErrors.ShowErr Then
+                    MsgBox(ex.Message, MsgBoxStyle.Critical)
+                End If
+                Return 1
+            End Try
+            Return noErrors
+        End Function
+    End Structure
+
+#End Region
+
+End Class

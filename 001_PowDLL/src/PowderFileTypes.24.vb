@@ -1,0 +1,159 @@
+Partial Public Class PowderFileTypes
+    ''' <summary>
+    ''' Reads a file whose header ends at a line holding only Chr(2), followed by alternating angle
+    ''' and count values.
+    ''' </summary>
+    Private Structure file2CL
+        Dim LStart, LStop, LStep As Decimal
+        Dim Y() As Decimal
+        Dim Alpha1, Alpha2, Ratio As Single
+        Dim NofPoints As Single
+        Function FromFileToObject(ByVal Fname As String, Optional ByVal sh As PowderFileTypes.ShowErrors = PowderFileTypes.ShowErrors.DontShowErr) As Byte
+            Try
+                Dim sfile As IO.StreamReader = IO.File.OpenText(Fname)
+                Dim tmp As String = String.Empty
+                Dim dump As String = String.Empty
+                tmp = sfile.ReadLine()
+                ' Header lines are joined with spaces so the key lookups below can search a single
+                ' string.
+                While Trim(tmp) <> Chr(2)
+                    dump = dump & tmp & " "
+                    tmp = sfile.ReadLine()
+                End While
+                Alpha1 = CSng(GetCoporRes(dump, "ALP " & Chr(1), Chr(20)))
+                NofPoints = CSng(GetCoporRes(dump, "NU " & Chr(1), Chr(20)))
+                ' The three lines after the marker are skipped before the data.
+                sfile.ReadLine()
+                sfile.ReadLine()
+                sfile.ReadLine()
+                tmp = sfile.ReadToEnd()
+                Dim tmpPXA As Decimal() = Nothing
+                ' A failed split closes the reader and returns FileReadingError; an exception
+                ' instead returns ConstructorError.
+                If SeparateBlank2Points(tmp, tmpPXA) = False Then
+                    sfile.Close()
+                    Return ReturnTypes.FileReadingError
+                Else
+                    ' Values alternate angle, count, so indices 0 and 2 are the first two angles;
+                    ' e.g. 10, 5, 10.02, 7 gives a step of 0.02.
+                    LStep = CDec(tmpPXA(2) - tmpPXA(0))
+                    LStart = tmpPXA(0)
+                    ' With an even value count, the second-to-last value is the last angle.
+                    LStop = tmpPXA(UBound(tmpPXA) - 1)
+                    ' UBound\2 + 1 slots: six values (UBound 5) give three counts.
+                    ReDim Y(UBound(tmpPXA) \ 2)
+                    Dim yIndex As Integer = 0
+                    For i As Integer = 1 To UBound(tmpPXA) Step 2
+                        Y(yIndex) = tmpPXA(i)
+                        yIndex += 1
+                    Next
+                End If
+                sfile.Close()
+            Catch ex As Exception
+                If sh = PowderFileTypes.ShowErrors.ShowErr Then
+                    MsgBox(ex.Message, MsgBoxStyle.Critical)
+                End If
+                Return ReturnTypes.ConstructorError
+            End Try
+            Return ReturnTypes.OK
+        End Function
+    End Structure
+    Private Structure fileRAS
+        Dim tmpPIN() As Decimal
+        Dim LStart, LStop, LStep As Decimal
+        Dim Y() As Decimal
+        Dim Alpha1, Alpha2, Ratio As Single
+        Function FromFileToObject(ByVal Fname As String, Optional ByVal sh As PowderFileTypes.ShowErrors = PowderFileTypes.ShowErrors.DontShowErr) As Byte
+            Try
+                Dim sfile As IO.StreamReader = IO.File.OpenText(Fname)
+                Dim tmp As String = String.Empty
+                Dim dump As String = String.Empty
+                tmp = sfile.ReadLine()
+                ' Only files whose first line starts with "NOVAL" are parsed; otherwise a message
+                ' box is shown.
+                If Left(tmp, 5) = "NOVAL" Then
+                    Do
+                        tmp = String.Empty
+                        tmp = sfile.ReadLine() & " "
+                        dump = tmp
+                        ' Each line sets at most one field, and the ElseIf order decides which key
+                        ' wins.
+                        If InStr(tmp, "LIMCO " & Chr(1)) > 0 Then
+                            Dim rv As Decimal = CDec(GetCoporRes(tmp, "LIMCO " & Chr(1), Chr(1)))
+                            Alpha1 = CSng(rv)
+                        ElseIf InStr(tmp, "LIMCO" & Chr(2)) > 0 Then
+                            Dim rv As Single = CSng(GetCoporRes(tmp, "LIMCO" & Chr(2), Chr(1)))
+                            Alpha2 = rv
+                        ElseIf InStr(tmp, "LINEAR" & Chr(4)) > 0 Then
+                            Dim rv As Decimal = CDec(GetCoporRes(tmp, "LINEAR" & Chr(4), Chr(1)))
+                            LStart = rv
+                        ElseIf InStr(tmp, "STEP" & Chr(3)) > 0 Then
+                            Dim rv As Decimal = CDec(GetCoporRes(tmp, "STEP" & Chr(3), Chr(1)))
+                            LStep = rv
+                        ElseIf InStr(tmp, "STOP" & Chr(3)) > 0 Then
+                            Dim rv As Decimal = CDec(GetCoporRes(tmp, "STOP" & Chr(3), Chr(1)))
+                            LStop = rv
+                        End If
+                    Loop While InStr(tmp, "DATA_START") <= 0
+                    tmp = String.Empty
+                    dump = String.Empty
+                    ' tmp starts empty so the loop runs at least once; data ends at a line holding
+                    ' only Chr(2).
+                    While Trim(tmp) <> Chr(2)
+                        dump = dump & tmp & " "
+                        tmp = sfile.ReadLine()
+                    End While
+                    Dim tmpPXA As Decimal() = Nothing
+                    If SeparateBlank2Points(dump, tmpPXA) = False Then
+                        sfile.Close()
+                        Return ReturnTypes.FileReadingError
+                    Else
+                        Dim tmpESD As New ArrayList
+                        For k As Long = 1 To UBound(tmpPXA) Step 2
+                            tmpPIN_ESD_list.Add(tmpPXA(k))
+                            For j As Long = k - 1 To k - 0
+                                tmpESD.Add(tmpPXA(j))
+                            Next
+                        Next
+                        ' These overwrite the LINEAR, STEP and STOP header values with ones taken
+                        ' from the data pairs.
+                        LStep = CDec(tmpESD(2) - tmpESD(0))
+                        LStart = CDec(tmpESD(0))
+                        LStop = CDec(tmpESD(tmpESD.Count - 2))
+                        ReDim Y(tmpESD.Count \ 2 - 1)
+                        Dim yIndex As Integer = 0
+                        For i As Integer = 1 To tmpESD.Count Step 2
+                            ' With Correct0to1counts set, a zero count becomes 1; e.g. counts 0, 5
+                            ' give Y = 1, 5.
+                            If Correct0to1counts Then
+                                If tmpESD(i) = 0 Then
+                                    Y(yIndex) = 1D
+                                Else
+                                    Y(yIndex) = CDec(tmpESD(i))
+                                End If
+                            Else
+                                Y(yIndex) = CDec(tmpESD(i))
+                            End If
+                            yIndex += 1
+                        Next
+                    End If
+                Else
+                    MsgBox("The Diffraction File has an invalid header. The file maybe invalid. The DLL cannot continue.", MsgBoxStyle.Critical)
+                End If
+                sfile.Close()
+            Catch ex As Exception
+                If sh = PowderFileTypes.ShowErrors.ShowErr Then
+                    MsgBox(ex.Message, MsgBoxStyle.Critical)
+                End If
+                Return ReturnTypes.ConstructorError
+            End Try
+            Return ReturnTypes.OK
+        End Function
+    End Structure
+    Partial Private Structure filePLV
+        Dim tmpPIN() As Decimal
+        Dim LStart, LStop, LStep As Decimal
+        Dim YValues() As Decimal
+        Dim Alpha1, Alpha2, Ratio As Single
+    End Structure
+End Class

@@ -1,0 +1,176 @@
+Option Strict Off
+Option Explicit On
+
+Imports System.IO
+
+Partial Public Class PowderFileTypes
+
+    Partial Private Structure filePLV
+
+        ''' <summary>
+        ''' Returns ReadOk on success, ReadErr when the numeric block cannot be parsed, and WorkErr
+        ''' on any exception. A message box is shown only when sh is ShowErr.
+        ''' </summary>
+        Public Function FromFileToObject(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
+            Dim Strm As StreamReader
+            Dim LenF As Integer
+            Dim BufferLn As String
+            Dim buf As String
+            Dim wasAlpha As Boolean
+            Dim tmpStr As String
+            Dim y As Integer
+            Try
+                Strm = System.IO.File.OpenText(Fname)
+                LenF = System.IO.File.ReadAllText(Fname).Length
+                BufferLn = String.Empty
+                buf = String.Empty
+                wasAlpha = True
+                BufferLn = Strm.ReadLine()
+
+                ' A first line holding SaxsPLV selects the header layout. Any other file is read
+                ' as start, step and Alpha1 on one line each, followed by the intensities.
+                If InStr(BufferLn, SaxsPLV) > 0 Then
+L23_Alpha1:
+                    ' Once the NextPart line is reached, BufferLn still holds it, so every later
+                    ' search stops at once and its field takes the default.
+                    If InStr(BufferLn, NextPart) > 0 OrElse Strm.EndOfStream Then
+                        'не нашли альфа1.
+                        Alpha1 = DefaultAlpha1
+                        wasAlpha = False
+                        GoTo L23_Alpha2
+                    End If
+                    BufferLn = String.Empty
+                    ' Appending "" turns the Nothing that ReadLine returns at end of stream into
+                    ' an empty string, so InStr keeps working.
+                    BufferLn = Strm.ReadLine() & ""
+                    tmpStr = BufferLn
+                    If InStr(BufferLn, FromAlphaC) <= 0 Then
+                        GoTo L23_Alpha1
+                    End If
+                    If wasAlpha = True Then
+
+                        Alpha1 = CSng(Extract(tmpStr, SaxsASCII))
+                    End If
+L23_Alpha2:
+                    'Ищем по Alpha1
+                    Select Case Alpha1
+                        Case 15.7F To 15.9F
+                            DefaultAlpha2 = 32000
+                            GoTo L16_Alpha2
+                        Case 13.5F To 13.9F
+                            DefaultAlpha2 = 16000
+                            GoTo L16_Alpha2
+                        Case 11.5F To 11.9F
+                            DefaultAlpha2 = 9000
+                            GoTo L16_Alpha2
+                        Case 9.5F To 9.9F
+                            DefaultAlpha2 = 5500
+                            GoTo L16_Alpha2
+                        Case 8.7F To 9.3F
+                            DefaultAlpha2 = 4600
+                            GoTo L16_Alpha2
+                        Case 7.8F To 8.2F
+                            DefaultAlpha2 = 3600
+                    End Select
+L16_Alpha2:
+                    wasAlpha = True
+L17_A2:
+                    If InStr(BufferLn, NextPart) > 0 OrElse Strm.EndOfStream Then
+                        'не нашли альфа2.
+                        Alpha2 = DefaultAlpha2
+                        wasAlpha = False
+                        GoTo L19_Ratio
+                    End If
+                    BufferLn = String.Empty
+                    BufferLn = Strm.ReadLine() & ""
+                    tmpStr = BufferLn
+                    buf = BufferLn
+                    If InStr(buf, FromTypic) <= 0 Then
+                        GoTo L17_A2
+                    End If
+                    If wasAlpha = True Then
+                        Dim tmpalpha2 As Decimal = Extract(tmpStr, SaxsASCII)
+                        Alpha2 = CSng(tmpalpha2)
+                    End If
+L19_Ratio:
+                    wasAlpha = True
+L21_Ratio:
+                    If InStr(BufferLn, NextPart) > 0 OrElse Strm.EndOfStream Then
+                        'не нашли соотношение.
+                        Ratio = DefaultRatio
+                        wasAlpha = False
+                        GoTo L23_Manual
+                    End If
+                    BufferLn = String.Empty
+                    BufferLn = Strm.ReadLine() & ""
+                    tmpStr = BufferLn
+                    If InStr(BufferLn, FromRatio) <= 0 Then
+                        GoTo L21_Ratio
+                    End If
+                    If wasAlpha = True Then
+                        Dim tmpRatio As Single = Extract(tmpStr, SaxsASCII)
+                        Ratio = tmpRatio
+                    End If
+L23_Manual:
+                    ' This skips to the NextPart line unless the header search already stopped
+                    ' there. Everything after it is the data block.
+                    If InStr(BufferLn, NextPart) = 0 Then
+                        Do
+                            BufferLn = String.Empty
+                            BufferLn = Strm.ReadLine() & ""
+                            tmpStr = BufferLn
+                        Loop While InStr(BufferLn, NextPart) <= 0 AndAlso Not Strm.EndOfStream
+                    Else
+                        BufferLn = String.Empty
+                        buf = String.Empty
+                    End If
+                    BufferLn = Strm.ReadToEnd()
+                    If GetPowdPIN(BufferLn, tmpPIN) = False Then
+                        Strm.Close()
+                        FromFileToObject = ReadErr
+                        Exit Function
+                    End If
+                    ' tmpPIN holds angle/intensity pairs, with angles at even indices and
+                    ' intensities at odd ones.
+                    LStep = cSPwd(tmpPIN(2), tmpPIN(0))
+                    LStart = tmpPIN(0)
+                    ' For six values (UBound 5), LStop is tmpPIN(4) and YValues gets three
+                    ' entries.
+                    LStop = tmpPIN(UBound(tmpPIN) - 1)
+                    ReDim YValues(UBound(tmpPIN) \ 2)
+                    y = 0
+                    For t As Integer = 1 To UBound(tmpPIN) Step 2
+                        YValues(y) = tmpPIN(t)
+                        y += 1
+                    Next
+                Else
+                    LStart = CDec(Strm.ReadLine())
+                    LStep = CDec(Strm.ReadLine())
+                    Alpha1 = CSng(Strm.ReadLine())
+                    ' The plain layout carries no Alpha2 or ratio, so both are zero.
+                    Alpha2 = 0
+                    Ratio = 0
+                    BufferLn = Strm.ReadToEnd()
+                    If GetPowdPIN(BufferLn, YValues) = False Then
+                        Strm.Close()
+                        FromFileToObject = ReadErr
+                        Exit Function
+                    End If
+                    ' For example, start 10, step 0.02 and 501 values (UBound 500) give 10 + 500 *
+                    ' 0.02 = 20.
+                    LStop = UBound(YValues) * LStep + LStart
+                End If
+                Strm.Close()
+            Catch eFPln As Exception
+                If sh = ShowErrors.ShowErr Then
+                    MsgBox(eFPln.Message, MsgBoxStyle.OkOnly)
+                End If
+                FromFileToObject = WorkErr
+                Exit Function
+            End Try
+            FromFileToObject = ReadOk
+        End Function
+
+    End Structure
+
+End Class

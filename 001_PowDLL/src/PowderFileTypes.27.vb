@@ -1,0 +1,327 @@
+Imports System.IO
+Imports System.Text
+Imports System.Math
+Imports System.Runtime.InteropServices
+Imports Ionic.Zip
+Partial Public Class PowderFileTypes
+
+#Region ".UXD "
+    Partial Private Structure fileUXD
+#Region "Methods"
+
+        ''' <summary>
+        ''' Writes the scan to Fname and returns 1 on success or 0 if any step throws. A message box
+        ''' appears only when sh is ShowErr. On failure the 999 resets and LogI are skipped.
+        ''' </summary>
+        Public Function FromObjectToFile(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
+            Dim X() As Double
+            Dim y() As Double
+            Dim Xad() As Double
+            Dim kk As Integer
+            Dim g() As Double
+            Dim h() As Double
+
+            CheckAllPars(Alpha1, Alpha2, Ratio, DefaultAlpha1, DefaultAlpha2, DefaultRatio)
+
+            Try
+                Dim objWriter As New System.IO.StreamWriter(Fname)
+                Dim ltemp As Decimal
+                ' The original start, stop and step are kept so Transform can fall back to them
+                ' when xmin, xmax or DeltaX is not positive.
+                Dim lstartT = LStart
+                Dim lstopT = LStop
+                Dim lstepT = LStep
+
+                Dim i As Integer
+                Dim Nmax As Integer = UBound(YValues)
+                ' The angle is built up as a Decimal, so repeated steps do not drift. For example,
+                ' start 10 and step 0.02 give exactly 10, 10.02 and 10.04.
+                ltemp = lstartT
+
+                Dim xi() As Double
+                Dim xTemp() As Double
+                Dim CheckLine As String
+                Dim aborted As Boolean
+                Dim Nmaxt As Integer
+                Dim j As Integer
+                Dim k As Integer
+
+                For i = 0 To Nmax
+                    ReDim Preserve X(i)
+                    ' Xad keeps the measured angles untouched. The polarization correction later
+                    ' uses them as the source angles even after X has been converted.
+                    ReDim Preserve Xad(i)
+                    X(i) = CDbl(ltemp)
+                    Xad(i) = CDbl(ltemp)
+                    ltemp = ltemp + LStep
+                    ReDim Preserve y(i)
+                    y(i) = CDbl(YValues(i))
+
+                Next
+                ' Resampling runs before the anode conversion, so the conversion works on the new
+                ' grid.
+                If Transform Then
+                    If xmin > 0 Then
+                        LStart = xmin
+                    Else
+                        LStart = lstartT
+                    End If
+                    If xmax > 0 Then
+                        LStop = xmax
+                    Else
+                        LStop = lstopT
+                    End If
+                    If DeltaX > 0 Then
+                        LStep = DeltaX
+                    Else
+                        LStep = lstepT
+                    End If
+                    ' kk is used afterwards as the number of grid points in xi and xTemp.
+                    xi = Rebin(CDbl(LStart), CDbl(LStop), CDbl(LStep), kk)
+                    xTemp = LinInterp(X, y, Nmax, xi, kk)
+
+                    For i = 0 To kk - 1
+                        If itype = 1 Then
+                            xTemp(i) = Sine(xTemp(i))
+                        ElseIf itype = 2 Then
+                            xTemp(i) = Segal(xTemp(i))
+                        Else
+                            xTemp(i) = xTemp(i)
+                        End If
+                    Next
+
+                    ' X is replaced by the new grid, so the anode block and the header see the
+                    ' resampled angles.
+                    ReDim X(kk - 1)
+                    For i = 0 To kk - 1
+                        X(i) = xi(i)
+                    Next
+                    ReDim YValues(kk - 1)
+                    For i = 0 To kk - 1
+                        YValues(i) = CDec(xTemp(i))
+                    Next
+                End If
+                ' If the pair of anodes has no branch below, X stays unchanged. The step is still
+                ' recomputed and the data still rebinned.
+                If iAnodeTypeFrom <> iAnodeTypeTo And DoChangeAnode = True Then
+                    Dim tempA() As Decimal
+                    Dim sum As Decimal
+                    Select Case iAnodeTypeFrom
+                        Case AnodeSubType.Cu
+                            If iAnodeTypeTo = AnodeSubType.Ag Then
+                                For i = 0 To Nmax 'assume a constant background and no attenuation
+                                    ' Each branch maps 2θ through the arcsine of a scaled sin θ.
+                                    ' Where the scaled value exceeds 1, Math.Asin returns NaN for
+                                    ' that point.
+                                    X(i) = 44.213 * Asin(44.513 * Sin(X(i) / 2 * (PI / 180))) * (180 / PI)
+                                Next
+                                Alpha1 = 0.38
+                                Alpha2 = 0.38
+                            ElseIf iAnodeTypeTo = AnodeSubType.Mo Then
+                                For i = 0 To Nmax 'assume a constant background and no attenuation
+                                    X(i) = 22.703 * Asin(22.845 * Sin(X(i) / 2 * (PI / 180)))
+                                Next
+                                Alpha1 = 0.711
+                                Alpha2 = 0.711
+                            End If
+                        Case AnodeSubType.Mo
+
+                            If iAnodeTypeTo = AnodeSubType.Cu Then
+                                For i = 0 To Nmax 'assume a constant background and no attenuation
+                                    X(i) = 23.354 * Asin(23.176 * Sin(X(i) / 2 * (PI / 180))) * (180 / PI)
+                                Next
+                                Alpha1 = 1.54051
+                                Alpha2 = 1.54433
+                                Ratio = 0.5
+                            ElseIf iAnodeTypeTo = AnodeSubType.Co Then
+                                For i = 0 To Nmax 'assume a constant background and no attenuation
+                                    X(i) = 25.511 * Asin(25.561 * Sin(X(i) / 2 * (PI / 180))) * (180 / PI)
+                                Next
+                                Alpha1 = 1.79285
+                                Alpha2 = 1.79678
+                            End If
+                        Case AnodeSubType.Co
+
+                            If iAnodeTypeTo = AnodeSubType.Cu Then
+                                For i = 0 To Nmax 'assume a constant background and no attenuation
+                                    X(i) = 26.854 * Asin(26.658 * Sin(X(i) / 2 * (PI / 180))) * (180 / PI)
+                                Next
+                                Alpha1 = 1.54051
+                                Alpha2 = 1.54433
+                                Ratio = 0.5
+                            ElseIf iAnodeTypeTo = AnodeSubType.Ag Then
+                                For i = 0 To Nmax 'assume a constant background and no attenuation
+                                    X(i) = 51.147 * Asin(51.862 * Sin(X(i) / 2 * (PI / 180))) * (180 / PI)
+                                Next
+                                Alpha1 = 0.38
+                                Alpha2 = 0.38
+                            End If
+                        Case AnodeSubType.Ag
+
+                            If iAnodeTypeTo = AnodeSubType.Cu Then
+                                For i = 0 To Nmax 'assume a constant background and no attenuation
+                                    X(i) = 60.368 * Asin(59.29 * Sin(X(i) / 2 * (PI / 180))) * (180 / PI)
+                                Next
+                                Alpha1 = 1.54051
+                                Alpha2 = 1.54433
+                                Ratio = 0.5
+                            ElseIf iAnodeTypeTo = AnodeSubType.Co Then
+                                For i = 0 To Nmax 'assume a constant background and no attenuation
+                                    X(i) = 40.753 * Asin(40.814 * Sin(X(i) / 2 * (PI / 180))) * (180 / PI)
+                                Next
+                                Alpha1 = 1.79285
+                                Alpha2 = 1.79678
+                            ElseIf iAnodeTypeTo = AnodeSubType.Mo Then
+                                For i = 0 To Nmax 'assume a constant background and no attenuation
+                                    X(i) = 2 * Asin(1.2705 * Sin(X(i) / 2 * (PI / 180))) * (180 / PI)
+                                Next
+                                Alpha1 = 0.711
+                                Alpha2 = 0.711
+                            End If
+                        Case AnodeSubType.Other
+
+                            If iAnodeTypeTo = AnodeSubType.Cu Then
+                                For i = 0 To Nmax 'assume a constant background and no attenuation
+                                    ' lAnodeTypeFromOther divides the sine term. A zero value
+                                    ' makes the argument infinite and the angle NaN.
+                                    X(i) = 45.602 * Asin(22.95 / CDbl(lAnodeTypeFromOther) * Sin(X(i) / 2 * (PI / 180))) * (180 / PI) 'for the 114.7mm rad
+                                Next
+                                Alpha1 = 1.54433
+                                Alpha2 = 1.54433
+                                Ratio = 0.5
+                            ElseIf iAnodeTypeTo = AnodeSubType.Co Then
+                                For i = 0 To Nmax 'assume a constant background and no attenuation
+                                    X(i) = 29.502 * Asin(14.85 / CDbl(lAnodeTypeFromOther) * Sin(X(i) / 2 * (PI / 180))) * (180 / PI) 'for the 114.7mm rad
+                                Next
+                                Alpha1 = 1.79285
+                                Alpha2 = 1.79285
+                            ElseIf iAnodeTypeTo = AnodeSubType.Mo Then
+                                For i = 0 To Nmax 'assume a constant background and no attenuation
+                                    X(i) = 2 * Asin(0.7107 / CDbl(lAnodeTypeFromOther) * Sin(X(i) / 2 * (PI / 180))) * (180 / PI)
+                                Next
+                                Alpha1 = 0.711
+                                Alpha2 = 0.711
+                            End If
+
+                    End Select
+                    ' The new range comes from the converted end points, because the mapping is
+                    ' not linear in 2θ.
+                    LStart = X(0)
+                    LStop = X(Nmax)
+                    ReDim tempA(Nmax)
+                    ' tempA(i) holds the gap before point i, and tempA(0) stays 0.
+                    For i = Nmax To 1 Step -1
+                        tempA(i) = X(i) - X(i - 1)
+                    Next
+                    ' These lines shift left by four and then trim, which drops the zero and the
+                    ' first three gaps. With six points (Nmax 5), only the gaps before points 4
+                    ' and 5 remain.
+                    For i = 4 To UBound(tempA)
+                        tempA(i - 4) = tempA(i)
+                    Next
+                    ' With fewer than five points, this trim or the later division throws, and the
+                    ' function returns 0.
+                    ReDim Preserve tempA(UBound(tempA) - 4)
+
+                    sum = 0
+                    For i = 0 To tempA.Length - 1
+                        sum += tempA(i)
+                    Next
+                    ' The new step is the mean of the remaining gaps. For example, gaps of 0.021
+                    ' and 0.023 give a step of 0.022.
+                    LStep = Decimal.Divide(sum, tempA.Length)
+                    xi = Rebin(CDbl(LStart), CDbl(LStop), CDbl(LStep), kk)
+                    xTemp = LinInterp(X, y, Nmax, xi, kk)
+                    ' Each intensity is scaled by the factor at its new angle over the factor at
+                    ' its original angle Xad(i).
+                    If LPCorrection = True Then
+                        For i = 0 To Nmax
+                            ReDim Preserve g(i)
+                            ReDim Preserve h(i)
+                            g(i) = (1.0 + 1.0 / Sin(Xad(i) * 2 * PI / 360) * Cos((Xad(i) * PI / 180) ^ 2)) / Sin(Xad(i) * PI / 360)
+                            h(i) = (1.0 + 1.0 / Sin(xi(i) * 2 * PI / 360) * Cos((xi(i) * PI / 180) ^ 2)) / Sin(xi(i) * PI / 360)
+                            xTemp(i) = xTemp(i) * (h(i) / g(i))
+                        Next
+                    End If
+
+                    ReDim YValues(Nmax)
+                    For i = 0 To Nmax
+                        YValues(i) = CDec(xTemp(i))
+                    Next
+                End If
+                ' A zero TimePerStep skips both conversions, which avoids a division by zero. If
+                ' both flags are set, the value is divided and then multiplied back.
+                If TimePerStep <> 0 Then
+                    For m As Integer = 0 To UBound(YValues)
+                        If COUNTS2CPS Then
+                            YValues(m) = CDec(CDbl(YValues(m)) / TimePerStep)
+                        End If
+
+                        If CPS2COUNTS Then
+                            YValues(m) = CDec(CDbl(YValues(m)) * TimePerStep)
+                        End If
+                    Next
+                End If
+                CheckLine = "X"
+                ' 999 marks an unset radius or step time. The header then omits the radius and
+                ' uses the default text for the step time.
+                If DefaultGoniometerRadius <> 999 Then
+                    CheckLine = CheckLine & mgr.getstring(24100) & CStr(DefaultGoniometerRadius) & ""
+                Else
+                    CheckLine = CheckLine & ""
+                End If
+                CheckLine = CheckLine & mgr.getstring(24102) & Format(FileDateTime, "") & _
+                    ";Scan Mode      189    (Coupled TwoTheta/Theta)" & Format(Alpha1, "") & _
+                    mgr.getstring(24106) & Format(Alpha2, "") & _
+                    mgr.getstring(24107) & Format(Ratio, "") & _
+                    mgr.getstring(24108) & Numerics.Str(Alpha1) & mgr.getstring(24109)
+                If DefaultCommonStepTime <> 999 Then
+                    CheckLine = CheckLine & mgr.getstring(24110) & CStr(DefaultCommonStepTime) & ""
+                Else
+                    CheckLine = CheckLine & mgr.getstring(24111)
+                End If
+                CheckLine = CheckLine & ";Start Theta    7" & Format(LStep, "") & _
+                    ";Stepsize       " & Format(LStart, "") & _
+                    ";Start Angle    6" & Format(LStart / 2, "") & _
+                    ";Start Angle 2Theta    " & Format(LStart, "") & ""
+                objWriter.WriteLine(CheckLine)
+                CheckLine = ""
+                aborted = False
+                ' One intensity is written per line because the inner loop runs once. When j
+                ' passes the last index, one empty line is still written, so the file ends with a
+                ' blank line.
+                Nmaxt = UBound(YValues)
+                j = 0
+                Do While Not aborted
+                    For k = 0 To 0
+                        If j > Nmaxt Then
+                            aborted = True
+                            Exit For
+                        End If
+                        CheckLine = CheckLine & myBasicDataType.PadRightWithChar0(12, 2, YValues(j))
+                        j += 1
+                    Next
+                    objWriter.WriteLine(CheckLine & "")
+                    CheckLine = ""
+                Loop
+                objWriter.Close()
+                ' Both defaults return to the unset marker only after a successful write, so the
+                ' next file does not inherit them.
+                DefaultGoniometerRadius = 999 'always reset 
+                DefaultCommonStepTime = 999 'always reset
+            Catch ex As Exception
+                Select Case sh
+                    Case ShowErrors.ShowErr
+                        Dim OK As MsgBoxResult = MsgBox(getlasterror(ex), MsgBoxStyle.OkOnly)
+                End Select
+                Return 0
+
+            End Try
+            ' Logging happens only on the success path.
+            LogI()
+            Return 1
+        End Function
+#End Region
+    End Structure
+#End Region 'File .UXD
+End Class

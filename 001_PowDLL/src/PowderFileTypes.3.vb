@@ -1,0 +1,306 @@
+Imports Ionic.Zip
+Imports System.IO
+Imports System.Runtime.InteropServices.Marshal
+Imports C1.C1Excel
+Imports System
+Imports System.Windows.Forms
+
+Partial Public Class PowderFileTypes
+    'Write data to file
+    Public Function WriteDataToFile(ByVal Sobj As Object, ByVal dFile As String, ByVal sE As ShowErrors) As Boolean
+        ' A bare file name with no folder gives an empty directory here, so nothing is written and
+        ' False is returned whether or not a message is shown.
+        If Path.GetDirectoryName(dFile) = "" Then
+            'a folder must be given before attempting to write to any file
+            'C1 requires working folder, else default path
+            If sE = ShowErrors.Yes Then
+                Dim result As MsgBoxResult = MsgBox(modErrHandler.ErrMsgPop(52), mDeleteFileBoxStyle)
+            End If
+            Return False
+        End If
+        ' baseName is taken from the name the caller passed in, so numbered names always build on
+        ' that name.
+        Dim baseName As String = Path.GetFileNameWithoutExtension(dFile)
+        Dim newName As String = baseName
+        If FileIO.FileSystem.FileExists(dFile) Then
+            'protects data files
+            If ProtectOverwrite Then
+                ' When the user confirms, dFile is left unchanged and the writer below replaces
+                ' the existing file.
+                Dim result As MsgBoxResult = MsgBox(ErrMsg(53, newName, "TextOnly"), mDeleteFileBoxStyle, "")
+                'routine does nothing if user says ok to overwrite
+                If result = MsgBoxResult.Cancel Then
+                    ' Each pass rebuilds the name from baseName, so suffixes never pile up: the
+                    ' counter goes 1, 2, 3 and only the last free name is kept. The folder and
+                    ' extension of the path are carried over on every pass.
+                    Do While FileIO.FileSystem.FileExists(dFile)
+                        'increment file name until no file of that name exists
+                        TempIntegerCounter += 1
+                        newName = baseName
+                        Dim [ENum] As String = ErrMsg(54, TempIntegerCounter)
+                        newName = newName & [ENum]
+                        Dim myfilepath As String = FileIO.FileSystem.GetParentPath(dFile)
+                        dFile = FileIO.FileSystem.CombinePath(myfilepath, newName & Path.GetExtension(dFile))
+                    Loop
+                    ' TempIntegerCounter is not local, so it is reset to keep the next save
+                    ' numbering from 1 again.
+                    TempIntegerCounter = 0
+                End If
+            Else
+                ' With ProtectOverwrite off, an existing file is never overwritten and the user is
+                ' not asked; the data always goes to the first free numbered name.
+                Do While FileIO.FileSystem.FileExists(dFile)
+                    'increment file name until no file of that name exists
+                    TempIntegerCounter += 1
+                    newName = baseName
+                    Dim [ENum] As String = ErrMsg(54, TempIntegerCounter)
+                    newName = newName & [ENum]
+                    Dim myfilepath As String = FileIO.FileSystem.GetParentPath(dFile)
+                    dFile = FileIO.FileSystem.CombinePath(myfilepath, newName & Path.GetExtension(dFile))
+                Loop
+                ' Reset so the next call starts numbering from 1 again.
+                TempIntegerCounter = 0
+            End If
+        End If
+        ' The extension is upper-cased so that matching ignores case, for example ".xy" selects
+        ' the ".XY" writer. Renaming keeps the extension, so the format is the one the caller
+        ' chose.
+        Dim fileExt As String = FileIO.FileSystem.GetFileInfo(dFile).Extension.ToUpper
+        ' Fobj and Sobj are late-bound, so each writer class and the source object must expose the
+        ' properties used below by name. A missing member fails only at run time, not at compile
+        ' time.
+        Dim Fobj As Object
+        Select Case fileExt
+            Case ".RAW"
+                Fobj = New fileRAW
+                With Fobj
+                    .XValues = Sobj.XValues
+                    .YValues = Sobj.YValues
+                    .Sigma = Sobj.Sigma
+                    .ZMapMax = Sobj.ZMapMax
+                    .Wavelength = Sobj.Wavelength
+                    .Comment = Sobj.Comment
+                    .Title = Sobj.Title
+                End With
+            Case ".RD"
+                Fobj = New fileRD
+                With Fobj
+                    .XValues = Sobj.XValues
+                    .YValues = Sobj.YValues
+                    .Sigma = Sobj.Sigma
+                    .ZMapMax = Sobj.ZMapMax
+                    .Wavelength = Sobj.Wavelength
+                    .Comment = Sobj.Comment
+                    .Title = Sobj.Title
+                End With
+            Case ".XRDML"
+                Fobj = New fileXRDML
+                With Fobj
+                    .XValues = Sobj.XValues
+                    .YValues = Sobj.YValues
+                    .Sigma = Sobj.Sigma
+                    .ZMapMax = Sobj.ZMapMax
+                    .Wavelength = Sobj.Wavelength
+                    .Comment = Sobj.Comment
+                    .Title = Sobj.Title
+                End With
+            Case ".CPI"
+                Fobj = New fileCPI
+                With Fobj
+                    .XValues = Sobj.XValues
+                    .YValues = Sobj.YValues
+                    .Sigma = Sobj.Sigma
+                    .ZMapMax = Sobj.ZMapMax
+                    .Wavelength = Sobj.Wavelength
+                    .Comment = Sobj.Comment
+                    .Title = Sobj.Title
+                End With
+            Case ".XY"
+                Fobj = New fileXY
+                With Fobj
+                    .XValues = Sobj.XValues
+                    .YValues = Sobj.YValues
+                    .Sigma = Sobj.Sigma
+                    .ZMapMax = Sobj.ZMapMax
+                    .Wavelength = Sobj.Wavelength
+                    .Comment = Sobj.Comment
+                    .Title = Sobj.Title
+                End With
+            ' EDX, CIN and XLS receive only X, Y, Sigma and Title; ZMapMax, Wavelength and Comment
+            ' are not passed to these writers.
+            Case ".EDX"
+                Fobj = New fileEDX
+                With Fobj
+                    .XValues = Sobj.XValues
+                    .YValues = Sobj.YValues
+                    .Sigma = Sobj.Sigma
+                    .Title = Sobj.Title
+                End With
+            Case ".CIN"
+                Fobj = New fileCIN
+                With Fobj
+                    .XValues = Sobj.XValues
+                    .YValues = Sobj.YValues
+                    .Sigma = Sobj.Sigma
+                    .Title = Sobj.Title
+                End With
+            Case ".XLS"
+                Fobj = New fileXLS
+                With Fobj
+                    .XValues = Sobj.XValues
+                    .YValues = Sobj.YValues
+                    .Sigma = Sobj.Sigma
+                    .Title = Sobj.Title
+                End With
+            Case ".DBW"
+                Fobj = New fileDBW
+                With Fobj
+                    .XValues = Sobj.XValues
+                    .YValues = Sobj.YValues
+                    .Sigma = Sobj.Sigma
+                    .ZMapMax = Sobj.ZMapMax
+                    .Wavelength = Sobj.Wavelength
+                    .Comment = Sobj.Comment
+                    .Title = Sobj.Title
+                End With
+            Case ".XDD"
+                Fobj = New fileXDD
+                With Fobj
+                    .XValues = Sobj.XValues
+                    .YValues = Sobj.YValues
+                    .Sigma = Sobj.Sigma
+                    .ZMapMax = Sobj.ZMapMax
+                    .Wavelength = Sobj.Wavelength
+                    .Comment = Sobj.Comment
+                    .Title = Sobj.Title
+                End With
+            Case ".XDA"
+                Fobj = New fileXDA
+                With Fobj
+                    .XValues = Sobj.XValues
+                    .YValues = Sobj.YValues
+                    .Sigma = Sobj.Sigma
+                    .ZMapMax = Sobj.ZMapMax
+                    .Wavelength = Sobj.Wavelength
+                    .Comment = Sobj.Comment
+                    .Title = Sobj.Title
+                End With
+            Case ".MDI"
+                Fobj = New fileMDI
+                With Fobj
+                    .XValues = Sobj.XValues
+                    .YValues = Sobj.YValues
+                    .Sigma = Sobj.Sigma
+                    .ZMapMax = Sobj.ZMapMax
+                    .Wavelength = Sobj.Wavelength
+                    .Comment = Sobj.Comment
+                    .Title = Sobj.Title
+                End With
+            Case ".UXD"
+                Fobj = New fileUXD
+                With Fobj
+                    .XValues = Sobj.XValues
+                    .YValues = Sobj.YValues
+                    .Sigma = Sobj.Sigma
+                    .ZMapMax = Sobj.ZMapMax
+                    .Wavelength = Sobj.Wavelength
+                    .Comment = Sobj.Comment
+                    .Title = Sobj.Title
+                End With
+            Case ".GSAS"
+                Fobj = New fileGSAS
+                With Fobj
+                    .XValues = Sobj.XValues
+                    .YValues = Sobj.YValues
+                    .Sigma = Sobj.Sigma
+                    .ZMapMax = Sobj.ZMapMax
+                    .Wavelength = Sobj.Wavelength
+                    .Comment = Sobj.Comment
+                    .Title = Sobj.Title
+                End With
+            Case ".GSA"
+                Fobj = New fileGSA
+                With Fobj
+                    .XValues = Sobj.XValues
+                    .YValues = Sobj.YValues
+                    .Sigma = Sobj.Sigma
+                    .ZMapMax = Sobj.ZMapMax
+                    .Wavelength = Sobj.Wavelength
+                    .Comment = Sobj.Comment
+                    .Title = Sobj.Title
+                End With
+            Case ".UDF"
+                Fobj = New fileUDF
+                With Fobj
+                    .XValues = Sobj.XValues
+                    .YValues = Sobj.YValues
+                    .Sigma = Sobj.Sigma
+                    .ZMapMax = Sobj.ZMapMax
+                    .Wavelength = Sobj.Wavelength
+                    .Comment = Sobj.Comment
+                    .Title = Sobj.Title
+                End With
+            Case ".DAT"
+                Fobj = New fileDAT
+                With Fobj
+                    .XValues = Sobj.XValues
+                    .YValues = Sobj.YValues
+                    .Sigma = Sobj.Sigma
+                    .ZMapMax = Sobj.ZMapMax
+                    .Wavelength = Sobj.Wavelength
+                    .Comment = Sobj.Comment
+                    .Title = Sobj.Title
+                End With
+            Case ".RIG"
+                Fobj = New fileRIG
+                With Fobj
+                    .XValues = Sobj.XValues
+                    .YValues = Sobj.YValues
+                    .Sigma = Sobj.Sigma
+                    .ZMapMax = Sobj.ZMapMax
+                    .Wavelength = Sobj.Wavelength
+                    .Comment = Sobj.Comment
+                    .Title = Sobj.Title
+                End With
+            Case ".ARD"
+                Fobj = New fileARD
+                With Fobj
+                    .XValues = Sobj.XValues
+                    .YValues = Sobj.YValues
+                    .Sigma = Sobj.Sigma
+                    .ZMapMax = Sobj.ZMapMax
+                    .Wavelength = Sobj.Wavelength
+                    .Comment = Sobj.Comment
+                    .Title = Sobj.Title
+                End With
+            Case ".PLV"
+                Fobj = New filePLV
+                With Fobj
+                    .XValues = Sobj.XValues
+                    .YValues = Sobj.YValues
+                    .Sigma = Sobj.Sigma
+                    .ZMapMax = Sobj.ZMapMax
+                    .Wavelength = Sobj.Wavelength
+                    .Comment = Sobj.Comment
+                    .Title = Sobj.Title
+                End With
+            ' An extension not listed above, or no extension at all, ends here without writing
+            ' anything.
+            Case Else
+                'Not a defined powder file type
+                If sE = ShowErrors.Yes Then
+                    ' The message is shown only when errors are to be shown; False is returned
+                    ' either way.
+                    Dim result As MsgBoxResult = MsgBox(ErrMsg(56, fileExt), mDeleteFileBoxStyle)
+                End If
+                Return False
+        End Select
+        ' dFile may now hold a numbered name, and the caller is not told it because the path is
+        ' passed ByVal. The result is whatever the chosen writer reports.
+        If Fobj.WriteDataToFile(dFile, sE) = True Then
+            Return True
+        Else
+            Return False
+        End If
+    End Function
+End Class

@@ -1,0 +1,274 @@
+Imports PowDLL.PowderFileTypes.FileFormat
+Imports System.Math
+Imports System.Windows.Forms
+Imports Ionic.Zip
+Partial Public Class PowderFileTypes
+    Partial Private Structure fileGSA
+        ''' <summary>
+        ''' Writes the pattern to Fname as a GSAS file, optionally rebinned, converted to another
+        ''' anode and rescaled. Any exception returns ReadStates.NotEmpty; it is shown in a message
+        ''' box only with ShowErr.
+        ''' </summary>
+        Public Function FromObjectToFile(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
+            Dim X(), Y(), X0() As Double, CX As Integer
+            Dim Y4(), Y5() As Double
+            Try
+                Dim sd As New IO.StreamWriter(Fname)
+                Dim Lc As Decimal
+                Dim OldStart As Decimal = LStart
+                Dim OldStop As Decimal = LStop
+                Dim OldStep As Decimal = LStep
+                Dim i As Integer
+                Dim LastIndex As Integer = Intensities.GetUpperBound(0)
+                Lc = OldStart
+                Dim X2(), Y3() As Double
+                Dim Ylen, ylen2 As Integer
+                Dim Hasonloksagbanvan As Boolean
+                Dim maxi, a, c, r As Integer
+                Dim st As String
+
+                ' The angle grid is rebuilt from LStart and LStep with Decimal accumulation, so it
+                ' does not drift. X0 keeps these original angles for the LP correction below.
+                For i = 0 To LastIndex
+                    ReDim Preserve X(i)
+                    ReDim Preserve X0(i)
+                    X(i) = CDbl(Lc)
+                    X0(i) = CDbl(Lc)
+                    Lc = Lc + OldStep
+                    ReDim Preserve Y(i)
+                    Y(i) = CDbl(Intensities(i))
+                Next
+                If Transform = True Then
+                    ' A zero or negative xmin, xmax or DeltaX keeps the old start, stop or step.
+                    If xmin > 0 Then LStart = CDec(xmin) Else LStart = OldStart
+                    If xmax > 0 Then LStop = CDec(xmax) Else LStop = OldStop
+                    If DeltaX > 0 Then LStep = CDec(DeltaX) Else LStep = OldStep
+                    X2 = xaxis(CDbl(LStart), CDbl(LStop), CDbl(LStep), CX)
+                    Y3 = xstepen(X, Y, LastIndex, X2, CX)
+                    For i = 0 To CX - 1
+                        ' PolyLinear takes the absolute value. Polynomial floors with Int, so -2.5
+                        ' becomes -3. Other interpolation types are left as interpolated.
+                        If itype = InterpolationType.PolyLinear Then
+                            Y3(i) = Math.Abs(Y3(i))
+                        ElseIf itype = InterpolationType.Polynomial Then
+                            Y3(i) = Int(Y3(i))
+                        Else : Y3(i) = Y3(i)
+                        End If
+                    Next
+
+                    X = New Double(CX - 1) {}
+                    For i = 0 To CX - 1
+                        X(i) = X2(i)
+                    Next
+
+                    Intensities = New Decimal(CX - 1) {}
+                    For i = 0 To CX - 1
+                        Intensities(i) = CDec(Y3(i))
+                    Next
+
+                End If
+                ' Each branch maps 2θ to 2θ' = 2·asin(k·sin θ), with k the constant for that anode
+                ' pair. For example, k = 1.2 and 2θ = 30° give sin 15° = 0.2588, then 0.3106, so
+                ' 2θ' = 36.19°. If k·sin θ exceeds 1, Asin returns NaN.
+                If (iAnodeTypeFrom = iAnodeTypeTo) = False And DoChangeAnode = True Then
+
+                    Dim diffs() As Decimal, sumdiff As Decimal
+                    Select Case iAnodeTypeFrom
+                        Case AnodeType.CuAno
+                            If (iAnodeTypeTo = AnodeType.FeAno) Then
+                                For i = 0 To LastIndex
+                                    X(i) = 2.0# * Math.Asin(CDbl(CuKb_Fe) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                Next
+                                Alpha1 = CuKa1_5_Fe
+                                Alpha2 = CuKa2_5_Fe
+
+                            ElseIf (iAnodeTypeTo = AnodeType.MoAno) Then
+                                For i = 0 To LastIndex
+                                    X(i) = 2.0# * Math.Asin(CDbl(CuKb_Mo) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                Next
+                                Alpha1 = CuKa1_Mo
+                                Alpha2 = CuKa2_Mo
+
+                            End If
+
+                        Case AnodeType.FeAno
+                            If (iAnodeTypeTo = AnodeType.CuAno) Then
+                                For i = 0 To LastIndex
+                                    X(i) = 2.0# * Math.Asin(CDbl(FeKb_Cu) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                Next
+                                Alpha1 = FeKa1_Cu
+                                Alpha2 = FeKa2_Cu
+                                Ratio = Fe2Cu
+                            ElseIf (iAnodeTypeTo = AnodeType.MoAno) Then
+                                For i = 0 To LastIndex
+                                    X(i) = 2.0# * Math.Asin(CDbl(FeKb_Mo) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                Next
+                                Alpha1 = FeKa1_Mo
+                                Alpha2 = FeKa2_Mo
+                            End If
+                        Case AnodeType.MoAno
+                            If (iAnodeTypeTo = AnodeType.CuAno) Then
+                                For i = 0 To LastIndex
+                                    X(i) = 2.0# * Math.Asin(CDbl(MoKb_Cu) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                Next
+                                Alpha1 = MoKa1_Cu
+                                Alpha2 = MoKa2_Cu
+                                Ratio = Mo2Cu
+                            ElseIf (iAnodeTypeTo = AnodeType.FeAno) Then
+                                For i = 0 To LastIndex
+                                    X(i) = 2.0# * Math.Asin(CDbl(MoKb_Fe) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                Next
+                                Alpha1 = MoKa1_Fe
+                                Alpha2 = MoKa2_Fe
+                            End If
+                        Case AnodeType.CoAno
+                            If (iAnodeTypeTo = AnodeType.CuAno) Then
+                                For i = 0 To LastIndex
+                                    X(i) = 2.0# * Math.Asin(CDbl(CoKb_Cu) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                Next
+                                Alpha1 = CoKa1_Cu
+                                Alpha2 = CoKa2_Cu
+                                Ratio = Co2Cu
+                            ElseIf (iAnodeTypeTo = AnodeType.FeAno) Then
+                                For i = 0 To LastIndex
+                                    X(i) = 2.0# * Math.Asin(CDbl(CoKb_Fe) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                Next
+                                Alpha1 = CoKa1_Fe
+                                Alpha2 = CoKa2_Fe
+                            ElseIf (iAnodeTypeTo = AnodeType.MoAno) Then
+                                For i = 0 To LastIndex
+                                    X(i) = 2.0# * Math.Asin(CDbl(CoKb_Mo) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                Next
+                                Alpha1 = CoKa1_Mo
+                                Alpha2 = CoKa2_Mo
+                            End If
+
+                        ' Here k is further divided by lAnodeTypeFromOther, so that value must not
+                        ' be zero.
+                        Case AnodeType.OtherAno
+                            If (iAnodeTypeTo = AnodeType.CuAno) Then
+                                For i = 0 To LastIndex
+                                    X(i) = 2.0# * Math.Asin(CDbl(CuKb_Fe) / CDbl(lAnodeTypeFromOther) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                Next
+                                Alpha1 = CuKa1_5_Fe
+                                Alpha2 = CuKa2_5_Fe
+                                Ratio = Fe2Cu
+                            ElseIf (iAnodeTypeTo = AnodeType.FeAno) Then
+                                For i = 0 To LastIndex
+                                    X(i) = 2.0# * Math.Asin(CDbl(FeKb_Cu) / CDbl(lAnodeTypeFromOther) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                Next
+                                Alpha1 = FeKa1_Cu
+                                Alpha2 = FeKa2_Cu
+                            ElseIf (iAnodeTypeTo = AnodeType.MoAno) Then
+                                For i = 0 To LastIndex
+                                    X(i) = 2.0# * Math.Asin(CDbl(FeKb_Cu) / CDbl(lAnodeTypeFromOther) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                Next
+                                Alpha1 = MoKa1_Cu
+                                Alpha2 = MoKa2_Cu
+                            End If
+                    End Select
+                    ' The converted angles are no longer evenly spaced, so the new step is the
+                    ' mean of the successive differences. For 10, 10.05 and 10.11 the differences
+                    ' are 0.05 and 0.06, giving a step of 0.055.
+                    LStart = CDec(X(0))
+                    LStop = CDec(X(LastIndex))
+                    ReDim diffs(LastIndex)
+                    For i = LastIndex To 1 Step -1
+                        diffs(i) = CDec(X(i) - X(i - 1))
+                    Next
+                    ' diffs(0) is never filled. Shifting left and dropping the last slot leaves
+                    ' exactly LastIndex differences.
+                    For i = 1 To UBound(diffs)
+                        diffs(i - 1) = diffs(i)
+                    Next
+                    ReDim Preserve diffs(UBound(diffs) - 1)
+                    sumdiff = 0D
+                    For i = 0 To diffs.Length - 1
+                        sumdiff = sumdiff + diffs(i)
+                    Next
+                    LStep = sumdiff / CDec(diffs.Length)
+                    ' The converted pattern is resampled back onto an even grid, because the file
+                    ' header holds only a start and a step.
+                    X2 = xaxis(CDbl(LStart), CDbl(LStop), CDbl(LStep), CX)
+                    Y3 = xstepen(X, Y, LastIndex, X2, CX)
+                    If LPCorrection = True Then
+                        For i = 0 To LastIndex
+                            ReDim Preserve Y4(i)
+                            ReDim Preserve Y5(i)
+                            ' Each point is scaled by f(new angle)/f(old angle), where f is the
+                            ' factor written here. X0 holds the old angles and X2 the new ones.
+                            Y4(i) = (1.0# + 1.0# / Math.Sin(X0(i) * 0.5# * Math.PI / 180.0#) * Math.Cos(X0(i) * Math.PI / 180.0#) ^ 2.0#) / Math.Sin(X0(i) * Math.PI / 360.0#)
+                            Y5(i) = (1.0# + 1.0# / Math.Sin(X2(i) * 0.5# * Math.PI / 180.0#) * Math.Cos(X2(i) * Math.PI / 180.0#) ^ 2.0#) / Math.Sin(X2(i) * Math.PI / 360.0#)
+                            Y3(i) = Y3(i) * (Y5(i) / Y4(i))
+                        Next
+                    End If
+                    ReDim Intensities(LastIndex)
+                    For i = 0 To LastIndex
+                        Intensities(i) = CDec(Y3(i))
+                    Next
+
+                End If
+                ' COUNTS2CPS divides by the time per step, so 120 counts at 2 s give 60.
+                ' CPS2COUNTS multiplies. If both flags are set, both run and cancel out.
+                If TimePerStep <> 1.0F Then
+                    For j As Integer = 0 To Intensities.GetUpperBound(0)
+                        If COUNTS2CPS Then
+                            Intensities(j) = CDec(CDbl(Intensities(j)) / TimePerStep)
+                        End If
+                        If CPS2COUNTS Then
+                            Intensities(j) = CDec(CDbl(Intensities(j)) * TimePerStep)
+                        End If
+                    Next
+                End If
+                Ylen = Intensities.Length
+                ' CInt rounds half to even, so Ylen = 3 gives 3.75, which becomes 4.
+                ylen2 = CInt((Ylen * 10) / 8)
+                If Ylen > (ylen2 * 8) Then ylen2 = ylen2 + 1
+
+                sd.WriteLine("CPS")
+                ' GSAS stores angles in centidegrees, hence start and step × 100.
+                sd.WriteLine("" & Ylen & " " & ylen2 & "  4 4 5 0.0 " & Format(LStart * 100, "0.0000") & " " & Format(LStep * 100, "0.0000") & "  100.0  CPS")
+                Hasonloksagbanvan = False
+
+                maxi = Intensities.GetUpperBound(0)
+                a = 0
+                st = String.Empty
+                ' Each pass appends up to nine intensity/ESD pairs. tmpPIN_ESD_list must have at
+                ' least as many entries as Intensities.
+                While (Hasonloksagbanvan = False)
+                    For c = 0 To 8
+                        If a > maxi Then
+                            Hasonloksagbanvan = True
+                            Exit For
+                        End If
+
+                        st = st & fmt(5, 4, Intensities(a)) & fmt(5, 4, CDec(tmpPIN_ESD_list(a)))
+                        a = a + 1
+                    Next
+                    If (a > maxi) Then
+                        sd.Write(st)
+                        ' c is where the last pass stopped, so 85 − 10·c spaces are added.
+                        ' Stopping at c = 3 gives 55; a full pass (c = 9) gives none.
+                        For r = 1 To 5 - ((c * 10) - (8 * 10))
+                            sd.Write(" ")
+                        Next
+                        sd.Write("")
+                    Else
+                        ' Write adds no line breaks, so successive passes are concatenated.
+                        sd.Write(st & "")
+                        st = ""
+                    End If
+                End While
+                sd.Close()
+                ' The ESD list is emptied after every write, so it must be refilled before the
+                ' next call.
+                tmpPIN_ESD_list.Clear()
+
+            Catch ex As Exception
+                If sh = ShowErrors.ShowErr Then MsgBox(ex.Message)
+                Return ReadStates.NotEmpty
+            End Try
+            Return ReadStates.Success
+        End Function
+    End Structure
+End Class

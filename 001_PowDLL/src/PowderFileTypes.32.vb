@@ -1,0 +1,49 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports System.Data.Common
+Imports C1.C1Excel
+Imports Ionic.Zip
+
+Partial Public Class PowderFileTypes
+#Region "ELR files"
+    Private Structure fileUDF
+        Dim LStart, LStop, LStep As Decimal
+        Dim YValues() As Decimal
+        Dim Alpha1, Alpha2, Ratio As Single
+        Function FromFileToObject(ByVal Fname As String, _
+                                  Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
+            Try
+                Dim sr As StreamReader = File.OpenText(Fname)
+                Dim l As String
+                Dim line As String = String.Empty
+                l = sr.ReadLine
+                ' The header runs to the first empty line, and its lines are joined without a
+                ' separator. A file with no empty line reaches Nothing here and ends as ERR_READ.
+                While l.Length <> 0
+                    line += l
+                    l = sr.ReadLine
+                End While
+                Me.LStart = ToDecimal(Extract(line, "#Lstart#"))
+                Me.LStop = ToDecimal(Extract(line, "#Lstop#"))
+                Me.LStep = ToDecimal(Extract(line, "#Lstep#"))
+                Me.Alpha1 = ToSingle(Extract(line, "<UDF>#Alpha1:", "#"))
+                Me.Alpha2 = ToSingle(Extract(line, "#Alpha2:", "#"))
+                Me.Ratio = ToSingle(Extract(line, "#Ratio:", "#"))
+                ' Only the single line after the blank one holds the intensity points.
+                l = sr.ReadLine
+                If _toDataPoints(l, Me.YValues) = False Then
+                    sr.Close()
+                    Return ERR_READ
+                End If
+                sr.Close()
+            Catch ex1 As Exception
+                ' Any exception returns ERR_READ, and the message shows only with ShowErr.
+                If sh = ShowErrors.ShowErr Then _
+                    MsgBox(ex1.Message, MsgBoxStyle.Exclamation)
+                Return ERR_READ
+            End Try
+            Return OK
+        End Function
+    End Structure
+#End Region
+End Class

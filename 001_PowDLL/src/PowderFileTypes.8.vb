@@ -1,0 +1,203 @@
+Imports System.Text
+Imports System.Math
+Imports System.IO
+
+
+Partial Public Class PowderFileTypes
+
+
+#Region "Used Types..."
+    ''' <summary>
+    ''' Reads the pattern in two passes. A streaming pass gets the scan header and wavelengths, then
+    ''' a DOM pass reads the X/Y attributes of each DataPoint.
+    ''' </summary>
+    Private Structure fileXML
+        Dim LStart As Decimal
+        Dim LStop As Decimal
+        Dim LStep As Decimal
+        Dim Y() As Decimal
+        Dim Alpha1 As Single
+        Dim Alpha2 As Single
+        Dim Ratio As Single
+        Dim numAttr As Integer
+        Dim X() As Decimal
+        Public Function FromFileToObject(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
+            Try
+                Dim reader As Xml.XmlTextReader = New Xml.XmlTextReader(Fname)
+                ' With no resolver, external DTDs and entities referenced by the file are not
+                ' fetched.
+                reader.XmlResolver = Nothing
+                Dim node As Integer = 6
+                ' Element names only choose which field the next text node fills. Each read then
+                ' moves on to the next field in order.
+                While reader.Read()
+                    Select Case reader.NodeType
+                        Case Xml.XmlNodeType.Element
+                            If (String.Compare(reader.Name, "StartValue", True) = 0) Then
+                                node = 3
+                            End If
+                            If (String.Compare(reader.Name, "StopValue", True) = 0) Then
+                                node = 4
+                            End If
+                            If (String.Compare(reader.Name, "StepValue", True) = 0) Then
+                                node = 5
+                            End If
+                            If (String.Compare(reader.Name, "Alpha1", True) = 0) Then
+                                node = 6
+                            End If
+                            If (String.Compare(reader.Name, "Alpha2", True) = 0) Then
+                                node = 7
+                            End If
+                            If (String.Compare(reader.Name, "Ratio", True) = 0) Then
+                                node = 8
+                            End If
+                        Case Xml.XmlNodeType.Text
+                            If node = 2 Then
+                                Select Case reader.Value
+                                    Case "PatternData"
+                                        node = 3
+                                    Case Else
+                                        MsgBox("Unknown XML Structure of File!")
+                                        Exit Function
+                                End Select
+                            Else
+                                If node = 3 Then
+                                    Dim tmp As Decimal = StrToDecSave(reader.Value)
+                                    LStart = tmp
+                                    node = 4
+                                Else
+                                    If node = 4 Then
+                                        Dim tmp As Decimal = StrToDecSave(reader.Value)
+                                        LStop = tmp
+                                        node = 5
+                                    Else
+                                        If node = 5 Then
+                                            Dim tmp As Decimal = StrToDecSave(reader.Value)
+                                            LStep = tmp
+                                            node = 6
+                                        Else
+                                            If node = 6 Then
+                                                Dim tmp As Single = StrToSngSave(reader.Value)
+                                                Alpha1 = tmp
+                                                node = 7
+                                            Else
+                                                If node = 7 Then
+                                                    Dim tmp As Single = StrToSngSave(reader.Value)
+                                                    Alpha2 = tmp
+                                                    node = 8
+                                                    ' Header reading stops after Alpha2, and the rest of
+                                                    ' the file is left to the DataPoint pass.
+                                                    Exit While
+                                                End If
+                                            End If
+                                        End If
+                                    End If
+                                End If
+                            End If
+                        Case Else
+
+                            Exit Select
+                    End Select
+
+                End While
+                reader.Close()
+                ' The header span only sizes the buffers, with slack. More DataPoint elements than
+                ' that raise an index error, which is caught and returns False.
+                Dim pointCount As Integer = CInt(MinMaxStep(LStart, LStop, LStep))
+                ReDim Y(pointCount + 1)
+                ReDim X(pointCount + 1)
+                Dim xmlDoc = CreateXMLdoc()
+                LoadDOC(xmlDoc, Fname)
+                Dim reader2 As Xml.XmlNodeReader = NodeReader(xmlDoc)
+                Dim i As Integer
+                While reader2.Read()
+                    Select Case reader2.NodeType
+                        Case Xml.XmlNodeType.Element
+                            If (String.Compare(reader2.Name, "DataPoint", True) = 0) Then
+                                X(i) = CDec(reader2.GetAttribute("X"))
+                                Y(i) = CDec(reader2.GetAttribute("Y"))
+                                i = i + 1
+                                ' numAttr holds the last filled index, not the point count.
+                                numAttr = i - 1
+                            End If
+                            Exit Select
+                    End Select
+
+                End While
+                ' Trims the buffers to the points actually read.
+                ReDim Preserve Y(numAttr)
+                ReDim Preserve X(numAttr)
+                ' The range is rebuilt from the data and overrides the header. Step is the mean
+                ' spacing, e.g. X from 10 to 20 in 101 points gives 10/100 = 0.1. Zero or one
+                ' point divides by zero and returns False.
+                LStart = X(0)
+                LStop = X(numAttr)
+                LStep = (LStop - LStart) / numAttr
+            Catch ex As Exception : MclsError(ex)
+                If CBool(sh = ShowErrors.DoShowErr) Then
+                    MsgBox(ex.Message)
+                End If
+                Return False
+            End Try
+            ' True becomes 255 in a Byte, and failure returns 0.
+            Return True
+        End Function
+    End Structure
+
+    ''' <summary>
+    ''' Reads a NeXus HDF pattern. The entry name taken from the file is appended to the X and Y
+    ''' dataset paths.
+    ''' </summary>
+    Private Structure fileNEX
+        Dim LStart As Decimal
+        Dim LStop As Decimal
+        Dim LStep As Decimal
+        Dim y() As Decimal
+        Dim Alpha1 As Single
+        Dim Alpha2 As Single
+        Dim Ratio As Single
+        Public Function FromFileToObject(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
+            Try
+                Dim sb As New StringBuilder(2000)
+                mClsCmm(Fname, sb, sb.Length)
+                Dim sEntry As String = sb.ToString
+                Dim SX As String = "" & ("" & XHdfPath & "" & sEntry)
+                Dim SY As String = "" & ("" & YHdfPath & "" & sEntry)
+                Dim yValue() As Decimal
+                If Not mClsReadHDFtoSng(SX, yValue) Then Return BadDataInHDF
+
+                ' Step comes from the first two X values only, so even spacing is assumed, e.g.
+                ' 5.00 and 5.02 give 0.02. Fewer than two values raise an index error, which is
+                ' caught and returns BadDataInHDF.
+                LStart = yValue(0)
+                LStep = yValue(1) - yValue(0)
+                LStop = yValue(UBound(yValue))
+
+                ' The range fields are already set if this read fails.
+                If Not mClsReadHDFtoSng(SY, y) Then Return BadDataInHDF
+
+            Catch ex As Exception : MclsError(ex)
+                If CBool(sh = ShowErrors.DoShowErr) Then
+                    MsgBox(ex.Message)
+                End If
+                Return BadDataInHDF
+            End Try
+            Return True
+        End Function
+    End Structure
+#End Region
+
+#Region "Variables.."
+    Partial Private Structure fileXYE
+        Dim LStart As Decimal
+        Dim LStop As Decimal
+        Dim LStep As Decimal
+        Dim Values() As Decimal
+        Dim Alpha1 As Single
+        Dim Alpha2 As Single
+        Dim Ratio As Single
+    End Structure
+#End Region
+
+
+End Class

@@ -1,0 +1,212 @@
+Option Compare Text
+
+Imports System.Windows.Forms
+
+Partial Public Class PowderFileTypes
+
+    Partial Private Structure fileXYE
+        '-------------------------------------
+        Function FromFileToObject(Fname As String, Optional sh As ShowErrors = ShowErrors.DontShowErr) As Byte
+            Try
+                Dim d As IO.StreamReader
+                d = IO.File.OpenText(Fname)
+
+                Dim tm As Timer
+                tm = New Timer
+                Dim str As String
+                str = Strings.Titles.SelectTypeOfXEStep
+                Dim Buttons As MsgBoxStyle
+                Buttons = MsgBoxStyle.AbortRetryIgnore
+                Dim title As String
+                title = Strings.Titles.selectATTypeofData
+                Dim x As MsgBoxResult
+                If XYZOrMercury = True Then
+                    x = MsgBoxResult.Ignore
+                ElseIf XYZOrMercury = False Then
+                    x = MsgBoxResult.Retry
+
+                Else
+                    tm.Interval = 5000
+                    AddHandler tm.Tick, AddressOf tmTick
+                    tm.Enabled = True
+
+                    ' The prompt only appears when no earlier file has fixed the flavour; the
+                    ' 5-second timer runs tmTick while the box is open.
+                    x = MsgBox(str, Buttons, title)
+                    tm.Enabled = False
+                    tm.Dispose()
+                End If
+
+                ' Retry means plain XY with no wavelength; any other answer treats the first line
+                ' as the wavelength. The choice is stored, so later files skip the prompt.
+                If x = MsgBoxResult.Retry Then
+                    XYZOrMercury = False
+                    Alpha1 = 0
+                    Alpha2 = 0
+                    Ratio = 0
+                Else
+                    'Abort Mercury
+                    XYZOrMercury = True
+
+                    Dim t As String
+                    t = d.ReadLine()
+                    Alpha1 = Val(t)
+                    Alpha2 = 0
+                    Ratio = 0
+                End If
+
+
+                Dim l As String
+                l = ""
+
+                If LinesToIgnoreXY Then
+                    For lineIndex As Integer = 1 To LinesToIgnoreXY
+                        l += d.ReadLine
+
+                    Next
+
+                End If
+
+                Dim s As Decimal()
+                If PowDLL.toString.Splitt(d.ReadToEnd, s) = False Then
+                    d.Close()
+                    Return False
+                End If
+
+                Dim d1 As ArrayList
+                d1 = New ArrayList
+
+                Dim b As Long = UBound(s)
+
+                ' ColumnsToIgnoreXY is the row width. With 3 (X Y E), k is 1, 4, 7…: s(0), s(3)…
+                ' go to d1 and s(1), s(4)… go to tmpPIN_ESD_list.
+                For k As Long = 1 To b Step ColumnsToIgnoreXY
+
+                    Dim tSPsPIN As Integer
+                    tSPsPIN = tmpPIN_ESD_list.Add(s(k))
+                    Dim f As Long
+                    For f = k - 1 To k - 1
+                        Dim tttt As Integer
+                        tttt = d1.Add(s(f))
+                    Next
+
+                Next
+                ' The step comes from the first two rows only, e.g. 10.00 and 10.02 give 0.02.
+                ' With fewer than two rows, Item(1) throws and the method returns False.
+                LStep = d1.Item(1) - d1.Item(0)
+                LStart = d1.Item(0)
+                LStop = d1.Item(d1.Count - 1)
+
+
+                ReDim Values(d1.Count \ 1 - 1)
+                Dim j As Integer
+                j = 0
+                Dim i As Integer
+                For i = 0 To d1.Count - 1 Step 1
+
+                    ' When Correct0to1counts is set, a zero is stored as 1.
+                    If Correct0to1counts Then
+                        If (d1.Item(i) = 0) Then
+                            Values(j) = CDec(1)
+
+                        Else
+                            Values(j) = CDec(d1.Item(i))
+                        End If
+                    Else
+                        Values(j) = CDec(d1.Item(i))
+                    End If
+                    j = j + 1
+                Next
+                d.Close()
+
+
+            Catch ex As Exception
+                If sh = ShowErrors.ShowErr Then MsgBox(PowDLL.toString.ShortestDescriptionOfError(ex))
+
+                Return False
+            End Try
+            Return True
+        End Function
+    End Structure
+    Partial Private Structure fileCPI
+        Dim LineBefore As String
+
+        Dim LStart As Decimal
+
+        Dim LStop As Decimal
+
+        Dim LStep As Decimal
+
+        Dim LineAfter As String
+
+        Dim YValues() As Decimal
+
+        Dim Alpha1 As Single
+        Dim Alpha2 As Single
+        Dim Ratio As Single
+        Function FromFileToObject(Fname As String, Optional sh As ShowErrors = ShowErrors.DontShowErr) As Byte
+            Try
+                Dim d As IO.StreamReader
+                d = IO.File.OpenText(Fname)
+
+                Dim t As String
+                t = ""
+
+                ' The layout is fixed: a header line, then start, stop and step, one skipped line,
+                ' then the wavelength line. A non-numeric angle line throws and gives False.
+                LineBefore = d.ReadLine()
+                LStart = d.ReadLine
+                LStop = d.ReadLine
+                LStep = d.ReadLine
+
+                Dim l, Line2 As String
+
+
+                l = d.ReadLine
+                Line2 = d.ReadLine
+
+
+                Alpha1 = Val(Line2)
+                Alpha2 = 0
+                Ratio = 0
+
+                ' Option Compare Text makes this marker match case-insensitive. The marker line
+                ' itself is kept in LineAfter.
+                While (t <> Strings.Titles.EndDataBlock)
+
+
+                    t = d.ReadLine
+
+                    LineAfter &= t & vbCrLf
+
+                End While
+
+                ' Everything after the marker is read as intensities.
+                t = d.ReadToEnd
+
+                If PowDLL.toString.Splitt(t, YValues) = False Then
+
+
+                    d.Close()
+
+                    Return False
+
+                End If
+                d.Close()
+
+
+
+            Catch ex As Exception
+                If sh = ShowErrors.ShowErr Then
+                    Select Case MsgBox(PowDLL.toString.ShortestDescriptionOfError(ex))
+
+                    End Select
+
+                End If
+                Return False
+            End Try
+            Return True
+        End Function
+    End Structure
+
+End Class
