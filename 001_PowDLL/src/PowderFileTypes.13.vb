@@ -252,7 +252,7 @@ Partial Public Class PowderFileTypes
                 Next
                 sw.Close()
             Catch ex As Exception
-                If sh = ShowErrors.DoShowErr Then
+                If sh = ShowErrors.ShowErr Then
                     Dim k As MsgBoxResult = MsgBox(GetExceptionTrace(ex), MsgBoxStyle.Critical)
                 End If
                 ' Any exception ends here. The message box appears only with DoShowErr.

@@ -5,7 +5,7 @@ Partial Public Class PowderFileTypes
     Partial Private Structure fileDBW
         ''' <summary>
         ''' Returns 1 when the file was written and 0 on any exception. The message box appears only
-        ''' when sh is ShowErrors.Show.
+        ''' when sh is ShowErrors.ShowErr.
         ''' </summary>
         Function FromObjectToFile(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
             Try
@@ -262,7 +262,7 @@ Partial Public Class PowderFileTypes
                 ' Closing flushes the buffered text, so the file is complete only after this call.
                 sb.Close()
             Catch ex As Exception
-                If sh = ShowErrors.Show Then
+                If sh = ShowErrors.ShowErr Then
                     MsgBox(ex.Message, MsgBoxStyle.Exclamation)
                 End If
                 Return 0

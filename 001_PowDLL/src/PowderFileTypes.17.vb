@@ -367,11 +367,11 @@ Partial Public Class PowderFileTypes
                 PowderFileTypes.DefaultGoniometerRadius = 317.5
                 PowderFileTypes.DefaultCommonStepTime = 300
             Catch exp As Exception
-                If sh = ShowErrors.DoShowErr Then
+                If sh = ShowErrors.ShowErr Then
                     Dim ret = MsgBox(exp.ToString, MsgBoxStyle.Exclamation)
                 End If
                 ' The enum value is returned as the Byte result.
-                FromObjectToFile = ShowErrors.DoShowErr
+                FromObjectToFile = ShowErrors.ShowErr
                 Exit Function
             End Try
             FromObjectToFile = ShowErrors.DontShowErr

@@ -55,7 +55,7 @@ Partial Public Class PowderFileTypes
                 sr.Close()
             Catch ex As Exception
                 ' The error is shown to the user only with Show_All_Errors.
-                If sh = ShowErrors.Show_All_Errors Then
+                If sh = ShowErrors.ShowErr Then
                     MsgBox(ex.Message, CType(Singletons.NumericBlobReader.ReadInt32(11400), MsgBoxStyle))
                 End If
                 Return CByte(Singletons.NumericBlobReader.ReadInt32(11404))

@@ -8,11 +8,11 @@ Partial Public Class PowderFileTypes
     ''' </summary>
     Public Function LoadDataFromFile(ByVal sFile As String, ByRef q As Object, ByVal sE As ShowErrors) As Boolean
         If Trim(sFile) = "" Then
-            If sE = PowderFileTypes.ShowErrors.Show Then MsgBox(CStr(PowDLLstrings(1)), MsgBoxStyle.Critical)
+            If sE = PowderFileTypes.ShowErrors.ShowErr Then MsgBox(CStr(PowDLLstrings(1)), MsgBoxStyle.Critical)
             Return False
         End If
         If Not File.Exists(sFile) Then
-            If sE = ShowErrors.Show Then MsgBox(CStr(PowDLLstrings(60)), MsgBoxStyle.Critical)
+            If sE = ShowErrors.ShowErr Then MsgBox(CStr(PowDLLstrings(60)), MsgBoxStyle.Critical)
             Return False
         End If
         Dim fi As String
@@ -114,7 +114,7 @@ Partial Public Class PowderFileTypes
             ' q is left unchanged here.
             Case Else
                 'Then we have an unknown file type
-                If sE = ShowErrors.Show Then MsgBox(PowDLLstrings(315) & fi & PowDLLstrings(320), MsgBoxStyle.Critical)
+                If sE = ShowErrors.ShowErr Then MsgBox(PowDLLstrings(315) & fi & PowDLLstrings(320), MsgBoxStyle.Critical)
                 Return False
         End Select
 

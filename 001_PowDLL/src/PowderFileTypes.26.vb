@@ -2,6 +2,7 @@ Imports PowDLL.MathsLib
 
 Partial Public Class PowderFileTypes
     Partial Private Structure fileUXD
+        Implements iPowderFileTypes
         Dim LStart As Decimal           'start of scan angle in degrees
         Dim LStop As Decimal            'end of scan angle in degrees
         Dim LStep As Decimal            'step width in degrees

@@ -241,7 +241,7 @@ Partial Public Class PowderFileTypes
                 Loop
                 CloseStreamWriter(sw)
             Catch ex As Exception
-                If sh = ShowErrors.DoShowErr Then
+                If sh = ShowErrors.ShowErr Then
                     MsgBox(FromExceptionToString.ExceptToStrTraceIgnore(ex), vbOKOnly + vbCritical + vbDefaultButton2)
                 End If
                 Return FromObjectToFileTYPE.ErrorS

@@ -13,7 +13,7 @@ Partial Public Class PowderFileTypes
         If Path.GetDirectoryName(dFile) = "" Then
             'a folder must be given before attempting to write to any file
             'C1 requires working folder, else default path
-            If sE = ShowErrors.Yes Then
+            If sE = ShowErrors.ShowErr Then
                 Dim result As MsgBoxResult = MsgBox(modErrHandler.ErrMsgPop(52), mDeleteFileBoxStyle)
             End If
             Return False
@@ -288,7 +288,7 @@ Partial Public Class PowderFileTypes
             ' anything.
             Case Else
                 'Not a defined powder file type
-                If sE = ShowErrors.Yes Then
+                If sE = ShowErrors.ShowErr Then
                     ' The message is shown only when errors are to be shown; False is returned
                     ' either way.
                     Dim result As MsgBoxResult = MsgBox(ErrMsg(56, fileExt), mDeleteFileBoxStyle)

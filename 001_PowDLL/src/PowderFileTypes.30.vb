@@ -68,7 +68,7 @@ Partial Public Class PowderFileTypes
       Catch ex As Exception
         ' The message box appears only when the caller asks for it. The result is FailedSelf
         ' either way.
-        If sh = ShowErrors.DoShowErr Then MsgBox(ex.Message, MsgBoxStyle.Critical)
+        If sh = ShowErrors.ShowErr Then MsgBox(ex.Message, MsgBoxStyle.Critical)
         FromFileToObject = LoadResults.FailedSelf
         Return FromFileToObject
       End Try

@@ -2,10 +2,6 @@ Imports C1.C1Excel
 Imports System.IO
 Imports System.Text
 Partial Public Class PowderFileTypes
-   Public Enum ShowErrors As Integer
-      ShowErr = 0
-      DontShowErr = 1
-   End Enum
 
    Private Structure fileCIF
 

@@ -165,7 +165,7 @@ Partial Public Class PowderFileTypes
 
             Catch ex As Exception
                 ' Whether or not the message is shown, the caller gets 53.
-                If sh = ShowErrors.DoShowError Then
+                If sh = ShowErrors.ShowErr Then
                     Select Case MsgBox(StringBlobReader.ReadString(2849) + ex.Message, MsgBoxStyle.Exclamation)
 
 

@@ -134,7 +134,7 @@ Partial Public Class PowderFileTypes
                 LStop = X(numAttr)
                 LStep = (LStop - LStart) / numAttr
             Catch ex As Exception : MclsError(ex)
-                If CBool(sh = ShowErrors.DoShowErr) Then
+                If CBool(sh = ShowErrors.ShowErr) Then
                     MsgBox(ex.Message)
                 End If
                 Return False
@@ -177,7 +177,7 @@ Partial Public Class PowderFileTypes
                 If Not mClsReadHDFtoSng(SY, y) Then Return BadDataInHDF
 
             Catch ex As Exception : MclsError(ex)
-                If CBool(sh = ShowErrors.DoShowErr) Then
+                If CBool(sh = ShowErrors.ShowErr) Then
                     MsgBox(ex.Message)
                 End If
                 Return BadDataInHDF

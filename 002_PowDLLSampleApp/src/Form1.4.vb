@@ -56,9 +56,9 @@ Partial Public Class Form1
                 ' give "C:\out\a_scan_b.xy" when GetFileExtension returns "xy".
                 TargetFile = Path & "\" & txtPrefix.Text & FilenameNoPath & txtSuffix.Text & "." & Extension
 
-                ' Failures are reported by the library through ShowErrors.Yes. Only the success
+                ' Failures are reported by the library through ShowErrors.ShowErr. Only the success
                 ' message depends on suppressMsg.
-                If objec.DoFileConversion(txtSource.Text, TargetFile, PowDLL.PowderFileTypes.ShowErrors.Yes) Then
+                If objec.DoFileConversion(txtSource.Text, TargetFile, PowDLL.PowderFileTypes.ShowErrors.ShowErr) Then
                     If PowDLL.PowderFileTypes.suppressMsg = False Then MsgBox("Conversion was successful!")
                 End If
 
@@ -80,7 +80,7 @@ Partial Public Class Form1
             PowDLL.PowderFileTypes.yHDF = yHDF
         End If
 
-        If objec.LoadDataFromFile(txtSource.Text, fids, PowDLL.PowderFileTypes.ShowErrors.Yes) Then
+        If objec.LoadDataFromFile(txtSource.Text, fids, PowDLL.PowderFileTypes.ShowErrors.ShowErr) Then
             ' Inel data has no start, stop or step, so those labels show "PSD". Alpha2 and Ratio
             ' are not updated here and keep whatever was shown before.
             If PowDLL.PowderFileTypes.ExtractFileExtention(txtSource.Text) = "inel" Then

@@ -109,7 +109,7 @@ Partial Public Class Form1
 
         ' Varpad is late-bound (Object) and filled by reference, so its fields are resolved only
         ' at run time.
-        If objec.LoadDataFromFile(txtDestination.Text, Varpad, PowderFileTypes.ShowErrors.No) = True Then
+        If objec.LoadDataFromFile(txtDestination.Text, Varpad, PowderFileTypes.ShowErrors.DontShowErr) = True Then
 
             lblStart.Text = Format(Varpad.Lstart, "0.000")
             lblStop.Text = Format(Varpad.Lstop, "0.000")
@@ -408,7 +408,7 @@ Partial Public Class Form1
                     'globally set it to know which file on the list saves "(1 of X)" ,ect.
                     PowderFileTypes.HowManyExcelFiles = i2
 
-                    objec.DoFileConversion(NewFileName, FullPath, PowderFileTypes.ShowErrors.Yes)
+                    objec.DoFileConversion(NewFileName, FullPath, PowderFileTypes.ShowErrors.ShowErr)
 
                     ToolStripProgressBar1.Step = 1
                     ToolStripProgressBar1.PerformStep()
@@ -679,7 +679,7 @@ Partial Public Class Form1
                         PowderFileTypes.yHDF = yHDF
                     End If
 
-                    objec.LoadDataFromFile((lstMultiSelect.SelectedItems.Item(i2)), Variant1, PowderFileTypes.ShowErrors.No)
+                    objec.LoadDataFromFile((lstMultiSelect.SelectedItems.Item(i2)), Variant1, PowderFileTypes.ShowErrors.DontShowErr)
 
                     SetUpChart(Variant1.y.GetUpperbound(0), Variant1.LStart, _
                                         Variant1.LStep, Variant1.LStop, lstMultiSelect.SelectedItems.Item(i2), Variant1.y)
