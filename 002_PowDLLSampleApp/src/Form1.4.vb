@@ -35,8 +35,8 @@ Partial Public Class Form1
                 ' The library needs the stored HDF names before it reads a nex file.
                 If PowDLL.PowderFileTypes.ExtractFileExtention(txtSource.Text) = "nex" Then
 
-                    PowDLL.PowderFileTypes.xHDF = xHDF
-                    PowDLL.PowderFileTypes.yHDF = yHDF
+                    PowDLL.PowderFileTypes.XHdfPath = xHDF
+                    PowDLL.PowderFileTypes.YHdfPath = yHDF
 
                 End If
 
@@ -76,8 +76,8 @@ Partial Public Class Form1
         End If
 
         If PowDLL.PowderFileTypes.ExtractFileExtention(txtSource.Text) = "nex" Then
-            PowDLL.PowderFileTypes.xHDF = xHDF
-            PowDLL.PowderFileTypes.yHDF = yHDF
+            PowDLL.PowderFileTypes.XHdfPath = xHDF
+            PowDLL.PowderFileTypes.YHdfPath = yHDF
         End If
 
         If objec.LoadDataFromFile(txtSource.Text, fids, PowDLL.PowderFileTypes.ShowErrors.ShowErr) Then

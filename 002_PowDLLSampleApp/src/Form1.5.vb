@@ -322,8 +322,8 @@ Partial Public Class Form1
                     If FileExt = "nex" Then
                         'Added HDF does not read is X or Y
 
-                        PowderFileTypes.xHDF = xHDF
-                        PowderFileTypes.yHDF = yHDF
+                        PowderFileTypes.XHdfPath = xHDF
+                        PowderFileTypes.YHdfPath = yHDF
 
                     End If
 
@@ -675,8 +675,8 @@ Partial Public Class Form1
 
                     If fnameex = "nex" Then
                         'Added HDF does not read is X or Y
-                        PowderFileTypes.xHDF = xHDF
-                        PowderFileTypes.yHDF = yHDF
+                        PowderFileTypes.XHdfPath = xHDF
+                        PowderFileTypes.YHdfPath = yHDF
                     End If
 
                     objec.LoadDataFromFile((lstMultiSelect.SelectedItems.Item(i2)), Variant1, PowderFileTypes.ShowErrors.DontShowErr)

@@ -357,7 +357,7 @@ Partial Public Class Form1
     End Sub
 
     Private Sub spinDx_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles spinDx.ValueChanged
-        PowderFileTypes.dx = spinDx.Value
+        PowderFileTypes.DeltaX = spinDx.Value
     End Sub
 
     Private Sub comboType_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles comboType.SelectedIndexChanged
