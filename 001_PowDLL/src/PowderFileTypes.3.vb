@@ -70,6 +70,8 @@ Partial Public Class PowderFileTypes
         ' properties used below by name. A missing member fails only at run time, not at compile
         ' time.
         Dim Fobj As Object
+        ' The chosen writer's own success code; writers differ in what they return.
+        Dim okCode As Integer
         Select Case fileExt
             Case ".RAW"
                 Fobj = New fileRAW
@@ -84,206 +86,82 @@ Partial Public Class PowderFileTypes
                 End With
             Case ".RD"
                 Fobj = New fileRD
-                With Fobj
-                    .XValues = Sobj.XValues
-                    .YValues = Sobj.YValues
-                    .Sigma = Sobj.Sigma
-                    .ZMapMax = Sobj.ZMapMax
-                    .Wavelength = Sobj.Wavelength
-                    .Comment = Sobj.Comment
-                    .Title = Sobj.Title
-                End With
+                Fobj.Points = Sobj.YValues
+                okCode = ReadErrors.NoError
             Case ".XRDML"
                 Fobj = New fileXRDML
-                With Fobj
-                    .XValues = Sobj.XValues
-                    .YValues = Sobj.YValues
-                    .Sigma = Sobj.Sigma
-                    .ZMapMax = Sobj.ZMapMax
-                    .Wavelength = Sobj.Wavelength
-                    .Comment = Sobj.Comment
-                    .Title = Sobj.Title
-                End With
+                Fobj.Y = Sobj.YValues
+                okCode = CByte(ShowErrors.DontShowErr)
             Case ".CPI"
                 Fobj = New fileCPI
-                With Fobj
-                    .XValues = Sobj.XValues
-                    .YValues = Sobj.YValues
-                    .Sigma = Sobj.Sigma
-                    .ZMapMax = Sobj.ZMapMax
-                    .Wavelength = Sobj.Wavelength
-                    .Comment = Sobj.Comment
-                    .Title = Sobj.Title
-                End With
+                Fobj.YValues = Sobj.YValues
+                okCode = FuncSuccess
             Case ".XY"
                 Fobj = New fileXY
-                With Fobj
-                    .XValues = Sobj.XValues
-                    .YValues = Sobj.YValues
-                    .Sigma = Sobj.Sigma
-                    .ZMapMax = Sobj.ZMapMax
-                    .Wavelength = Sobj.Wavelength
-                    .Comment = Sobj.Comment
-                    .Title = Sobj.Title
-                End With
-            ' EDX, CIN and XLS receive only X, Y, Sigma and Title; ZMapMax, Wavelength and Comment
-            ' are not passed to these writers.
+                Fobj.YValues = Sobj.YValues
+                okCode = FileHeader.FunctionStatus.FINISHED
             Case ".EDX"
                 Fobj = New fileEDX
-                With Fobj
-                    .XValues = Sobj.XValues
-                    .YValues = Sobj.YValues
-                    .Sigma = Sobj.Sigma
-                    .Title = Sobj.Title
-                End With
+                Fobj.Samples = Sobj.YValues
+                okCode = PowderError.Success
             Case ".CIN"
                 Fobj = New fileCIN
-                With Fobj
-                    .XValues = Sobj.XValues
-                    .YValues = Sobj.YValues
-                    .Sigma = Sobj.Sigma
-                    .Title = Sobj.Title
-                End With
+                Fobj.Samples = Sobj.YValues
+                okCode = PowderError.Success
             Case ".XLS"
                 Fobj = New fileXLS
-                With Fobj
-                    .XValues = Sobj.XValues
-                    .YValues = Sobj.YValues
-                    .Sigma = Sobj.Sigma
-                    .Title = Sobj.Title
-                End With
+                Fobj.YValues = Sobj.YValues
+                okCode = ExitSuccess
             Case ".DBW"
                 Fobj = New fileDBW
-                With Fobj
-                    .XValues = Sobj.XValues
-                    .YValues = Sobj.YValues
-                    .Sigma = Sobj.Sigma
-                    .ZMapMax = Sobj.ZMapMax
-                    .Wavelength = Sobj.Wavelength
-                    .Comment = Sobj.Comment
-                    .Title = Sobj.Title
-                End With
+                Fobj.Samples = Sobj.YValues
+                okCode = 1
             Case ".XDD"
                 Fobj = New fileXDD
-                With Fobj
-                    .XValues = Sobj.XValues
-                    .YValues = Sobj.YValues
-                    .Sigma = Sobj.Sigma
-                    .ZMapMax = Sobj.ZMapMax
-                    .Wavelength = Sobj.Wavelength
-                    .Comment = Sobj.Comment
-                    .Title = Sobj.Title
-                End With
+                Fobj.Y = Sobj.YValues
+                okCode = noErrors
             Case ".XDA"
                 Fobj = New fileXDA
-                With Fobj
-                    .XValues = Sobj.XValues
-                    .YValues = Sobj.YValues
-                    .Sigma = Sobj.Sigma
-                    .ZMapMax = Sobj.ZMapMax
-                    .Wavelength = Sobj.Wavelength
-                    .Comment = Sobj.Comment
-                    .Title = Sobj.Title
-                End With
+                Fobj.Y = Sobj.YValues
+                okCode = ExitStates.Normal
             Case ".MDI"
                 Fobj = New fileMDI
-                With Fobj
-                    .XValues = Sobj.XValues
-                    .YValues = Sobj.YValues
-                    .Sigma = Sobj.Sigma
-                    .ZMapMax = Sobj.ZMapMax
-                    .Wavelength = Sobj.Wavelength
-                    .Comment = Sobj.Comment
-                    .Title = Sobj.Title
-                End With
+                Fobj.Y = Sobj.YValues
+                okCode = 0
             Case ".UXD"
                 Fobj = New fileUXD
-                With Fobj
-                    .XValues = Sobj.XValues
-                    .YValues = Sobj.YValues
-                    .Sigma = Sobj.Sigma
-                    .ZMapMax = Sobj.ZMapMax
-                    .Wavelength = Sobj.Wavelength
-                    .Comment = Sobj.Comment
-                    .Title = Sobj.Title
-                End With
+                Fobj.Y = Sobj.YValues
+                okCode = 1
             Case ".GSAS"
                 Fobj = New fileGSAS
-                With Fobj
-                    .XValues = Sobj.XValues
-                    .YValues = Sobj.YValues
-                    .Sigma = Sobj.Sigma
-                    .ZMapMax = Sobj.ZMapMax
-                    .Wavelength = Sobj.Wavelength
-                    .Comment = Sobj.Comment
-                    .Title = Sobj.Title
-                End With
+                Fobj.Y = Sobj.YValues
+                okCode = Common.FromObjectToFileTYPE.Successful
             Case ".GSA"
                 Fobj = New fileGSA
-                With Fobj
-                    .XValues = Sobj.XValues
-                    .YValues = Sobj.YValues
-                    .Sigma = Sobj.Sigma
-                    .ZMapMax = Sobj.ZMapMax
-                    .Wavelength = Sobj.Wavelength
-                    .Comment = Sobj.Comment
-                    .Title = Sobj.Title
-                End With
+                ' The GSA writer takes its ESDs from the list the readers fill.
+                If Sobj.Sigma IsNot Nothing Then tmpPIN_ESD_list = New ArrayList(CType(Sobj.Sigma, Decimal()))
+                Fobj.Y = Sobj.YValues
+                okCode = FileFormat.ReadStates.Success
             Case ".UDF"
                 Fobj = New fileUDF
-                With Fobj
-                    .XValues = Sobj.XValues
-                    .YValues = Sobj.YValues
-                    .Sigma = Sobj.Sigma
-                    .ZMapMax = Sobj.ZMapMax
-                    .Wavelength = Sobj.Wavelength
-                    .Comment = Sobj.Comment
-                    .Title = Sobj.Title
-                End With
+                Fobj.YValues = Sobj.YValues
+                okCode = Singletons.NumericBlobReader.ReadInt32(22252)
             Case ".DAT"
                 Fobj = New fileDAT
-                With Fobj
-                    .XValues = Sobj.XValues
-                    .YValues = Sobj.YValues
-                    .Sigma = Sobj.Sigma
-                    .ZMapMax = Sobj.ZMapMax
-                    .Wavelength = Sobj.Wavelength
-                    .Comment = Sobj.Comment
-                    .Title = Sobj.Title
-                End With
-            Case ".RIG"
+                Fobj.Y = Sobj.YValues
+                okCode = 0
+            Case ".RIG", ".ASC"
                 Fobj = New fileRIG
-                With Fobj
-                    .XValues = Sobj.XValues
-                    .YValues = Sobj.YValues
-                    .Sigma = Sobj.Sigma
-                    .ZMapMax = Sobj.ZMapMax
-                    .Wavelength = Sobj.Wavelength
-                    .Comment = Sobj.Comment
-                    .Title = Sobj.Title
-                End With
+                Fobj.Y = Sobj.YValues
+                okCode = 0
             Case ".ARD"
                 Fobj = New fileARD
-                With Fobj
-                    .XValues = Sobj.XValues
-                    .YValues = Sobj.YValues
-                    .Sigma = Sobj.Sigma
-                    .ZMapMax = Sobj.ZMapMax
-                    .Wavelength = Sobj.Wavelength
-                    .Comment = Sobj.Comment
-                    .Title = Sobj.Title
-                End With
+                Fobj.Points = Sobj.YValues
+                okCode = 0
             Case ".PLV"
                 Fobj = New filePLV
-                With Fobj
-                    .XValues = Sobj.XValues
-                    .YValues = Sobj.YValues
-                    .Sigma = Sobj.Sigma
-                    .ZMapMax = Sobj.ZMapMax
-                    .Wavelength = Sobj.Wavelength
-                    .Comment = Sobj.Comment
-                    .Title = Sobj.Title
-                End With
+                Fobj.YValues = Sobj.YValues
+                okCode = BMF_NoError
             ' An extension not listed above, or no extension at all, ends here without writing
             ' anything.
             Case Else
@@ -295,9 +173,21 @@ Partial Public Class PowderFileTypes
                 End If
                 Return False
         End Select
+        ' Each case above gave the writer its intensities under its own field name; the scan
+        ' range and wavelengths have the same names in every writer. The record's angles are
+        ' evenly spaced, so the step is the mean spacing.
+        Dim xs() As Decimal = Sobj.XValues
+        With Fobj
+            .LStart = xs(0)
+            .LStop = xs(UBound(xs))
+            .LStep = If(UBound(xs) > 0, (xs(UBound(xs)) - xs(0)) / UBound(xs), 0D)
+            .Alpha1 = Sobj.Wavelength(0)
+            .Alpha2 = Sobj.Wavelength(1)
+            .Ratio = Sobj.Wavelength(2)
+        End With
         ' dFile may now hold a numbered name, and the caller is not told it because the path is
-        ' passed ByVal. The result is whatever the chosen writer reports.
-        If Fobj.WriteDataToFile(dFile, sE) = True Then
+        ' passed ByVal. The result is True only when the chosen writer reports its own success.
+        If Fobj.FromObjectToFile(dFile, sE) = okCode Then
             Return True
         Else
             Return False

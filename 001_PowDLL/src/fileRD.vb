@@ -1,0 +1,37 @@
+Imports System.IO
+
+Partial Public Class PowderFileTypes
+    Partial Private Structure fileRD
+        ''' <summary>
+        ''' Writes the pattern in the layout FromFileToObject reads: the RD signature and its padding,
+        ''' Alpha1, Alpha2 and Ratio, four spare bytes, LStep, LStart and LStop as Doubles, four spare
+        ''' bytes, then each intensity as an unsigned integer in thousandths.
+        ''' </summary>
+        Public Function FromObjectToFile(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
+            Try
+                Dim fs As New FileStream(Fname, FileMode.Create)
+                Dim binW As New BinaryWriter(fs)
+                binW.Write(SignRD.ToCharArray)
+                binW.Write(New Byte(Len(SignRD)) {})
+                binW.Write(CDbl(Me.Alpha1))
+                binW.Write(CDbl(Me.Alpha2))
+                binW.Write(CDbl(Me.Ratio))
+                binW.Write(New Byte(3) {})
+                binW.Write(CDbl(Me.LStep))
+                binW.Write(CDbl(Me.LStart))
+                binW.Write(CDbl(Me.LStop))
+                binW.Write(New Byte(3) {})
+                For Each v As Decimal In Me.Points
+                    binW.Write(CUInt(v * 1000))
+                Next
+                binW.Close()
+            Catch ex As Exception
+                If sh = ShowErrors.ShowErr Then
+                    MsgBox(ex.Message)
+                End If
+                Return ReadErrors.ErrorInFileErr
+            End Try
+            Return ReadErrors.NoError
+        End Function
+    End Structure
+End Class
