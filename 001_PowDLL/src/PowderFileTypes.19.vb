@@ -25,7 +25,7 @@ Partial Public Class PowderFileTypes
 
             ' These are set before any conversion. The anode branches overwrite them only when a
             ' conversion happens.
-            Call SetAlphaDefaults(Alpha1, Alpha2, Ratio, DefaultAlpha1, DefaultAlpha2, DefaultRatio)
+            Call SetValues(Alpha1, Alpha2, Ratio, DefaultAlpha1, DefaultAlpha2, DefaultRatio)
 
             Try
                 lunit = New StreamWriter(Fname)
@@ -33,7 +33,7 @@ Partial Public Class PowderFileTypes
                 Dim La As Decimal = LStart
                 Dim Lb As Decimal = LStop
                 Dim de As Decimal = LStep
-                IMAX = UBound(YValues)
+                IMAX = UBound(Y)
                 Dim xj As Decimal
                 ' Positions are built by repeated Decimal addition from LStart, so a step such as
                 ' 0.02 adds up without binary rounding drift. LStop is not used to generate the
@@ -47,15 +47,15 @@ Partial Public Class PowderFileTypes
                     lambda(I) = xj
                     xj += de
                     ReDim Preserve Intens(I)
-                    Intens(I) = YValues(I)
+                    Intens(I) = Y(I)
                 Next I
                 If Transform Then
                     ' Zero or negative settings keep the original start, stop and step.
                     If xmin > 0 Then LStart = xmin Else LStart = La
                     If xmax > 0 Then LStop = xmax Else LStop = Lb
                     If DeltaX > 0 Then LStep = DeltaX Else LStep = de
-                    srt = XRDMath.VBtoXY(CDbl(LStart), CDbl(LStop), CDbl(LStep), KK)
-                    srt2 = InterpolateDatatoGrid(XX, Intens, IMAX, srt, KK)
+                    srt = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), KK)
+                    srt2 = dataLib.CSplineAFunc(XX, Intens, IMAX + 1, srt, KK)
                     For j = 0 To KK - 1
                         Select Case itype
                             Case 1 'sqrt
@@ -72,9 +72,9 @@ Partial Public Class PowderFileTypes
                     For j = 0 To KK - 1
                         XX(j) = srt(j)
                     Next
-                    ReDim YValues(KK - 1)
+                    ReDim Y(KK - 1)
                     For j = 0 To KK - 1
-                        YValues(j) = CDec(srt2(j))
+                        Y(j) = CDec(srt2(j))
                     Next
                 End If
 
@@ -90,9 +90,9 @@ Partial Public Class PowderFileTypes
                                     ' 2*asin(1.2*sin 15) = 36.19 degrees. Where ratio*sin exceeds
                                     ' 1, Asin returns NaN, and the later CDec then fails the whole
                                     ' write.
-                                    XX(j) = 2 * ASin(CrKa / CuKa1 * Sin(XX(j) / 2 * DTR)) * RTD
+                                    XX(j) = 2 * ASin(CrKa1 / CuKa1 * Sin(XX(j) / 2 * DTR)) * RTD
                                 Next
-                                Alpha1 = CrKa
+                                Alpha1 = CrKa1
                                 Alpha2 = CrKa2
                             ElseIf iAnodeTypeTo = AnodeSource.CoKA Then
                                 For j = 0 To IMAX
@@ -104,7 +104,7 @@ Partial Public Class PowderFileTypes
                         Case AnodeSource.CrKA
                             If iAnodeTypeTo = AnodeSource.CuKA Then 'convert to Cu
                                 For j = 0 To IMAX
-                                    XX(j) = 2 * ASin(CuKa1 / CrKa * Sin(XX(j) / 2 * DTR)) * RTD
+                                    XX(j) = 2 * ASin(CuKa1 / CrKa1 * Sin(XX(j) / 2 * DTR)) * RTD
                                 Next
                                 Alpha1 = CuKa1
                                 Alpha2 = CuKa2
@@ -113,7 +113,7 @@ Partial Public Class PowderFileTypes
                                 Ratio = 0.5
                             ElseIf iAnodeTypeTo = AnodeSource.CoKA Then
                                 For j = 0 To IMAX
-                                    XX(j) = 2 * ASin(CoKa1 / CrKa * Sin(XX(j) / 2 * DTR)) * RTD
+                                    XX(j) = 2 * ASin(CoKa1 / CrKa1 * Sin(XX(j) / 2 * DTR)) * RTD
                                 Next
                                 Alpha1 = CoKa1
                                 Alpha2 = CoKa2
@@ -128,9 +128,9 @@ Partial Public Class PowderFileTypes
                                 Ratio = 0.5
                             ElseIf iAnodeTypeTo = AnodeSource.CrKA Then
                                 For j = 0 To IMAX
-                                    XX(j) = 2 * ASin(CrKa / CoKa1 * Sin(XX(j) / 2 * DTR)) * RTD
+                                    XX(j) = 2 * ASin(CrKa1 / CoKa1 * Sin(XX(j) / 2 * DTR)) * RTD
                                 Next
-                                Alpha1 = CrKa
+                                Alpha1 = CrKa1
                                 Alpha2 = CrKa2
                             End If
                         Case AnodeSource.FeKA
@@ -143,9 +143,9 @@ Partial Public Class PowderFileTypes
                                 Ratio = 0.5
                             ElseIf iAnodeTypeTo = AnodeSource.CrKA Then
                                 For j = 0 To IMAX
-                                    XX(j) = 2 * ASin(CrKa / FeKa1 * Sin(XX(j) / 2 * DTR)) * RTD
+                                    XX(j) = 2 * ASin(CrKa1 / FeKa1 * Sin(XX(j) / 2 * DTR)) * RTD
                                 Next
-                                Alpha1 = CrKa
+                                Alpha1 = CrKa1
                                 Alpha2 = CrKa2
                             ElseIf iAnodeTypeTo = AnodeSource.CoKA Then
                                 For j = 0 To IMAX
@@ -164,9 +164,9 @@ Partial Public Class PowderFileTypes
                                 Ratio = 0.5
                             ElseIf iAnodeTypeTo = AnodeSource.CrKA Then
                                 For j = 0 To IMAX
-                                    XX(j) = 2 * ASin(CrKa / CDbl(lAnodeTypeFromOther) * Sin(XX(j) / 2 * DTR)) * RTD
+                                    XX(j) = 2 * ASin(CrKa1 / CDbl(lAnodeTypeFromOther) * Sin(XX(j) / 2 * DTR)) * RTD
                                 Next
-                                Alpha1 = CrKa
+                                Alpha1 = CrKa1
                                 Alpha2 = CrKa2
                             ElseIf iAnodeTypeTo = AnodeSource.CoKA Then
                                 For j = 0 To IMAX
@@ -199,8 +199,8 @@ Partial Public Class PowderFileTypes
                     LStep = av / Wavelengths.Length
                     ' Regrids onto evenly spaced points at the mean step, so the file can be
                     ' described by start, step and stop alone.
-                    srt = XRDMath.VBtoXY(CDbl(LStart), CDbl(LStop), CDbl(LStep), KK)
-                    srt2 = InterpolateDatatoGrid(XX, Intens, IMAX, srt, KK)
+                    srt = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), KK)
+                    srt2 = dataLib.CSplineAFunc(XX, Intens, IMAX + 1, srt, KK)
 
                     If LPCorrection Then 'do Lorenz-polarization  correction
                         For j = 0 To IMAX
@@ -215,18 +215,18 @@ Partial Public Class PowderFileTypes
                             srt2(j) = srt2(j) * (el2(j) / el1(j))
                         Next
                     End If
-                    ReDim YValues(IMAX)
+                    ReDim Y(IMAX)
                     For I = 0 To IMAX
-                        YValues(I) = CDec(srt2(I))
+                        Y(I) = CDec(srt2(I))
                     Next
                 End If
 
                 ' A zero TimePerStep skips both conversions, which avoids dividing by zero. If
                 ' both flags are set, the divide and the multiply cancel apart from rounding.
                 If TimePerStep <> 0 Then
-                    For j = 0 To UBound(YValues)
-                        If COUNTS2CPS Then YValues(j) = CDec(CDbl(YValues(j)) / TimePerStep)
-                        If CPS2COUNTS Then YValues(j) = CDec(CDbl(YValues(j)) * TimePerStep)
+                    For j = 0 To UBound(Y)
+                        If COUNTS2CPS Then Y(j) = CDec(CDbl(Y(j)) / TimePerStep)
+                        If CPS2COUNTS Then Y(j) = CDec(CDbl(Y(j)) * TimePerStep)
                     Next
                 End If
                 Dim sq(12) As String
@@ -239,17 +239,17 @@ Partial Public Class PowderFileTypes
                 sq(6) = ""
                 ' Uses LStart, LStep and LStop after any regridding, so the header matches the
                 ' points written.
-                sq(7) = AddRange_2theta_Step(5, 1, LStart, LStep, LStop)
+                sq(7) = FormHeader(5, 1, LStart, LStep, LStop)
                 sq(8) = ""
                 sq(9) = Format(FileDateTime, "")
                 sq(10) = ""
                 sq(11) = Format(Now, "")
                 sq(12) = ""
-                S2 = ConcatenateWithSep(sq)
-                WriteLine(lunit, S2)
-                WriteLine(lunit, AddRange_2theta_Step(5, 1, LStart, LStep, LStop) + "")
+                S2 = String.Join(" ", sq)
+                lunit.WriteLine(S2)
+                lunit.WriteLine(FormHeader(5, 1, LStart, LStep, LStop) + "")
                 S2 = ""
-                bb = 0 : iLast = UBound(YValues) : ii = 0
+                bb = 0 : iLast = UBound(Y) : ii = 0
                 Do Until bb
                     ' iMaxEntriesPerLine must be at least 1, otherwise ii never advances and the
                     ' loop does not end. When the count is an exact multiple, one empty line is
@@ -259,10 +259,10 @@ Partial Public Class PowderFileTypes
                             bb = True
                             Exit For
                         End If
-                        S2 = S2 + AddRange_2theta_Step(5, 1, YValues(ii))
+                        S2 = S2 + FormHeader(5, 1, Y(ii))
                         ii += 1
                     Next
-                    WriteLine(lunit, S2)
+                    lunit.WriteLine(S2)
                     S2 = ""
                 Loop
                 lunit.Close()

@@ -21,7 +21,7 @@ Partial Public Class PowderFileTypes
                 
                 ' Max is the upper bound of Y on entry. The anode loops below use it as the point
                 ' count.
-                Dim Max As Integer = Functions.getUBound(Y)
+                Dim Max As Integer = UBound(Y)
 
                 ' The axis is accumulated in Decimal so that repeated additions of LST do not
                 ' drift. xtheta2 keeps the original angles for the LP correction, and ystring
@@ -46,17 +46,17 @@ Partial Public Class PowderFileTypes
                     If (DeltaX > 0) Then LStep = CDec(DeltaX) Else LStep = LST
 
                     'new data - number xdat and ydat
-                    xdouble = Interpolate.Linspace(CDbl(LStart), CDbl(LStop), CDbl(LStep), xnew)
-                    yint = Interpolate.linterp(xtheta, ystring, Max, xdouble, xnew)
+                    xdouble = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), xnew)
+                    yint = dataLib.CSplineAFunc(xtheta, ystring, Max + 1, xdouble, xnew)
 
                     ' intensity recalc:    
                     For k = 0 To (xnew - 1)
                         ' An itype of 2 takes log10, 1 takes the square root, and any other value
                         ' leaves the intensity unchanged.
                         If (itype = 2) Then
-                            yint(k) = Functions.Log10Int(yint(k))
+                            yint(k) = Math.Log10(yint(k))
                         ElseIf (itype = 1) Then
-                            yint(k) = Functions.SqrtInt(yint(k))
+                            yint(k) = Math.Sqrt(yint(k))
                         Else
                             yint(k) = yint(k)
                         End If
@@ -200,14 +200,14 @@ Partial Public Class PowderFileTypes
                         dsp(k) = CDec(xtheta(k) - xtheta(k - 1))
                     Next
 
-                    Dim mm As Integer = Functions.getUBound(dsp)
+                    Dim mm As Integer = UBound(dsp)
                     For k = 1 To mm Step 1
                         dsp(k - 1) = dsp(k)
                     Next
 
                     ' After the shift, dsp holds exactly Max gaps. With a single point it becomes
                     ' empty, and the Decimal division below throws.
-                    ReDim Preserve dsp(Functions.getUBound(dsp) - 1)
+                    ReDim Preserve dsp(UBound(dsp) - 1)
 
                     d = 0
                     For k = 0 To (dsp.Length - 1)
@@ -219,10 +219,10 @@ Partial Public Class PowderFileTypes
                     'end recalc the step:
 
                     'interpolate :.
-                    xdouble = Interpolate.Linspace(CDbl(LStart), CDbl(LStop), CDbl(LStep), xnew)
+                    xdouble = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), xnew)
                     ' Interpolates the original intensities at the converted angles onto an evenly
                     ' spaced grid.
-                    yint = Interpolate.linterp(xtheta, ystring, Max, xdouble, xnew)
+                    yint = dataLib.CSplineAFunc(xtheta, ystring, Max + 1, xdouble, xnew)
 
                     '.
                     If LPCorrection = True Then
@@ -249,20 +249,20 @@ Partial Public Class PowderFileTypes
                 ' both flags are set, the value is divided and then multiplied, so it ends
                 ' unchanged.
                 If Not TimePerStep = 0 Then
-                    For i As Integer = 0 To Functions.getUBound(Y)
+                    For i As Integer = 0 To UBound(Y)
                         If COUNTS2CPS Then Y(i) = CDec(Y(i)) / TimePerStep
                         If CPS2COUNTS Then Y(i) = CDec(Y(i)) * TimePerStep
                     Next i
                 End If
 
                 'Write data
-                Call wxFile(f, "XDA")
+                Call f.WriteLine("XDA")
                 ' The header holds the range and step as they stand after any transform or anode
                 ' change.
-                Call wxFile(f, wx_Decimal(10, 4, LStart, LStop, LStep, 1) & " ")
+                Call f.WriteLine(FormHeader(10, 4, LStart, LStop, LStep, 1) & " ")
 
                 Dim EndOfBlock As Boolean = False
-                Dim Size As Integer = Functions.getUBound(Y)
+                Dim Size As Integer = UBound(Y)
                 Dim CountData As Integer = 0, lastString As String = String.Empty
                 Dim ColCount As Integer
                 Do While (EndOfBlock = False)
@@ -273,17 +273,17 @@ Partial Public Class PowderFileTypes
                             EndOfBlock = True
                             Exit For
                         Else
-                            lastString = lastString & wx_Decimal(10, 2, Y(CountData)) & "  "
+                            lastString = lastString & FormHeader(10, 2, Y(CountData)) & "  "
                             CountData = CountData + 1
                         End If
                     Next
-                    Call wxFile(f, lastString & " ")
+                    Call f.WriteLine(lastString & " ")
                     lastString = ""
                 Loop
                 f.Close()
 
             Catch ex As Exception
-                If sh = ShowErrors.DontShowErr Then MsgBox(Functions.ExceptionToEnglish(ex))
+                If sh = ShowErrors.DontShowErr Then MsgBox(ex.Message)
                 Return ExitStates.Error
             End Try
             Return ExitStates.Normal

@@ -16,7 +16,7 @@ Partial Public Class PowderFileTypes
             Dim Tx() As Double
             Dim Energy() As Double, X() As Double
             Dim pol1() As Double, pol2() As Double
-            Call PowderFileTypes.DefRatioAlfa(Alpha1, Alpha2, Ratio, DefaultAlpha1, DefaultAlpha2, DefaultRatio)
+            Call PowderFileTypes.SetValues(Alpha1, Alpha2, Ratio, DefaultAlpha1, DefaultAlpha2, DefaultRatio)
             Dim saveStart As Decimal, saveStop As Decimal, saveStep As Decimal
             Try
                 Dim fs As New StreamWriter(Fname)
@@ -41,16 +41,16 @@ Partial Public Class PowderFileTypes
                     If xmin > Decimal.MinValue Then LStart = CDec(xmin) Else LStart = saveStart
                     If xmax > Decimal.MinValue Then LStop = CDec(xmax) Else LStop = saveStop
                     If DeltaX > Decimal.MinValue Then LStep = CDec(DeltaX) Else LStep = saveStep
-                    Dim Eng() As Double = MakeEnergyAxis(CDbl(LStart), CDbl(LStop), CDbl(LStep), iNew)
-                    Dim Coun() As Double = Powder.Reshuffle(Energy, X, iDt, Eng, iNew)
+                    Dim Eng() As Double = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), iNew)
+                    Dim Coun() As Double = dataLib.CSplineAFunc(Energy, X, iDt + 1, Eng, iNew)
                     For i = 0 To iNew - 1
                         ' Counts are resampled before being transformed, so interpolation works on
                         ' untransformed values. itype 1 takes square roots, 2 takes logs, and any
                         ' other value leaves counts unchanged.
                         If itype = 1 Then
-                            Coun(i) = PowderMath.SQRTm(Coun(i))
+                            Coun(i) = Math.Sqrt(Coun(i))
                         ElseIf itype = 2 Then
-                            Coun(i) = LogDbl(Coun(i))
+                            Coun(i) = Math.Log10(Coun(i))
                         Else
                             Coun(i) = Coun(i)
                         End If
@@ -75,70 +75,70 @@ Partial Public Class PowderFileTypes
                         Case AnodeTypes.Cr
                             If iAnodeTypeTo = AnodeTypes.Cu2Ka Then
                                 For i = 0 To iDt
-                                    Energy(i) = 8.0478 * Math.Asin(1.0080 * Math.Sin(Energy(i) / 8.0478 * toRad)) * toDeg
+                                    Energy(i) = 8.0478 * Math.Asin(1.0080 * Math.Sin(Energy(i) / 8.0478 * DTR)) * RTD
                                 Next
                                 Alpha1 = 1.54051 : Alpha2 = 1.54433
                             ElseIf iAnodeTypeTo = AnodeTypes.Cu1Ka Then
                                 For i = 0 To iDt
-                                    Energy(i) = 5.47657 * Math.Asin(1.0168 * Math.Sin(Energy(i) / 5.47657 * toRad))
+                                    Energy(i) = 5.47657 * Math.Asin(1.0168 * Math.Sin(Energy(i) / 5.47657 * DTR))
                                 Next
                                 Alpha1 = 1.540562 : Alpha2 = 1.540562
                             End If
                         Case AnodeTypes.Fe
                             If iAnodeTypeTo = AnodeTypes.Cu2Ka Then
                                 For i = 0 To iDt
-                                    Energy(i) = 8.0478 * Math.Asin(1.2444 * Math.Sin(Energy(i) / 8.0478 * toRad)) * toDeg
+                                    Energy(i) = 8.0478 * Math.Asin(1.2444 * Math.Sin(Energy(i) / 8.0478 * DTR)) * RTD
                                 Next
                                 Alpha1 = 1.54051 : Alpha2 = 1.54433 : Ratio = 0.5
                             ElseIf iAnodeTypeTo = AnodeTypes.Cu1Ka Then
                                 For i = 0 To iDt
-                                    Energy(i) = 5.47657 * Math.Asin(1.2571 * Math.Sin(Energy(i) / 5.47657 * toRad)) * toDeg
+                                    Energy(i) = 5.47657 * Math.Asin(1.2571 * Math.Sin(Energy(i) / 5.47657 * DTR)) * RTD
                                 Next
                                 Alpha1 = 1.540562 : Alpha2 = 1.540562
                             End If
                         Case AnodeTypes.Co
                             If iAnodeTypeTo = AnodeTypes.Cu2Ka Then
                                 For i = 0 To iDt
-                                    Energy(i) = 8.0478 * Math.Asin(1.0702 * Math.Sin(Energy(i) / 8.0478 * toRad)) * toDeg
+                                    Energy(i) = 8.0478 * Math.Asin(1.0702 * Math.Sin(Energy(i) / 8.0478 * DTR)) * RTD
                                 Next
                                 Alpha1 = 1.54051 : Alpha2 = 1.54433 : Ratio = 0.5
                             ElseIf iAnodeTypeTo = AnodeTypes.Cu1Ka Then
                                 For i = 0 To iDt
-                                    Energy(i) = 5.47657 * Math.Asin(1.0802 * Math.Sin(Energy(i) / 5.47657 * toRad)) * toDeg
+                                    Energy(i) = 5.47657 * Math.Asin(1.0802 * Math.Sin(Energy(i) / 5.47657 * DTR)) * RTD
                                 Next
                                 Alpha1 = 1.540562 : Alpha2 = 1.540562
                             End If
                         Case AnodeTypes.Mo
                             If iAnodeTypeTo = AnodeTypes.Cu2Ka Then
                                 For i = 0 To iDt
-                                    Energy(i) = 8.0478 * Math.Asin(0.4245 * Math.Sin(Energy(i) / 8.0478 * toRad)) * toDeg
+                                    Energy(i) = 8.0478 * Math.Asin(0.4245 * Math.Sin(Energy(i) / 8.0478 * DTR)) * RTD
                                 Next
                                 Alpha1 = 1.54051 : Alpha2 = 1.54433 : Ratio = 0.5
                             ElseIf iAnodeTypeTo = AnodeTypes.Cu1Ka Then
                                 For i = 0 To iDt
-                                    Energy(i) = 5.47657 * Math.Asin(0.4287 * Math.Sin(Energy(i) / 5.47657 * toRad)) * toDeg
+                                    Energy(i) = 5.47657 * Math.Asin(0.4287 * Math.Sin(Energy(i) / 5.47657 * DTR)) * RTD
                                 Next
                                 Alpha1 = 1.540562 : Alpha2 = 1.540562
                             ElseIf iAnodeTypeTo = AnodeTypes.CuKa Then
                                 For i = 0 To iDt
-                                    Energy(i) = 5.47657 * Math.Asin(0.4287 * Math.Sin(Energy(i) / 5.47657 * toRad)) * toDeg
+                                    Energy(i) = 5.47657 * Math.Asin(0.4287 * Math.Sin(Energy(i) / 5.47657 * DTR)) * RTD
                                 Next
                                 Alpha1 = 1.540562 : Alpha2 = 1.540562
                             End If
                         Case AnodeTypes.OtherType
                             If iAnodeTypeTo = AnodeTypes.Cu2Ka Then
                                 For i = 0 To iDt
-                                    Energy(i) = 8.0478 * Math.Asin((1 / CDbl(lAnodeTypeFromOther)) * Math.Sin(Energy(i) / 8.0478 * toRad)) * toDeg
+                                    Energy(i) = 8.0478 * Math.Asin((1 / CDbl(lAnodeTypeFromOther)) * Math.Sin(Energy(i) / 8.0478 * DTR)) * RTD
                                 Next
                                 Alpha1 = 1.54051 : Alpha2 = 1.54433 : Ratio = 0.5
                             ElseIf iAnodeTypeTo = AnodeTypes.Cu1Ka Then
                                 For i = 0 To iDt
-                                    Energy(i) = 5.47657 * Math.Asin((1 / CDbl(lAnodeTypeFromOther)) * Math.Sin(Energy(i) / 5.47657 * toRad)) * toDeg
+                                    Energy(i) = 5.47657 * Math.Asin((1 / CDbl(lAnodeTypeFromOther)) * Math.Sin(Energy(i) / 5.47657 * DTR)) * RTD
                                 Next
                                 Alpha1 = 1.540562 : Alpha2 = 1.540562
                             ElseIf iAnodeTypeTo = AnodeTypes.CuKa Then
                                 For i = 0 To iDt
-                                    Energy(i) = 5.47657 * Math.Asin((1 / CDbl(lAnodeTypeFromOther)) * Math.Sin(Energy(i) / 5.47657 * toRad)) * toDeg
+                                    Energy(i) = 5.47657 * Math.Asin((1 / CDbl(lAnodeTypeFromOther)) * Math.Sin(Energy(i) / 5.47657 * DTR)) * RTD
                                 Next
                                 Alpha1 = 1.540562 : Alpha2 = 1.540562
                             End If
@@ -162,15 +162,15 @@ Partial Public Class PowderFileTypes
                         sum += Arr(i)
                     Next
                     LStep = CDec(sum / Arr.Length)
-                    Dim Eng() As Double = MakeEnergyAxis(CDbl(LStart), CDbl(LStop), CDbl(LStep), iNew)
-                    Dim Coun() As Double = Powder.Reshuffle(Energy, X, iDt, Eng, iNew)
+                    Dim Eng() As Double = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), iNew)
+                    Dim Coun() As Double = dataLib.CSplineAFunc(Energy, X, iDt + 1, Eng, iNew)
                     ' Each intensity is scaled by the correction factor at the new angle divided
                     ' by the factor at the original angle of the same index.
                     If LPCorrection Then
                         For i = 0 To iDt
                             ReDim Preserve pol1(i), pol2(i)
-                            pol1(i) = (1 + 1 / Math.Sin(Tx(i) * 2 * toRad / 2) * Math.Cos(Tx(i) * toRad / 1) ^ 2) / Math.Sin(Tx(i) * toRad / 2)
-                            pol2(i) = (1 + 1 / Math.Sin(Eng(i) * 2 * toRad / 2) * Math.Cos(Eng(i) * toRad / 1) ^ 2) / Math.Sin(Eng(i) * toRad / 2)
+                            pol1(i) = (1 + 1 / Math.Sin(Tx(i) * 2 * DTR / 2) * Math.Cos(Tx(i) * DTR / 1) ^ 2) / Math.Sin(Tx(i) * DTR / 2)
+                            pol2(i) = (1 + 1 / Math.Sin(Eng(i) * 2 * DTR / 2) * Math.Cos(Eng(i) * DTR / 1) ^ 2) / Math.Sin(Eng(i) * DTR / 2)
                             Coun(i) = Coun(i) * (pol2(i) / pol1(i))
                         Next
                     End If
@@ -191,9 +191,9 @@ Partial Public Class PowderFileTypes
                 Dim lent As Integer = Y.Length
                 ' The header uses LStart, LStep, LStop and Alpha1 after any resampling or anode
                 ' change, followed by the point count.
-                fs.WriteLine(CMD(1, 120, LStart) & CMD(1, 121, LStep) & _
-                "<1037%" & ControlChars.CrLf & CStr(Alpha1) & "" & Format(Alpha1, "") & "%" & CMD(1, 120, LStop) & _
-                CMD(1, 135, CDec(lent)))
+                fs.WriteLine(FormHeader(120, 1, LStart) & FormHeader(121, 1, LStep) & _
+                "<1037%" & ControlChars.CrLf & CStr(Alpha1) & "" & Format(Alpha1, "") & "%" & FormHeader(120, 1, LStop) & _
+                FormHeader(135, 1, CDec(lent)))
                 ' Each data line holds up to 13 values. For example, 30 points give lines of 13,
                 ' 13 and 4. When the count is a multiple of 13, a final empty line is written.
                 Dim Flng As Boolean = CBool(0), imax As Integer = Y.GetUpperBound(0), j As Integer = 0
@@ -201,7 +201,7 @@ Partial Public Class PowderFileTypes
                 Do Until Flng
                     For i1 = 0 To 12
                         If j > imax Then Flng = CBool(1) : Exit For
-                        dis += CMD(1, 61, CDec(Y(j)))
+                        dis += FormHeader(61, 1, CDec(Y(j)))
                         j += 1
                     Next
                     fs.WriteLine(dis)
@@ -209,7 +209,7 @@ Partial Public Class PowderFileTypes
                 Loop
                 fs.Close()
             Catch ex As System.Exception
-                If sh = ShowErrors.ShowErr Then MsgBox(PowderFileTypes.CatchError(ex))
+                If sh = ShowErrors.ShowErr Then MsgBox(ex.Message)
                 Return 14
             End Try
             Return 0

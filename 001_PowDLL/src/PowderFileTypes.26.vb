@@ -48,11 +48,11 @@ Partial Public Class PowderFileTypes
                     Loop
                 End If
 
-                LStep = MathsLib.toDecimal(FileBuf2, "_DELTA=", "_")
-                LStart = MathsLib.toDecimal(FileBuf2, "_START=", " ")
-                Alpha1 = CSng(MathsLib.toDecimal(FileBuf2, "_ALPHA1=", " "))
-                Alpha2 = CSng(MathsLib.toDecimal(FileBuf2, "_ALPHA2=", " "))
-                Ratio = CSng(MathsLib.toDecimal(FileBuf2, "_RATIO=", " "))
+                LStep = ReturnFirstValueFromString_UXD(FileBuf2, "_DELTA=", "_")
+                LStart = ReturnFirstValueFromString_UXD(FileBuf2, "_START=", " ")
+                Alpha1 = CSng(ReturnFirstValueFromString_UXD(FileBuf2, "_ALPHA1=", " "))
+                Alpha2 = CSng(ReturnFirstValueFromString_UXD(FileBuf2, "_ALPHA2=", " "))
+                Ratio = CSng(ReturnFirstValueFromString_UXD(FileBuf2, "_RATIO=", " "))
 
                 Do While sr.Peek <> -1
                     ' The scan starts at the line that begins with the start angle to two
@@ -68,12 +68,12 @@ Partial Public Class PowderFileTypes
                 End If
 
                 ' This parse only checks the line. Y is rebuilt below.
-                If Not MathsLib.toDecimals(FileBuf1, Y) Then
+                If Not CutStringIntoIntegers(FileBuf1, Y) Then
                     sr.Close()
                     Return 26
                 End If
                 Dim l() As Decimal
-                toDecimals(FileBuf1, l)
+                CutStringIntoIntegers(FileBuf1, l)
                 Dim i, k As Integer
                 ' Keeps every tenth value from index 10. With UBound(l) = 35 it copies l(10),
                 ' l(20) and l(30) into Y(0) to Y(2), and Y(3) to Y(13) stay zero.

@@ -11,7 +11,7 @@ Partial Public Class PowderFileTypes
 
         ''' <summary>
         ''' Writes the scan to Fname and returns 1 on success or 0 if any step throws. A message box
-        ''' appears only when sh is ShowErr. On failure the 999 resets and LogI are skipped.
+        ''' appears only when sh is ShowErr. On failure the 999 resets and the trace entry are skipped.
         ''' </summary>
         Public Function FromObjectToFile(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
             Dim X() As Double
@@ -21,7 +21,7 @@ Partial Public Class PowderFileTypes
             Dim g() As Double
             Dim h() As Double
 
-            CheckAllPars(Alpha1, Alpha2, Ratio, DefaultAlpha1, DefaultAlpha2, DefaultRatio)
+            SetValues(Alpha1, Alpha2, Ratio, DefaultAlpha1, DefaultAlpha2, DefaultRatio)
 
             Try
                 Dim objWriter As New System.IO.StreamWriter(Fname)
@@ -33,7 +33,7 @@ Partial Public Class PowderFileTypes
                 Dim lstepT = LStep
 
                 Dim i As Integer
-                Dim Nmax As Integer = UBound(YValues)
+                Dim Nmax As Integer = UBound(Me.Y)
                 ' The angle is built up as a Decimal, so repeated steps do not drift. For example,
                 ' start 10 and step 0.02 give exactly 10, 10.02 and 10.04.
                 ltemp = lstartT
@@ -55,7 +55,7 @@ Partial Public Class PowderFileTypes
                     Xad(i) = CDbl(ltemp)
                     ltemp = ltemp + LStep
                     ReDim Preserve y(i)
-                    y(i) = CDbl(YValues(i))
+                    y(i) = CDbl(Me.Y(i))
 
                 Next
                 ' Resampling runs before the anode conversion, so the conversion works on the new
@@ -77,14 +77,14 @@ Partial Public Class PowderFileTypes
                         LStep = lstepT
                     End If
                     ' kk is used afterwards as the number of grid points in xi and xTemp.
-                    xi = Rebin(CDbl(LStart), CDbl(LStop), CDbl(LStep), kk)
-                    xTemp = LinInterp(X, y, Nmax, xi, kk)
+                    xi = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), kk)
+                    xTemp = dataLib.CSplineAFunc(X, y, Nmax + 1, xi, kk)
 
                     For i = 0 To kk - 1
                         If itype = 1 Then
-                            xTemp(i) = Sine(xTemp(i))
+                            xTemp(i) = Sqrt(xTemp(i))
                         ElseIf itype = 2 Then
-                            xTemp(i) = Segal(xTemp(i))
+                            xTemp(i) = Log10(xTemp(i))
                         Else
                             xTemp(i) = xTemp(i)
                         End If
@@ -96,9 +96,9 @@ Partial Public Class PowderFileTypes
                     For i = 0 To kk - 1
                         X(i) = xi(i)
                     Next
-                    ReDim YValues(kk - 1)
+                    ReDim Me.Y(kk - 1)
                     For i = 0 To kk - 1
-                        YValues(i) = CDec(xTemp(i))
+                        Me.Y(i) = CDec(xTemp(i))
                     Next
                 End If
                 ' If the pair of anodes has no branch below, X stays unchanged. The step is still
@@ -230,8 +230,8 @@ Partial Public Class PowderFileTypes
                     ' The new step is the mean of the remaining gaps. For example, gaps of 0.021
                     ' and 0.023 give a step of 0.022.
                     LStep = Decimal.Divide(sum, tempA.Length)
-                    xi = Rebin(CDbl(LStart), CDbl(LStop), CDbl(LStep), kk)
-                    xTemp = LinInterp(X, y, Nmax, xi, kk)
+                    xi = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), kk)
+                    xTemp = dataLib.CSplineAFunc(X, y, Nmax + 1, xi, kk)
                     ' Each intensity is scaled by the factor at its new angle over the factor at
                     ' its original angle Xad(i).
                     If LPCorrection = True Then
@@ -244,21 +244,21 @@ Partial Public Class PowderFileTypes
                         Next
                     End If
 
-                    ReDim YValues(Nmax)
+                    ReDim Me.Y(Nmax)
                     For i = 0 To Nmax
-                        YValues(i) = CDec(xTemp(i))
+                        Me.Y(i) = CDec(xTemp(i))
                     Next
                 End If
                 ' A zero TimePerStep skips both conversions, which avoids a division by zero. If
                 ' both flags are set, the value is divided and then multiplied back.
                 If TimePerStep <> 0 Then
-                    For m As Integer = 0 To UBound(YValues)
+                    For m As Integer = 0 To UBound(Me.Y)
                         If COUNTS2CPS Then
-                            YValues(m) = CDec(CDbl(YValues(m)) / TimePerStep)
+                            Me.Y(m) = CDec(CDbl(Me.Y(m)) / TimePerStep)
                         End If
 
                         If CPS2COUNTS Then
-                            YValues(m) = CDec(CDbl(YValues(m)) * TimePerStep)
+                            Me.Y(m) = CDec(CDbl(Me.Y(m)) * TimePerStep)
                         End If
                     Next
                 End If
@@ -274,7 +274,7 @@ Partial Public Class PowderFileTypes
                     ";Scan Mode      189    (Coupled TwoTheta/Theta)" & Format(Alpha1, "") & _
                     mgr.getstring(24106) & Format(Alpha2, "") & _
                     mgr.getstring(24107) & Format(Ratio, "") & _
-                    mgr.getstring(24108) & Numerics.Str(Alpha1) & mgr.getstring(24109)
+                    mgr.getstring(24108) & Str(Alpha1) & mgr.getstring(24109)
                 If DefaultCommonStepTime <> 999 Then
                     CheckLine = CheckLine & mgr.getstring(24110) & CStr(DefaultCommonStepTime) & ""
                 Else
@@ -290,7 +290,7 @@ Partial Public Class PowderFileTypes
                 ' One intensity is written per line because the inner loop runs once. When j
                 ' passes the last index, one empty line is still written, so the file ends with a
                 ' blank line.
-                Nmaxt = UBound(YValues)
+                Nmaxt = UBound(Me.Y)
                 j = 0
                 Do While Not aborted
                     For k = 0 To 0
@@ -298,7 +298,7 @@ Partial Public Class PowderFileTypes
                             aborted = True
                             Exit For
                         End If
-                        CheckLine = CheckLine & myBasicDataType.PadRightWithChar0(12, 2, YValues(j))
+                        CheckLine = CheckLine & FormHeader(12, 2, Me.Y(j))
                         j += 1
                     Next
                     objWriter.WriteLine(CheckLine & "")
@@ -312,13 +312,13 @@ Partial Public Class PowderFileTypes
             Catch ex As Exception
                 Select Case sh
                     Case ShowErrors.ShowErr
-                        Dim OK As MsgBoxResult = MsgBox(getlasterror(ex), MsgBoxStyle.OkOnly)
+                        Dim OK As MsgBoxResult = MsgBox(ex.Message, MsgBoxStyle.OkOnly)
                 End Select
                 Return 0
 
             End Try
             ' Logging happens only on the success path.
-            LogI()
+            Trace.TraceInformation(Fname)
             Return 1
         End Function
 #End Region
