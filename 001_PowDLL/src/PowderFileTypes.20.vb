@@ -44,9 +44,9 @@ Partial Public Class PowderFileTypes
 
                 inf.Close()
             Catch ex As Exception
-                ' The message appears only when sh equals zero. Either way, every exception
+                ' The message appears only with ShowErr. Either way, every exception
                 ' returns the same status code.
-                If sh = 0 Then
+                If sh = ShowErrors.ShowErr Then
                     MsgBox(ex.Message, CType(NumericBlobReader.ReadInt32(12712), MsgBoxStyle))
                 End If
                 Return CByte(NumericBlobReader.ReadInt32(12716))

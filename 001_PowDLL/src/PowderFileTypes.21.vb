@@ -283,7 +283,7 @@ Partial Public Class PowderFileTypes
                 f.Close()
 
             Catch ex As Exception
-                If sh = ShowErrors.DontShowErr Then MsgBox(ex.Message)
+                If sh = ShowErrors.ShowErr Then MsgBox(ex.Message)
                 Return ExitStates.Error
             End Try
             Return ExitStates.Normal
