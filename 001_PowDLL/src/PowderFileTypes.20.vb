@@ -24,7 +24,7 @@ Partial Public Class PowderFileTypes
                 ' The first line after the header is parsed into this fixed-size array, which
                 ' supplies the start, stop and step angles.
                 Dim d(NumericBlobReader.ReadInt32(12676) - 1) As Decimal
-                If Not TryParseDelimString(inf.ReadLine, d) Then
+                If Not CutStringIntoIntegers(inf.ReadLine, d) Then
                     inf.Close()
                     Return CByte(NumericBlobReader.ReadInt32(12680))
                 End If
@@ -37,16 +37,16 @@ Partial Public Class PowderFileTypes
                 Ratio = NumericBlobReader.ReadSingle(12704)
                 ' The angle and wavelength fields are already set, so a failure here returns with
                 ' them changed while Y is not filled.
-                If Not TryParseDelimString(inf.ReadToEnd, Y) Then
+                If Not CutStringIntoIntegers(inf.ReadToEnd, Y) Then
                     inf.Close()
                     Return CByte(NumericBlobReader.ReadInt32(12708))
                 End If
 
                 inf.Close()
             Catch ex As Exception
-                ' The message appears only when sh equals zero. Either way, every exception
+                ' The message appears only with ShowErr. Either way, every exception
                 ' returns the same status code.
-                If sh = 0 Then
+                If sh = ShowErrors.ShowErr Then
                     MsgBox(ex.Message, CType(NumericBlobReader.ReadInt32(12712), MsgBoxStyle))
                 End If
                 Return CByte(NumericBlobReader.ReadInt32(12716))
