@@ -237,10 +237,10 @@ Partial Public Class PowderFileTypes
                 End If
             Next
         Catch am As Exception
-            ' True signals failure; False means the split succeeded.
-            Return True
+            ' False signals failure; True means the split succeeded.
+            Return False
         End Try
-        Return False
+        Return True
 
     End Function
 
