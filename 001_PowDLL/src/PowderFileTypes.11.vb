@@ -84,17 +84,17 @@ Partial Public Class PowderFileTypes
                     End If
 
 
-                    tt = CreateTwoThetaArrayAsArray(CType(Me.LStart, Double), CType(Me.LStop, Double), CType(Me.LStep, Double), iB)
+                    tt = dataLib.createX0data(CType(Me.LStart, Double), CType(Me.LStop, Double), CType(Me.LStep, Double), iB)
 
 
-                    tI = jIvmrd2tt(jIv, jIv2Write, iLength, tt, iB)
+                    tI = dataLib.CSplineAFunc(jIv, jIv2Write, iLength + 1, tt, iB)
                     Dim iB1 As Integer = iB - 1
 
                     For i As Integer = 0 To iB1 Step 1
                         If itype = 1 Then
-                            tI(i) = Rad2Deg(tI(i))
+                            tI(i) = Sqrt(tI(i))
                         ElseIf itype = 2 Then
-                            tI(i) = Deg2Rad(tI(i))
+                            tI(i) = Log10(tI(i))
                         Else
                             tI(i) = tI(i)
                         End If
@@ -247,9 +247,9 @@ Partial Public Class PowderFileTypes
                     Next i
                     Me.LStep = CType((sum / CType(xNew.Length, Decimal)), Decimal)
 
-                    tt = CreateTwoThetaArrayAsArray(CType(Me.LStart, Double), CType(Me.LStop, Double), CType(Me.LStep, Double), iB)
+                    tt = dataLib.createX0data(CType(Me.LStart, Double), CType(Me.LStop, Double), CType(Me.LStep, Double), iB)
 
-                    tI = jIvmrd2tt(jIv, jIv2Write, iLength, tt, iB)
+                    tI = dataLib.CSplineAFunc(jIv, jIv2Write, iLength + 1, tt, iB)
 
                     ' ======= Lorentz Polarisation Correction ======
                     If LPCorrection Then

@@ -41,7 +41,7 @@ Partial Public Class PowderFileTypes
                 End If
 
                 If FlipXY = False Then
-                    If Funcs.LoadLine(sr.ReadLine, t) = False Then
+                    If CutStringIntoIntegers(sr.ReadLine, t) = False Then
                         sr.Close()
                         Return 2
                     End If
@@ -64,7 +64,7 @@ Partial Public Class PowderFileTypes
 
                     'Reads X coordinates in columns
 
-                    If Funcs.LoadLine(sr.ReadLine, ah) = False Then
+                    If CutStringIntoIntegers(sr.ReadLine, ah) = False Then
                         sr.Close()
                         Return 4
                     End If

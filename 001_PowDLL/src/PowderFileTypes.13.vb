@@ -61,16 +61,16 @@ Partial Public Class PowderFileTypes
                     End If
 
                     ' np is read after this call as the number of points in xt.
-                    xt = winXRD_SDK.Calc.MakeSequence(LStart, LStop, LStep, np)
-                    yt = LinearSearch.GetIntensity(x, yd, k, xt, np)
+                    xt = dataLib.createX0data(LStart, LStop, LStep, np)
+                    yt = dataLib.CSplineAFunc(x, yd, k + 1, xt, np)
 
 
                     For i = 0 To np - 1
 
                         If itype = XType.twoth_r Then
-                            yt(i) = DegToRad(yt(i))
+                            yt(i) = Math.Sqrt(yt(i))
                         ElseIf itype = XType.twoth_d Then
-                            yt(i) = RadToDeg(yt(i))
+                            yt(i) = Math.Log10(yt(i))
                         Else
                             yt(i) = yt(i)
                         End If
@@ -96,92 +96,92 @@ Partial Public Class PowderFileTypes
                                     ' 0.3002, and 2θ' = 34.94°. When ratio·sin exceeds 1,
                                     ' Math.Asin returns NaN, CDec below throws, and the function
                                     ' returns ERROR_FINISHED.
-                                    x(i) = 2 * Math.Asin((DefaultCoAlpha1 / DefaultCuAlpha1) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
+                                    x(i) = 2 * Math.Asin((CoKa1 / CuKa1) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
                                 Next
-                                Alpha1 = CSng(DefaultCoAlpha1)
-                                Alpha2 = CSng(DefaultCoAlpha2)
+                                Alpha1 = CSng(CoKa1)
+                                Alpha2 = CSng(CoKa2)
                             ElseIf iAnodeTypeTo = 2 Then
                                 For i = 0 To k
-                                    x(i) = 2 * Math.Asin((DefaultCrAlpha1 / DefaultCuAlpha1) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
+                                    x(i) = 2 * Math.Asin((CrKa1 / CuKa1) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
                                 Next
-                                Alpha1 = CSng(DefaultCrAlpha1)
-                                Alpha2 = CSng(DefaultCrAlpha2)
+                                Alpha1 = CSng(CrKa1)
+                                Alpha2 = CSng(CrKa2)
                             End If
                         Case 1
                             If iAnodeTypeTo = 0 Then
                                 For i = 0 To k
-                                    x(i) = 2 * Math.Asin((DefaultCuAlpha1 / DefaultCoAlpha1) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
+                                    x(i) = 2 * Math.Asin((CuKa1 / CoKa1) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
                                 Next
-                                Alpha1 = CSng(DefaultCuAlpha1)
-                                Alpha2 = CSng(DefaultCuAlpha2)
+                                Alpha1 = CSng(CuKa1)
+                                Alpha2 = CSng(CuKa2)
                                 ' Ratio is set only when the target is Cu. Other targets keep the
                                 ' previous Ratio.
-                                Ratio = CSng(DefaultCuRatio)
+                                Ratio = CSng(KaRatio)
                             ElseIf iAnodeTypeTo = 2 Then
                                 For i = 0 To k
-                                    x(i) = 2 * Math.Asin((DefaultCrAlpha1 / DefaultCoAlpha1) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
+                                    x(i) = 2 * Math.Asin((CrKa1 / CoKa1) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
                                 Next
-                                Alpha1 = CSng(DefaultCrAlpha1)
-                                Alpha2 = CSng(DefaultCrAlpha2)
+                                Alpha1 = CSng(CrKa1)
+                                Alpha2 = CSng(CrKa2)
                             End If
                         Case 2 'Cr
                             If iAnodeTypeTo = 0 Then
                                 For i = 0 To k
-                                    x(i) = 2 * Math.Asin((DefaultCuAlpha1 / DefaultCrAlpha1) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
+                                    x(i) = 2 * Math.Asin((CuKa1 / CrKa1) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
                                 Next
-                                Alpha1 = CSng(DefaultCuAlpha1)
-                                Alpha2 = CSng(DefaultCuAlpha2)
-                                Ratio = CSng(DefaultCuRatio)
+                                Alpha1 = CSng(CuKa1)
+                                Alpha2 = CSng(CuKa2)
+                                Ratio = CSng(KaRatio)
                             ElseIf iAnodeTypeTo = 1 Then
                                 For i = 0 To k
-                                    x(i) = 2 * Math.Asin((DefaultCoAlpha1 / DefaultCrAlpha1) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
+                                    x(i) = 2 * Math.Asin((CoKa1 / CrKa1) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
                                 Next
-                                Alpha1 = CSng(DefaultCoAlpha1)
-                                Alpha2 = CSng(DefaultCoAlpha2)
+                                Alpha1 = CSng(CoKa1)
+                                Alpha2 = CSng(CoKa2)
                             End If
                         Case 3 'FE
                             If iAnodeTypeTo = 0 Then
                                 For i = 0 To k
-                                    x(i) = 2 * Math.Asin((DefaultCuAlpha1 / DefaultFeAlpha1) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
+                                    x(i) = 2 * Math.Asin((CuKa1 / FeKa1) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
                                 Next
-                                Alpha1 = CSng(DefaultCuAlpha1)
-                                Alpha2 = CSng(DefaultCuAlpha2)
-                                Ratio = CSng(DefaultCuRatio)
+                                Alpha1 = CSng(CuKa1)
+                                Alpha2 = CSng(CuKa2)
+                                Ratio = CSng(KaRatio)
                             ElseIf iAnodeTypeTo = 1 Then
                                 For i = 0 To k
-                                    x(i) = 2 * Math.Asin((DefaultCoAlpha1 / DefaultFeAlpha1) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
+                                    x(i) = 2 * Math.Asin((CoKa1 / FeKa1) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
                                 Next
-                                Alpha1 = CSng(DefaultCoAlpha1)
-                                Alpha2 = CSng(DefaultCoAlpha2)
+                                Alpha1 = CSng(CoKa1)
+                                Alpha2 = CSng(CoKa2)
                             ElseIf iAnodeTypeTo = 2 Then
                                 For i = 0 To k
-                                    x(i) = 2 * Math.Asin((DefaultCrAlpha1 / DefaultFeAlpha1) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
+                                    x(i) = 2 * Math.Asin((CrKa1 / FeKa1) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
                                 Next
-                                Alpha1 = CSng(DefaultCrAlpha1)
-                                Alpha2 = CSng(DefaultCrAlpha2)
+                                Alpha1 = CSng(CrKa1)
+                                Alpha2 = CSng(CrKa2)
                             End If
                         Case 5
                             If iAnodeTypeTo = 0 Then
                                 For i = 0 To k
                                     ' Source type 5 takes its wavelength from lAnodeTypeFromOther
                                     ' instead of a default constant.
-                                    x(i) = 2 * Math.Asin(DefaultCuAlpha1 / CDbl(lAnodeTypeFromOther) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
+                                    x(i) = 2 * Math.Asin(CuKa1 / CDbl(lAnodeTypeFromOther) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
                                 Next
-                                Alpha1 = CSng(DefaultCuAlpha1)
-                                Alpha2 = CSng(DefaultCuAlpha2)
-                                Ratio = CSng(DefaultCuRatio)
+                                Alpha1 = CSng(CuKa1)
+                                Alpha2 = CSng(CuKa2)
+                                Ratio = CSng(KaRatio)
                             ElseIf iAnodeTypeTo = 1 Then
                                 For i = 0 To k
-                                    x(i) = 2 * Math.Asin(DefaultCoAlpha1 / CDbl(lAnodeTypeFromOther) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
+                                    x(i) = 2 * Math.Asin(CoKa1 / CDbl(lAnodeTypeFromOther) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
                                 Next
-                                Alpha1 = CSng(DefaultCoAlpha1)
-                                Alpha2 = CSng(DefaultCoAlpha2)
+                                Alpha1 = CSng(CoKa1)
+                                Alpha2 = CSng(CoKa2)
                             ElseIf iAnodeTypeTo = 2 Then
                                 For i = 0 To k
-                                    x(i) = 2 * Math.Asin(DefaultCrAlpha1 / CDbl(lAnodeTypeFromOther) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
+                                    x(i) = 2 * Math.Asin(CrKa1 / CDbl(lAnodeTypeFromOther) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
                                 Next
-                                Alpha1 = CSng(DefaultCrAlpha1)
-                                Alpha2 = CSng(DefaultCrAlpha2)
+                                Alpha1 = CSng(CrKa1)
+                                Alpha2 = CSng(CrKa2)
                             End If
                     End Select
 
@@ -210,8 +210,8 @@ Partial Public Class PowderFileTypes
                     LStep = sum / xstepvec.Length
                     ' The intensities are resampled onto the uniform grid, because the file stores
                     ' only a start and a step, not each angle.
-                    xt = winXRD_SDK.Calc.MakeSequence(LStart, LStop, LStep, np)
-                    yt = LinearSearch.GetIntensity(x, yd, k, xt, np)
+                    xt = dataLib.createX0data(LStart, LStop, LStep, np)
+                    yt = dataLib.CSplineAFunc(x, yd, k + 1, xt, np)
                     If LPCorrection = True Then
                         Dim v() As Double
                         Dim w() As Double
@@ -253,9 +253,9 @@ Partial Public Class PowderFileTypes
                 sw.Close()
             Catch ex As Exception
                 If sh = ShowErrors.ShowErr Then
-                    Dim k As MsgBoxResult = MsgBox(GetExceptionTrace(ex), MsgBoxStyle.Critical)
+                    Dim k As MsgBoxResult = MsgBox(ex.ToString, MsgBoxStyle.Critical)
                 End If
-                ' Any exception ends here. The message box appears only with DoShowErr.
+                ' Any exception ends here. The message box appears only with ShowErr.
                 Return FunctionStatus.ERROR_FINISHED
             End Try
             Return FunctionStatus.FINISHED

@@ -117,7 +117,7 @@ Partial Public Class PowderFileTypes
                             End If
 
                             Dim Xarray As Decimal()
-                            If Not BinToDecArr(tr.ReadToEnd, Xarray) Then
+                            If Not CutStringIntoIntegers(tr.ReadToEnd, Xarray) Then
                                 tr.Close()
                                 Return 52
                             End If

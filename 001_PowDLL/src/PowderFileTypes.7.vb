@@ -72,7 +72,7 @@ Partial Public Class PowderFileTypes
                                 Dim sR As Single = CSng(element.SelectSingleNode(StringBlobReader.ReadString(3649)).Attributes.ItemOf(StringBlobReader.ReadString(3605)).InnerText)
                                 Ratio = sR
                             Next
-                            Dim nVals As Decimal = CDec(AlphaCount(LStart, LStop, LStep))
+                            Dim nVals As Decimal = CDec(CalcHowManyY(LStart, LStop, LStep))
                             Dim npts As Integer = CInt(nVals)
                             ReDim Intensities(npts + NumericBlobReader.ReadInt32(4260) - 1)
                             tDoc = New Xml.XmlDocument
@@ -146,7 +146,7 @@ Partial Public Class PowderFileTypes
                                 Next
                                 Dim Mincount As Integer = NumericBlobReader.ReadInt32(4344)
                                 Dim npts As Integer = NumericBlobReader.ReadInt32(4348)
-                                npts = CInt(AlphaCount(LStart, LStop, LStep))
+                                npts = CInt(CalcHowManyY(LStart, LStop, LStep))
                                 ReDim Intensities(npts + NumericBlobReader.ReadInt32(4352) - 1)
                                 tDoc = New Xml.XmlDocument
                                 tDoc.Load(newString)
@@ -261,7 +261,7 @@ Partial Public Class PowderFileTypes
 
                     Dim Mincount As Integer = NumericBlobReader.ReadInt32(4568)
                     Dim Maxcount As Integer = NumericBlobReader.ReadInt32(4572)
-                    Maxcount = CInt(AlphaCount(LStart, LStop, LStep))
+                    Maxcount = CInt(CalcHowManyY(LStart, LStop, LStep))
                     ReDim Intensities(Maxcount + NumericBlobReader.ReadInt32(4576) - 1)
                     Dim nodereader As Xml.XmlNodeReader = New Xml.XmlNodeReader(d)
                     While nodereader.Read

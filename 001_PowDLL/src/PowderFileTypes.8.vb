@@ -62,27 +62,27 @@ Partial Public Class PowderFileTypes
                                 End Select
                             Else
                                 If node = 3 Then
-                                    Dim tmp As Decimal = StrToDecSave(reader.Value)
+                                    Dim tmp As Decimal = Decimal.Parse(reader.Value, Globalization.CultureInfo.InvariantCulture)
                                     LStart = tmp
                                     node = 4
                                 Else
                                     If node = 4 Then
-                                        Dim tmp As Decimal = StrToDecSave(reader.Value)
+                                        Dim tmp As Decimal = Decimal.Parse(reader.Value, Globalization.CultureInfo.InvariantCulture)
                                         LStop = tmp
                                         node = 5
                                     Else
                                         If node = 5 Then
-                                            Dim tmp As Decimal = StrToDecSave(reader.Value)
+                                            Dim tmp As Decimal = Decimal.Parse(reader.Value, Globalization.CultureInfo.InvariantCulture)
                                             LStep = tmp
                                             node = 6
                                         Else
                                             If node = 6 Then
-                                                Dim tmp As Single = StrToSngSave(reader.Value)
+                                                Dim tmp As Single = Single.Parse(reader.Value, Globalization.CultureInfo.InvariantCulture)
                                                 Alpha1 = tmp
                                                 node = 7
                                             Else
                                                 If node = 7 Then
-                                                    Dim tmp As Single = StrToSngSave(reader.Value)
+                                                    Dim tmp As Single = Single.Parse(reader.Value, Globalization.CultureInfo.InvariantCulture)
                                                     Alpha2 = tmp
                                                     node = 8
                                                     ' Header reading stops after Alpha2, and the rest of
@@ -103,12 +103,12 @@ Partial Public Class PowderFileTypes
                 reader.Close()
                 ' The header span only sizes the buffers, with slack. More DataPoint elements than
                 ' that raise an index error, which is caught and returns False.
-                Dim pointCount As Integer = CInt(MinMaxStep(LStart, LStop, LStep))
+                Dim pointCount As Integer = CInt(CalcHowManyY(LStart, LStop, LStep))
                 ReDim Y(pointCount + 1)
                 ReDim X(pointCount + 1)
-                Dim xmlDoc = CreateXMLdoc()
-                LoadDOC(xmlDoc, Fname)
-                Dim reader2 As Xml.XmlNodeReader = NodeReader(xmlDoc)
+                Dim xmlDoc = New Xml.XmlDocument()
+                xmlDoc.Load(Fname)
+                Dim reader2 As Xml.XmlNodeReader = New Xml.XmlNodeReader(xmlDoc)
                 Dim i As Integer
                 While reader2.Read()
                     Select Case reader2.NodeType
@@ -133,7 +133,7 @@ Partial Public Class PowderFileTypes
                 LStart = X(0)
                 LStop = X(numAttr)
                 LStep = (LStop - LStart) / numAttr
-            Catch ex As Exception : MclsError(ex)
+            Catch ex As Exception
                 If CBool(sh = ShowErrors.ShowErr) Then
                     MsgBox(ex.Message)
                 End If
@@ -176,7 +176,7 @@ Partial Public Class PowderFileTypes
                 ' The range fields are already set if this read fails.
                 If Not mClsReadHDFtoSng(SY, y) Then Return BadDataInHDF
 
-            Catch ex As Exception : MclsError(ex)
+            Catch ex As Exception
                 If CBool(sh = ShowErrors.ShowErr) Then
                     MsgBox(ex.Message)
                 End If

@@ -68,7 +68,7 @@ Partial Public Class PowderFileTypes
                 End If
 
                 Dim s As Decimal()
-                If PowDLL.toString.Splitt(d.ReadToEnd, s) = False Then
+                If CutStringIntoIntegers(d.ReadToEnd, s) = False Then
                     d.Close()
                     Return False
                 End If
@@ -121,7 +121,7 @@ Partial Public Class PowderFileTypes
 
 
             Catch ex As Exception
-                If sh = ShowErrors.ShowErr Then MsgBox(PowDLL.toString.ShortestDescriptionOfError(ex))
+                If sh = ShowErrors.ShowErr Then MsgBox(ex.Message)
 
                 Return False
             End Try
@@ -184,7 +184,7 @@ Partial Public Class PowderFileTypes
                 ' Everything after the marker is read as intensities.
                 t = d.ReadToEnd
 
-                If PowDLL.toString.Splitt(t, YValues) = False Then
+                If CutStringIntoIntegers(t, YValues) = False Then
 
 
                     d.Close()
@@ -198,7 +198,7 @@ Partial Public Class PowderFileTypes
 
             Catch ex As Exception
                 If sh = ShowErrors.ShowErr Then
-                    Select Case MsgBox(PowDLL.toString.ShortestDescriptionOfError(ex))
+                    Select Case MsgBox(ex.Message)
 
                     End Select
 

@@ -8,11 +8,11 @@ Partial Public Class PowderFileTypes
         Function FromObjectToFile(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
 
             'Setting defaults
-            CheckAlphaRatio(Alpha1, Alpha2, Ratio, DefaultAlpha1, DefaultAlpha2, DefaultRatio)
+            SetValues(Alpha1, Alpha2, Ratio, DefaultAlpha1, DefaultAlpha2, DefaultRatio)
 
             Try
                 Dim fCPI As IO.StreamWriter
-                fCPI = NewStreamWriter(Fname)
+                fCPI = New IO.StreamWriter(Fname)
 
                 Dim ii, lent As Integer
                 Dim dpx As Decimal
@@ -39,13 +39,13 @@ Partial Public Class PowderFileTypes
                 ' holds the intensities.
                 For ii = 0 To lent
                     ReDim Preserve dp(ii), Bricks(ii)
-                    dp(ii) = DToD(dpx)
+                    dp(ii) = CDbl(dpx)
                     ' Bricks keeps the original angles untouched, because the intensity correction
                     ' below compares them with the new grid.
-                    Bricks(ii) = DToD(dpx)
+                    Bricks(ii) = CDbl(dpx)
                     dpx += dps
                     ReDim Preserve rp(ii)
-                    rp(ii) = DToD(YValues(ii))
+                    rp(ii) = CDbl(YValues(ii))
                 Next ii
 
                 If Transform Then
@@ -66,8 +66,8 @@ Partial Public Class PowderFileTypes
                     Else
                         LStep = dps
                     End If
-                    Windows = LinStepMaker(DToD(LStart), DToD(LStop), DToD(LStep), n2)
-                    Data = SplintAuto(dp, rp, lent, Windows, n2)
+                    Windows = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), n2)
+                    Data = dataLib.CSplineAFunc(dp, rp, lent + 1, Windows, n2)
                     For ii = 0 To (n2 - 1)
                         ' itype 0 rounds to Integer and 1 to Long; any other value keeps the
                         ' fraction. A value beyond the Integer range throws, and the Catch returns
@@ -166,20 +166,20 @@ Partial Public Class PowderFileTypes
                         Case 5
                             If iAnodeTypeTo = 0 Then
                                 For ii = 0 To lent
-                                    dp(ii) = 12.398424 * Math.Atan(1 / DToD(lAnodeTypeFromOther) * Math.Tan(dp(ii) / 360 * Math.PI)) * (360 / Math.PI)
+                                    dp(ii) = 12.398424 * Math.Atan(1 / CDbl(lAnodeTypeFromOther) * Math.Tan(dp(ii) / 360 * Math.PI)) * (360 / Math.PI)
                                 Next ii
                                 Alpha1 = 1.541836
                                 Alpha2 = 1.544433
                                 Ratio = 2
                             ElseIf iAnodeTypeTo = 1 Then
                                 For ii = 0 To lent
-                                    dp(ii) = 12.398424 * Math.Atan(1 / DToD(lAnodeTypeFromOther) * Math.Tan(dp(ii) / 360 * Math.PI)) * (360 / Math.PI)
+                                    dp(ii) = 12.398424 * Math.Atan(1 / CDbl(lAnodeTypeFromOther) * Math.Tan(dp(ii) / 360 * Math.PI)) * (360 / Math.PI)
                                 Next ii
                                 Alpha1 = 1.540598
                                 Alpha2 = 1.543608
                             ElseIf iAnodeTypeTo = 2 Then
                                 For ii = 0 To lent
-                                    dp(ii) = 12.398424 * Math.Atan(1 / DToD(lAnodeTypeFromOther) * Math.Tan(dp(ii) / 360 * Math.PI)) * (360 / Math.PI)
+                                    dp(ii) = 12.398424 * Math.Atan(1 / CDbl(lAnodeTypeFromOther) * Math.Tan(dp(ii) / 360 * Math.PI)) * (360 / Math.PI)
                                 Next ii
                                 Alpha1 = 1.78901
                                 Alpha2 = 1.793604
@@ -210,8 +210,8 @@ Partial Public Class PowderFileTypes
                         dsum = dsum + diffs(ii)
                     Next ii
                     LStep = dsum / CDec(diffs.Length)
-                    Windows = LinStepMaker(DToD(LStart), DToD(LStop), DToD(LStep), n2)
-                    Data = SplintAuto(dp, rp, lent, Windows, n2)
+                    Windows = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), n2)
+                    Data = dataLib.CSplineAFunc(dp, rp, lent + 1, Windows, n2)
                     ' Each point is scaled by the ratio of the same angle expression at the new
                     ' angle to its value at the original angle in Bricks.
                     If LPCorrection Then
@@ -243,24 +243,25 @@ Partial Public Class PowderFileTypes
                         End If
                     Next ii
                 End If
-                Print(fCPI, "CPInfo Ver. 1c")
+                fCPI.Write("CPInfo Ver. 1c" & vbCrLf)
 
                 ' Start, stop and step are written with four decimals after any resampling or
                 ' anode change.
-                Print(fCPI, DToS((LStart), 4) & vbCrLf)
-                Print(fCPI, DToS((LStop), 4) & vbCrLf)
-                Print(fCPI, DToS((LStep), 4) & vbCrLf)
+                fCPI.Write(FrmDec((LStart), 4) & vbCrLf)
+                fCPI.Write(FrmDec((LStop), 4) & vbCrLf)
+                fCPI.Write(FrmDec((LStep), 4) & vbCrLf)
 
-                Print(fCPI, CStr(Alpha1) & vbCrLf)
-                Print(fCPI, Format(Alpha1, "0.0000") & vbCrLf)
-                Print(fCPI, Format(FileDateTime, "dd-MMM-yyyy HH:mm") & vbCrLf)
-                Print(fCPI, "FPMX")
-                Print(fCPI, "1 1 1 0")
-                Print(fCPI, "1 0 1 0 1 ")
+                fCPI.Write(CStr(Alpha1) & vbCrLf)
+                fCPI.Write(Format(Alpha1, "0.0000") & vbCrLf)
+                fCPI.Write(Format(FileDateTime, "dd-MMM-yyyy HH:mm") & vbCrLf)
+                fCPI.Write("FPMX" & vbCrLf)
+                fCPI.Write("1 1 1 0" & vbCrLf)
+                fCPI.Write("1 0 1 0 1 " & vbCrLf)
+                fCPI.Write(Strings.Titles.EndDataBlock & vbCrLf)
                 For ii = 0 To UBound(YValues)
-                    Print(fCPI, DToS(YValues(ii), "0.00") & vbCrLf)
+                    fCPI.Write(Format(YValues(ii), "0.00") & vbCrLf)
                 Next ii
-                FCloser(fCPI)
+                fCPI.Close()
 
             Catch ex As System.Exception
                 ' Any failure while building or writing returns ExitFunc; a message box appears
