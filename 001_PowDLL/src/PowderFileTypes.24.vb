@@ -20,8 +20,8 @@ Partial Public Class PowderFileTypes
                     dump = dump & tmp & " "
                     tmp = sfile.ReadLine()
                 End While
-                Alpha1 = CSng(GetCoporRes(dump, "ALP " & Chr(1), Chr(20)))
-                NofPoints = CSng(GetCoporRes(dump, "NU " & Chr(1), Chr(20)))
+                Alpha1 = CSng(ReturnFirstValueFromString(dump, "ALP " & Chr(1), Chr(20)))
+                NofPoints = CSng(ReturnFirstValueFromString(dump, "NU " & Chr(1), Chr(20)))
                 ' The three lines after the marker are skipped before the data.
                 sfile.ReadLine()
                 sfile.ReadLine()
@@ -30,7 +30,7 @@ Partial Public Class PowderFileTypes
                 Dim tmpPXA As Decimal() = Nothing
                 ' A failed split closes the reader and returns FileReadingError; an exception
                 ' instead returns ConstructorError.
-                If SeparateBlank2Points(tmp, tmpPXA) = False Then
+                If CutStringIntoIntegers(tmp, tmpPXA) = False Then
                     sfile.Close()
                     Return ReturnTypes.FileReadingError
                 Else
@@ -79,19 +79,19 @@ Partial Public Class PowderFileTypes
                         ' Each line sets at most one field, and the ElseIf order decides which key
                         ' wins.
                         If InStr(tmp, "LIMCO " & Chr(1)) > 0 Then
-                            Dim rv As Decimal = CDec(GetCoporRes(tmp, "LIMCO " & Chr(1), Chr(1)))
+                            Dim rv As Decimal = CDec(ReturnFirstValueFromString(tmp, "LIMCO " & Chr(1), Chr(1)))
                             Alpha1 = CSng(rv)
                         ElseIf InStr(tmp, "LIMCO" & Chr(2)) > 0 Then
-                            Dim rv As Single = CSng(GetCoporRes(tmp, "LIMCO" & Chr(2), Chr(1)))
+                            Dim rv As Single = CSng(ReturnFirstValueFromString(tmp, "LIMCO" & Chr(2), Chr(1)))
                             Alpha2 = rv
                         ElseIf InStr(tmp, "LINEAR" & Chr(4)) > 0 Then
-                            Dim rv As Decimal = CDec(GetCoporRes(tmp, "LINEAR" & Chr(4), Chr(1)))
+                            Dim rv As Decimal = CDec(ReturnFirstValueFromString(tmp, "LINEAR" & Chr(4), Chr(1)))
                             LStart = rv
                         ElseIf InStr(tmp, "STEP" & Chr(3)) > 0 Then
-                            Dim rv As Decimal = CDec(GetCoporRes(tmp, "STEP" & Chr(3), Chr(1)))
+                            Dim rv As Decimal = CDec(ReturnFirstValueFromString(tmp, "STEP" & Chr(3), Chr(1)))
                             LStep = rv
                         ElseIf InStr(tmp, "STOP" & Chr(3)) > 0 Then
-                            Dim rv As Decimal = CDec(GetCoporRes(tmp, "STOP" & Chr(3), Chr(1)))
+                            Dim rv As Decimal = CDec(ReturnFirstValueFromString(tmp, "STOP" & Chr(3), Chr(1)))
                             LStop = rv
                         End If
                     Loop While InStr(tmp, "DATA_START") <= 0
@@ -104,7 +104,7 @@ Partial Public Class PowderFileTypes
                         tmp = sfile.ReadLine()
                     End While
                     Dim tmpPXA As Decimal() = Nothing
-                    If SeparateBlank2Points(dump, tmpPXA) = False Then
+                    If CutStringIntoIntegers(dump, tmpPXA) = False Then
                         sfile.Close()
                         Return ReturnTypes.FileReadingError
                     Else

@@ -49,7 +49,7 @@ L23_Alpha1:
                     End If
                     If wasAlpha = True Then
 
-                        Alpha1 = CSng(Extract(tmpStr, SaxsASCII))
+                        Alpha1 = CSng(ReturnFirstValueFromString(tmpStr, SaxsASCII, " "c))
                     End If
 L23_Alpha2:
                     'Ищем по Alpha1
@@ -89,7 +89,7 @@ L17_A2:
                         GoTo L17_A2
                     End If
                     If wasAlpha = True Then
-                        Dim tmpalpha2 As Decimal = Extract(tmpStr, SaxsASCII)
+                        Dim tmpalpha2 As Decimal = ReturnFirstValueFromString(tmpStr, SaxsASCII, " "c)
                         Alpha2 = CSng(tmpalpha2)
                     End If
 L19_Ratio:
@@ -108,7 +108,7 @@ L21_Ratio:
                         GoTo L21_Ratio
                     End If
                     If wasAlpha = True Then
-                        Dim tmpRatio As Single = Extract(tmpStr, SaxsASCII)
+                        Dim tmpRatio As Single = ReturnFirstValueFromString(tmpStr, SaxsASCII, " "c)
                         Ratio = tmpRatio
                     End If
 L23_Manual:
@@ -125,14 +125,14 @@ L23_Manual:
                         buf = String.Empty
                     End If
                     BufferLn = Strm.ReadToEnd()
-                    If GetPowdPIN(BufferLn, tmpPIN) = False Then
+                    If CutStringIntoIntegers(BufferLn, tmpPIN) = False Then
                         Strm.Close()
                         FromFileToObject = ReadErr
                         Exit Function
                     End If
                     ' tmpPIN holds angle/intensity pairs, with angles at even indices and
                     ' intensities at odd ones.
-                    LStep = cSPwd(tmpPIN(2), tmpPIN(0))
+                    LStep = Decimal.Subtract(tmpPIN(2), tmpPIN(0))
                     LStart = tmpPIN(0)
                     ' For six values (UBound 5), LStop is tmpPIN(4) and YValues gets three
                     ' entries.
@@ -151,7 +151,7 @@ L23_Manual:
                     Alpha2 = 0
                     Ratio = 0
                     BufferLn = Strm.ReadToEnd()
-                    If GetPowdPIN(BufferLn, YValues) = False Then
+                    If CutStringIntoIntegers(BufferLn, YValues) = False Then
                         Strm.Close()
                         FromFileToObject = ReadErr
                         Exit Function

@@ -31,28 +31,28 @@ Partial Public Class PowderFileTypes
         ''' </list></remarks>
         Public Function FromFileToObject(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
             Try
-                Dim reader As System.IO.StreamReader = OpenFile(Fname)
-                Dim Buff As String = ReadLine(reader)
+                Dim reader As System.IO.StreamReader = New StreamReader(Fname)
+                Dim Buff As String = reader.ReadLine()
                 ' The header spans two lines, and both fields are taken from their joined text.
-                Buff += ReadLine(reader)
+                Buff += reader.ReadLine()
                 ' Header values are in hundredths, so 1000 becomes 10.00.
-                LStart = GetField(Buff, " ", ChrW(5)) / 100D
-                LStep = GetField(Buff, " ", ChrW(6)) / 100D
+                LStart = ReturnFirstValueFromDoubleString(Buff, " ", ChrW(5)) / 100D
+                LStep = ReturnFirstValueFromTripleString(Buff, " ", ChrW(6)) / 100D
                 ' The wavelengths are fixed here, not read from the file.
                 Alpha1 = 1.54056F
                 Alpha2 = 1.54439F
                 Ratio = 0.5F
 
-                Buff = ReadLine(reader)
-                If Not ParseText(Buff, Y) Then
+                Buff = reader.ReadLine()
+                If Not CutStringIntoIntegers(Buff, Y) Then
                     ' This early return must close the reader itself.
-                    CloseFile(reader)
+                    reader.Close()
                     Return 3
                 End If
                 ' UBound is the count minus one, so LStop is the position of the last point. For
                 ' example, 101 values with start 10 and step 0.02 give 12.
                 LStop = UBound(Y) * LStep + LStart
-                CloseFile(reader)
+                reader.Close()
             Catch ex As Exception
                 If sh = ShowErrors.ShowErr Then
                     MsgBox(ex.Message, MsgBoxStyle.Critical)

@@ -40,8 +40,8 @@ Partial Public Class PowderFileTypes
                     If (xmin > -360) Then LStart = xmin Else LStart = St0
                     If (xmax > -360) Then LStop = xmax Else LStop = E
                     If (DeltaX > 0) Then LStep = DeltaX Else LStep = Step1
-                    XN = FillRange(LStart, LStop, LStep, N2)
-                    X01 = Data1DType.Trim.TrimFS(X, X0, N, XN, N2)
+                    XN = dataLib.createX0data(LStart, LStop, LStep, N2)
+                    X01 = dataLib.CSplineAFunc(X, X0, N + 1, XN, N2)
                     For i = 0 To N2 - 1
                         If itype = 1 Then
                             ' Sqrt of a negative value gives NaN, and Log10 gives -Infinity at 0
@@ -69,36 +69,36 @@ Partial Public Class PowderFileTypes
                                     ' 2-theta in degrees, it is halved before Sin and doubled
                                     ' after ASin. Where the product exceeds 1 no real angle
                                     ' exists.
-                                    X(i) = 2 * ASin(Lam(1) / Lam(0) * Sin(X(i) / 2 * DegToRad)) * (180 / Math.PI)
+                                    X(i) = 2 * ASin(CoKa1 / CuKa1 * Sin(X(i) / 2 * DTR)) * (180 / Math.PI)
                                 Next i
                                 Alpha1 = CSng(0) : Alpha2 = CSng(0)
                             ElseIf iAnodeTypeTo = 2 Then
                                 For i = 0 To N
-                                    X(i) = 2 * ASin(Lam(2) / Lam(0) * Sin(X(i) / 2 * DegToRad)) * (180 / Math.PI)
+                                    X(i) = 2 * ASin(CrKa1 / CuKa1 * Sin(X(i) / 2 * DTR)) * (180 / Math.PI)
                                 Next i
                                 Alpha1 = 0 : Alpha2 = CSng(0)
                             End If
                         Case 1 'juz Co
                             If iAnodeTypeTo = 0 Then
                                 For i = 0 To N
-                                    X(i) = 2 * ASin(Lam(0) / Lam(1) * Sin(X(i) / 2 * DegToRad)) * (180 / Math.PI)
+                                    X(i) = 2 * ASin(CuKa1 / CoKa1 * Sin(X(i) / 2 * DTR)) * (180 / Math.PI)
                                 Next i
                                 Alpha1 = CSng(1.389) : Alpha2 = CSng(1.392) : Ratio = 2
                             ElseIf iAnodeTypeTo = 2 Then
                                 For i = 0 To N
-                                    X(i) = 2 * ASin(Lam(2) / Lam(1) * Sin(X(i) / 2 * DegToRad)) * (180 / Math.PI)
+                                    X(i) = 2 * ASin(CrKa1 / CoKa1 * Sin(X(i) / 2 * DTR)) * (180 / Math.PI)
                                 Next i
                                 Alpha1 = CSng(1.389) : Alpha2 = CSng(1.392)
                             End If
                         Case 2 'juz Cr
                             If iAnodeTypeTo = 0 Then
                                 For i = 0 To N
-                                    X(i) = 2 * ASin(Lam(0) / Lam(2) * Sin(X(i) / 2 * DegToRad)) * (180 / Math.PI)
+                                    X(i) = 2 * ASin(CuKa1 / CrKa1 * Sin(X(i) / 2 * DTR)) * (180 / Math.PI)
                                 Next i
                                 Alpha1 = CSng(2.286) : Alpha2 = CSng(2.291) : Ratio = 2
                             ElseIf iAnodeTypeTo = 1 Then
                                 For i = 0 To N
-                                    X(i) = 2 * ASin(Lam(1) / Lam(2) * Sin(X(i) / 2 * DegToRad)) * (180 / Math.PI)
+                                    X(i) = 2 * ASin(CoKa1 / CrKa1 * Sin(X(i) / 2 * DTR)) * (180 / Math.PI)
                                 Next i
 
                                 Alpha1 = CSng(2.286) : Alpha2 = CSng(2.291)
@@ -106,17 +106,17 @@ Partial Public Class PowderFileTypes
                         Case 3 'juz Fe
                             If iAnodeTypeTo = 0 Then
                                 For i = 0 To N
-                                    X(i) = 2 * ASin(Lam(0) / Lam(3) * Sin(X(i) / 2 * DegToRad)) * (180 / Math.PI)
+                                    X(i) = 2 * ASin(CuKa1 / FeKa1 * Sin(X(i) / 2 * DTR)) * (180 / Math.PI)
                                 Next i
                                 Alpha1 = CSng(1.936) : Alpha2 = CSng(1.939) : Ratio = 2
                             ElseIf iAnodeTypeTo = 1 Then
                                 For i = 0 To N
-                                    X(i) = 2 * ASin(Lam(1) / Lam(3) * Sin(X(i) / 2 * DegToRad)) * (180 / Math.PI)
+                                    X(i) = 2 * ASin(CoKa1 / FeKa1 * Sin(X(i) / 2 * DTR)) * (180 / Math.PI)
                                 Next i
                                 Alpha1 = CSng(1.936) : Alpha2 = CSng(1.939)
                             ElseIf iAnodeTypeTo = 2 Then
                                 For i = 0 To N
-                                    X(i) = 2 * ASin(Lam(2) / Lam(3) * Sin(X(i) / 2 * DegToRad)) * (180 / Math.PI)
+                                    X(i) = 2 * ASin(CrKa1 / FeKa1 * Sin(X(i) / 2 * DTR)) * (180 / Math.PI)
                                 Next i
                                 Alpha1 = CSng(1.936) : Alpha2 = CSng(1.939)
                             End If
@@ -125,17 +125,17 @@ Partial Public Class PowderFileTypes
                         Case 5 'other
                             If iAnodeTypeTo = 0 Then
                                 For i = 0 To N
-                                    X(i) = 2 * ASin(Lam(0) / CDbl(lAnodeTypeFromOther) * Sin(X(i) / 2 * DegToRad)) * (180 / Math.PI)
+                                    X(i) = 2 * ASin(CuKa1 / CDbl(lAnodeTypeFromOther) * Sin(X(i) / 2 * DTR)) * (180 / Math.PI)
                                 Next i
                                 Alpha1 = CSng(0) : Alpha2 = CSng(0) : Ratio = CSng(1)
                             ElseIf iAnodeTypeTo = 1 Then
                                 For i = 0 To N
-                                    X(i) = 2 * ASin(Lam(1) / CDbl(lAnodeTypeFromOther) * Sin(X(i) / 2 * DegToRad)) * (180 / Math.PI)
+                                    X(i) = 2 * ASin(CoKa1 / CDbl(lAnodeTypeFromOther) * Sin(X(i) / 2 * DTR)) * (180 / Math.PI)
                                 Next i
                                 Alpha1 = CSng(0) : Alpha2 = CSng(0)
                             ElseIf iAnodeTypeTo = 2 Then
                                 For i = 0 To N
-                                    X(i) = 2 * ASin(Lam(2) / CDbl(lAnodeTypeFromOther) * Sin(X(i) / 2 * DegToRad)) * (180 / Math.PI)
+                                    X(i) = 2 * ASin(CrKa1 / CDbl(lAnodeTypeFromOther) * Sin(X(i) / 2 * DTR)) * (180 / Math.PI)
                                 Next i
                                 Alpha1 = CSng(0) : Alpha2 = CSng(0)
                             End If
@@ -160,8 +160,8 @@ Partial Public Class PowderFileTypes
                         E2 = E2 + St2(i)
                     Next i
                     LStep = E2 / St2.Length
-                    XN = FillRange(LStart, LStop, LStep, N2)
-                    X01 = Data1DType.Trim.TrimFS(X, X0, N, XN, N2)
+                    XN = dataLib.createX0data(LStart, LStop, LStep, N2)
+                    X01 = dataLib.CSplineAFunc(X, X0, N + 1, XN, N2)
 
                     If LPCorrection Then
                         Dim CorrectionOriginal(), Correctiontemp() As Double
@@ -223,26 +223,27 @@ Partial Public Class PowderFileTypes
                             letme = True 'konec
                             Exit Do
                         End If
-                        S1 = S1 + FormatNumbers.FormatFun(1, 12, Y(i2))
+                        S1 = S1 + FormHeader(12, 1, Y(i2))
                         i2 = i2 + 1
                         i1 = i1 + 1
                     Loop While i1 <= 7
                     If i2 > maxel Then
-                        WriteString(sw, S1)
+                        sw.Write(S1)
                         ' The line with the last value is padded with 9 - i1 tabs.
                         For i3 = 1 To (8 - (i1 * 1 - 1))
-                            WriteString(sw, vbTab)
+                            sw.Write(vbTab)
                         Next i3
-                        WriteString(sw, vbCrLf)
+                        sw.Write(vbCrLf)
+                        letme = True
                     Else
-                        WriteString(sw, S1 + vbCrLf)
+                        sw.Write(S1 + vbCrLf)
                         S1 = ""
                     End If
                 Loop
-                CloseStreamWriter(sw)
+                sw.Close()
             Catch ex As Exception
                 If sh = ShowErrors.ShowErr Then
-                    MsgBox(FromExceptionToString.ExceptToStrTraceIgnore(ex), vbOKOnly + vbCritical + vbDefaultButton2)
+                    MsgBox(ex.Message, vbOKOnly + vbCritical + vbDefaultButton2)
                 End If
                 Return FromObjectToFileTYPE.ErrorS
             End Try

@@ -21,8 +21,8 @@ Partial Public Class PowderFileTypes
         ' The first two header lines are joined so that both can be searched for the start and
         ' step numbers.
         s = s & myReader.ReadLine   'instname instrument amd file name
-        LStart = FirstNumFromString(s, StringBlobReader.ReadString(13375), ChrW(NumericBlobReader.ReadInt32(19600))) / CDec(NumericBlobReader.ReadInt32(19604))
-        LStep = FirstNumFromString(s, StringBlobReader.ReadString(13375), ChrW(NumericBlobReader.ReadInt32(19608))) / CDec(NumericBlobReader.ReadInt32(19612))
+        LStart = ReturnFirstValueFromString(s, StringBlobReader.ReadString(13375), ChrW(NumericBlobReader.ReadInt32(19600))) / CDec(NumericBlobReader.ReadInt32(19604))
+        LStep = ReturnFirstValueFromString(s, StringBlobReader.ReadString(13375), ChrW(NumericBlobReader.ReadInt32(19608))) / CDec(NumericBlobReader.ReadInt32(19612))
         Alpha1 = NumericBlobReader.ReadSingle(19616)
         Alpha2 = NumericBlobReader.ReadSingle(19620)
         Ratio = NumericBlobReader.ReadSingle(19624)
@@ -30,7 +30,7 @@ Partial Public Class PowderFileTypes
         ' Intensities are read starting from the line after the header.
         s = myReader.ReadLine
         'Read the array values one per line  (eg 13.12800)
-        If Not GetListOfValues(s, Y) Then
+        If Not CutStringIntoIntegers(s, Y) Then
           myReader.Close()
           FromFileToObject = LoadResults.FailedSelf
           Return FromFileToObject

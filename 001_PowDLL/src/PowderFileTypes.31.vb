@@ -19,7 +19,7 @@ Partial Public Class PowderFileTypes
                 Dim OldStop As Decimal = LStop
                 Dim OldStep As Decimal = LStep
                 Dim i As Integer
-                Dim LastIndex As Integer = Intensities.GetUpperBound(0)
+                Dim LastIndex As Integer = Me.Y.GetUpperBound(0)
                 Lc = OldStart
                 Dim X2(), Y3() As Double
                 Dim Ylen, ylen2 As Integer
@@ -36,15 +36,15 @@ Partial Public Class PowderFileTypes
                     X0(i) = CDbl(Lc)
                     Lc = Lc + OldStep
                     ReDim Preserve Y(i)
-                    Y(i) = CDbl(Intensities(i))
+                    Y(i) = CDbl(Me.Y(i))
                 Next
                 If Transform = True Then
                     ' A zero or negative xmin, xmax or DeltaX keeps the old start, stop or step.
                     If xmin > 0 Then LStart = CDec(xmin) Else LStart = OldStart
                     If xmax > 0 Then LStop = CDec(xmax) Else LStop = OldStop
                     If DeltaX > 0 Then LStep = CDec(DeltaX) Else LStep = OldStep
-                    X2 = xaxis(CDbl(LStart), CDbl(LStop), CDbl(LStep), CX)
-                    Y3 = xstepen(X, Y, LastIndex, X2, CX)
+                    X2 = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), CX)
+                    Y3 = dataLib.CSplineAFunc(X, Y, LastIndex + 1, X2, CX)
                     For i = 0 To CX - 1
                         ' PolyLinear takes the absolute value. Polynomial floors with Int, so -2.5
                         ' becomes -3. Other interpolation types are left as interpolated.
@@ -61,9 +61,9 @@ Partial Public Class PowderFileTypes
                         X(i) = X2(i)
                     Next
 
-                    Intensities = New Decimal(CX - 1) {}
+                    Me.Y = New Decimal(CX - 1) {}
                     For i = 0 To CX - 1
-                        Intensities(i) = CDec(Y3(i))
+                        Me.Y(i) = CDec(Y3(i))
                     Next
 
                 End If
@@ -77,94 +77,94 @@ Partial Public Class PowderFileTypes
                         Case AnodeType.CuAno
                             If (iAnodeTypeTo = AnodeType.FeAno) Then
                                 For i = 0 To LastIndex
-                                    X(i) = 2.0# * Math.Asin(CDbl(CuKb_Fe) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                    X(i) = 2.0# * Math.Asin(CDbl(FeKa1 / CuKa1) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
                                 Next
-                                Alpha1 = CuKa1_5_Fe
-                                Alpha2 = CuKa2_5_Fe
+                                Alpha1 = FeKa1
+                                Alpha2 = FeKa2
 
                             ElseIf (iAnodeTypeTo = AnodeType.MoAno) Then
                                 For i = 0 To LastIndex
-                                    X(i) = 2.0# * Math.Asin(CDbl(CuKb_Mo) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                    X(i) = 2.0# * Math.Asin(CDbl(MoKa1 / CuKa1) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
                                 Next
-                                Alpha1 = CuKa1_Mo
-                                Alpha2 = CuKa2_Mo
+                                Alpha1 = MoKa1
+                                Alpha2 = MoKa2
 
                             End If
 
                         Case AnodeType.FeAno
                             If (iAnodeTypeTo = AnodeType.CuAno) Then
                                 For i = 0 To LastIndex
-                                    X(i) = 2.0# * Math.Asin(CDbl(FeKb_Cu) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                    X(i) = 2.0# * Math.Asin(CDbl(CuKa1 / FeKa1) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
                                 Next
-                                Alpha1 = FeKa1_Cu
-                                Alpha2 = FeKa2_Cu
-                                Ratio = Fe2Cu
+                                Alpha1 = CuKa1
+                                Alpha2 = CuKa2
+                                Ratio = KaRatio
                             ElseIf (iAnodeTypeTo = AnodeType.MoAno) Then
                                 For i = 0 To LastIndex
-                                    X(i) = 2.0# * Math.Asin(CDbl(FeKb_Mo) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                    X(i) = 2.0# * Math.Asin(CDbl(MoKa1 / FeKa1) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
                                 Next
-                                Alpha1 = FeKa1_Mo
-                                Alpha2 = FeKa2_Mo
+                                Alpha1 = MoKa1
+                                Alpha2 = MoKa2
                             End If
                         Case AnodeType.MoAno
                             If (iAnodeTypeTo = AnodeType.CuAno) Then
                                 For i = 0 To LastIndex
-                                    X(i) = 2.0# * Math.Asin(CDbl(MoKb_Cu) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                    X(i) = 2.0# * Math.Asin(CDbl(CuKa1 / MoKa1) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
                                 Next
-                                Alpha1 = MoKa1_Cu
-                                Alpha2 = MoKa2_Cu
-                                Ratio = Mo2Cu
+                                Alpha1 = CuKa1
+                                Alpha2 = CuKa2
+                                Ratio = KaRatio
                             ElseIf (iAnodeTypeTo = AnodeType.FeAno) Then
                                 For i = 0 To LastIndex
-                                    X(i) = 2.0# * Math.Asin(CDbl(MoKb_Fe) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                    X(i) = 2.0# * Math.Asin(CDbl(FeKa1 / MoKa1) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
                                 Next
-                                Alpha1 = MoKa1_Fe
-                                Alpha2 = MoKa2_Fe
+                                Alpha1 = FeKa1
+                                Alpha2 = FeKa2
                             End If
                         Case AnodeType.CoAno
                             If (iAnodeTypeTo = AnodeType.CuAno) Then
                                 For i = 0 To LastIndex
-                                    X(i) = 2.0# * Math.Asin(CDbl(CoKb_Cu) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                    X(i) = 2.0# * Math.Asin(CDbl(CuKa1 / CoKa1) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
                                 Next
-                                Alpha1 = CoKa1_Cu
-                                Alpha2 = CoKa2_Cu
-                                Ratio = Co2Cu
+                                Alpha1 = CuKa1
+                                Alpha2 = CuKa2
+                                Ratio = KaRatio
                             ElseIf (iAnodeTypeTo = AnodeType.FeAno) Then
                                 For i = 0 To LastIndex
-                                    X(i) = 2.0# * Math.Asin(CDbl(CoKb_Fe) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                    X(i) = 2.0# * Math.Asin(CDbl(FeKa1 / CoKa1) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
                                 Next
-                                Alpha1 = CoKa1_Fe
-                                Alpha2 = CoKa2_Fe
+                                Alpha1 = FeKa1
+                                Alpha2 = FeKa2
                             ElseIf (iAnodeTypeTo = AnodeType.MoAno) Then
                                 For i = 0 To LastIndex
-                                    X(i) = 2.0# * Math.Asin(CDbl(CoKb_Mo) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                    X(i) = 2.0# * Math.Asin(CDbl(MoKa1 / CoKa1) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
                                 Next
-                                Alpha1 = CoKa1_Mo
-                                Alpha2 = CoKa2_Mo
+                                Alpha1 = MoKa1
+                                Alpha2 = MoKa2
                             End If
 
-                        ' Here k is further divided by lAnodeTypeFromOther, so that value must not
+                        ' Here k is the target wavelength divided by lAnodeTypeFromOther, so that value must not
                         ' be zero.
                         Case AnodeType.OtherAno
                             If (iAnodeTypeTo = AnodeType.CuAno) Then
                                 For i = 0 To LastIndex
-                                    X(i) = 2.0# * Math.Asin(CDbl(CuKb_Fe) / CDbl(lAnodeTypeFromOther) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                    X(i) = 2.0# * Math.Asin(CDbl(CuKa1) / CDbl(lAnodeTypeFromOther) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
                                 Next
-                                Alpha1 = CuKa1_5_Fe
-                                Alpha2 = CuKa2_5_Fe
-                                Ratio = Fe2Cu
+                                Alpha1 = CuKa1
+                                Alpha2 = CuKa2
+                                Ratio = KaRatio
                             ElseIf (iAnodeTypeTo = AnodeType.FeAno) Then
                                 For i = 0 To LastIndex
-                                    X(i) = 2.0# * Math.Asin(CDbl(FeKb_Cu) / CDbl(lAnodeTypeFromOther) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                    X(i) = 2.0# * Math.Asin(CDbl(FeKa1) / CDbl(lAnodeTypeFromOther) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
                                 Next
-                                Alpha1 = FeKa1_Cu
-                                Alpha2 = FeKa2_Cu
+                                Alpha1 = FeKa1
+                                Alpha2 = FeKa2
                             ElseIf (iAnodeTypeTo = AnodeType.MoAno) Then
                                 For i = 0 To LastIndex
-                                    X(i) = 2.0# * Math.Asin(CDbl(FeKb_Cu) / CDbl(lAnodeTypeFromOther) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                    X(i) = 2.0# * Math.Asin(CDbl(MoKa1) / CDbl(lAnodeTypeFromOther) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
                                 Next
-                                Alpha1 = MoKa1_Cu
-                                Alpha2 = MoKa2_Cu
+                                Alpha1 = MoKa1
+                                Alpha2 = MoKa2
                             End If
                     End Select
                     ' The converted angles are no longer evenly spaced, so the new step is the
@@ -189,8 +189,8 @@ Partial Public Class PowderFileTypes
                     LStep = sumdiff / CDec(diffs.Length)
                     ' The converted pattern is resampled back onto an even grid, because the file
                     ' header holds only a start and a step.
-                    X2 = xaxis(CDbl(LStart), CDbl(LStop), CDbl(LStep), CX)
-                    Y3 = xstepen(X, Y, LastIndex, X2, CX)
+                    X2 = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), CX)
+                    Y3 = dataLib.CSplineAFunc(X, Y, LastIndex + 1, X2, CX)
                     If LPCorrection = True Then
                         For i = 0 To LastIndex
                             ReDim Preserve Y4(i)
@@ -202,25 +202,25 @@ Partial Public Class PowderFileTypes
                             Y3(i) = Y3(i) * (Y5(i) / Y4(i))
                         Next
                     End If
-                    ReDim Intensities(LastIndex)
+                    ReDim Me.Y(LastIndex)
                     For i = 0 To LastIndex
-                        Intensities(i) = CDec(Y3(i))
+                        Me.Y(i) = CDec(Y3(i))
                     Next
 
                 End If
                 ' COUNTS2CPS divides by the time per step, so 120 counts at 2 s give 60.
                 ' CPS2COUNTS multiplies. If both flags are set, both run and cancel out.
                 If TimePerStep <> 1.0F Then
-                    For j As Integer = 0 To Intensities.GetUpperBound(0)
+                    For j As Integer = 0 To Me.Y.GetUpperBound(0)
                         If COUNTS2CPS Then
-                            Intensities(j) = CDec(CDbl(Intensities(j)) / TimePerStep)
+                            Me.Y(j) = CDec(CDbl(Me.Y(j)) / TimePerStep)
                         End If
                         If CPS2COUNTS Then
-                            Intensities(j) = CDec(CDbl(Intensities(j)) * TimePerStep)
+                            Me.Y(j) = CDec(CDbl(Me.Y(j)) * TimePerStep)
                         End If
                     Next
                 End If
-                Ylen = Intensities.Length
+                Ylen = Me.Y.Length
                 ' CInt rounds half to even, so Ylen = 3 gives 3.75, which becomes 4.
                 ylen2 = CInt((Ylen * 10) / 8)
                 If Ylen > (ylen2 * 8) Then ylen2 = ylen2 + 1
@@ -230,11 +230,11 @@ Partial Public Class PowderFileTypes
                 sd.WriteLine("" & Ylen & " " & ylen2 & "  4 4 5 0.0 " & Format(LStart * 100, "0.0000") & " " & Format(LStep * 100, "0.0000") & "  100.0  CPS")
                 Hasonloksagbanvan = False
 
-                maxi = Intensities.GetUpperBound(0)
+                maxi = Me.Y.GetUpperBound(0)
                 a = 0
                 st = String.Empty
                 ' Each pass appends up to nine intensity/ESD pairs. tmpPIN_ESD_list must have at
-                ' least as many entries as Intensities.
+                ' least as many entries as Me.Y.
                 While (Hasonloksagbanvan = False)
                     For c = 0 To 8
                         If a > maxi Then
@@ -242,7 +242,7 @@ Partial Public Class PowderFileTypes
                             Exit For
                         End If
 
-                        st = st & fmt(5, 4, Intensities(a)) & fmt(5, 4, CDec(tmpPIN_ESD_list(a)))
+                        st = st & FormHeader(5, 4, Me.Y(a)) & FormHeader(5, 4, CDec(tmpPIN_ESD_list(a)))
                         a = a + 1
                     Next
                     If (a > maxi) Then

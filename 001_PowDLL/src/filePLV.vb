@@ -9,7 +9,7 @@ Partial Public Class PowderFileTypes
         ''' <remarks>Possible return values: BMF_NoError, BMF_IOError</remarks>
         Public Function FromObjectToFile(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
 
-            Call CheckAlpha12Ratio(Alpha1, Alpha2, Ratio, PowderFileTypes.DefaultAlpha1, PowderFileTypes.DefaultAlpha2, PowderFileTypes.DefaultRatio)
+            Call SetValues(Alpha1, Alpha2, Ratio, PowderFileTypes.DefaultAlpha1, PowderFileTypes.DefaultAlpha2, PowderFileTypes.DefaultRatio)
             Try
                 Dim sw As IO.StreamWriter = IO.File.CreateText(Fname)
 
@@ -66,17 +66,17 @@ Partial Public Class PowderFileTypes
                         End If
 
                         ' numpunti is read after this call as the point count of the new grid.
-                        vtwotheta = ConvScale(CDbl(LStart), CDbl(LStop), CDbl(LStep), numpunti)
+                        vtwotheta = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), numpunti)
                         ' Counts are resampled from the original angles onto the new grid before
                         ' any other conversion.
-                        vcounts = ConvData(vtwothetatmp, vcountstmp, j, vtwotheta, numpunti)
+                        vcounts = dataLib.CSplineAFunc(vtwothetatmp, vcountstmp, j + 1, vtwotheta, numpunti)
 
                         ' Types other than XRD and Gamma leave the counts unchanged.
                         For i = 0 To numpunti - 1
                             If itype = XRD Then
-                                vcounts(i) = Conv_Tth2X(vcounts(i))
+                                vcounts(i) = Math.Sqrt(vcounts(i))
                             ElseIf itype = Gamma Then
-                                vcounts(i) = Conv_Tth2G(vcounts(i))
+                                vcounts(i) = Math.Log10(vcounts(i))
                             Else
                                 vcounts(i) = vcounts(i)
                             End If
@@ -110,68 +110,68 @@ Partial Public Class PowderFileTypes
                                     ' 1, Math.Asin returns NaN.
                                     vtwothetatmp(i) = 2.0 * Math.Asin(CoKa1 / CuKa1 * Math.Sin(vtwothetatmp(i) / 2.0 * (Math.PI / 180.0))) * (180.0 / Math.PI)
                                 Next
-                                Alpha1 = coKa12
-                                Alpha2 = coKa22
+                                Alpha1 = CoKa1
+                                Alpha2 = CoKa2
 
                             ElseIf iAnodeTypeTo = PowderFileTypes.cAnodeId.Fe Then
                                 For i = 0 To j
                                     vtwothetatmp(i) = 2.0 * Math.Asin(FeKa1 / CuKa1 * Math.Sin(vtwothetatmp(i) / 2.0 * (Math.PI / 180.0))) * (180.0 / Math.PI)
                                 Next
-                                Alpha1 = feKa12
-                                Alpha2 = feKa22
+                                Alpha1 = FeKa1
+                                Alpha2 = FeKa2
                             End If
                         Case PowderFileTypes.cAnodeId.Co
                             If iAnodeTypeTo = PowderFileTypes.cAnodeId.Cu Then
                                 For i = 0 To j
                                     vtwothetatmp(i) = 2.0 * Math.Asin(CuKa1 / CoKa1 * Math.Sin(vtwothetatmp(i) / 2.0 * (Math.PI / 180.0))) * (180.0 / Math.PI)
                                 Next
-                                Alpha1 = CuKa12
-                                Alpha2 = CuKa22
+                                Alpha1 = CuKa1
+                                Alpha2 = CuKa2
                                 ' Ratio is reset only when the target is Cu. Other targets keep
                                 ' the current Ratio.
-                                Ratio = cuRatio
+                                Ratio = KaRatio
                             ElseIf iAnodeTypeTo = PowderFileTypes.cAnodeId.Fe Then
                                 For i = 0 To j
                                     vtwothetatmp(i) = 2.0 * Math.Asin(FeKa1 / CoKa1 * Math.Sin(vtwothetatmp(i) / 2.0 * (Math.PI / 180.0))) * (180.0 / Math.PI)
                                 Next
-                                Alpha1 = feKa12
-                                Alpha2 = feKa22
+                                Alpha1 = FeKa1
+                                Alpha2 = FeKa2
                             End If
                         Case PowderFileTypes.cAnodeId.Fe
                             If iAnodeTypeTo = PowderFileTypes.cAnodeId.Cu Then
                                 For i = 0 To j
                                     vtwothetatmp(i) = 2.0 * Math.Asin(CuKa1 / FeKa1 * Math.Sin(vtwothetatmp(i) / 2.0 * (Math.PI / 180.0))) * (180.0 / Math.PI)
                                 Next
-                                Alpha1 = CuKa12
-                                Alpha2 = CuKa22
-                                Ratio = cuRatio
+                                Alpha1 = CuKa1
+                                Alpha2 = CuKa2
+                                Ratio = KaRatio
                             ElseIf iAnodeTypeTo = PowderFileTypes.cAnodeId.Co Then
                                 For i = 0 To j
                                     vtwothetatmp(i) = 2.0 * Math.Asin(CoKa1 / FeKa1 * Math.Sin(vtwothetatmp(i) / 2.0 * (Math.PI / 180.0))) * (180.0 / Math.PI)
                                 Next
-                                Alpha1 = coKa12
-                                Alpha2 = coKa22
+                                Alpha1 = CoKa1
+                                Alpha2 = CoKa2
                             End If
                         Case PowderFileTypes.cAnodeId.Mo
                             If iAnodeTypeTo = PowderFileTypes.cAnodeId.Cu Then
                                 For i = 0 To j
                                     vtwothetatmp(i) = 2.0 * Math.Asin(CuKa1 / MoKa1 * Math.Sin(vtwothetatmp(i) / 2.0 * (Math.PI / 180.0))) * (180.0 / Math.PI)
                                 Next
-                                Alpha1 = CuKa12
-                                Alpha2 = CuKa22
-                                Ratio = cuRatio
+                                Alpha1 = CuKa1
+                                Alpha2 = CuKa2
+                                Ratio = KaRatio
                             ElseIf iAnodeTypeTo = PowderFileTypes.cAnodeId.Co Then
                                 For i = 0 To j
                                     vtwothetatmp(i) = 2.0 * Math.Asin(CoKa1 / MoKa1 * Math.Sin(vtwothetatmp(i) / 2.0 * (Math.PI / 180.0))) * (180.0 / Math.PI)
                                 Next
-                                Alpha1 = coKa12
-                                Alpha2 = coKa22
+                                Alpha1 = CoKa1
+                                Alpha2 = CoKa2
                             ElseIf iAnodeTypeTo = PowderFileTypes.cAnodeId.Fe Then
                                 For i = 0 To j
                                     vtwothetatmp(i) = 2.0 * Math.Asin(FeKa1 / MoKa1 * Math.Sin(vtwothetatmp(i) / 2.0 * (Math.PI / 180.0))) * (180.0 / Math.PI)
                                 Next
-                                Alpha1 = feKa12
-                                Alpha2 = feKa22
+                                Alpha1 = FeKa1
+                                Alpha2 = FeKa2
                             End If
                         Case PowderFileTypes.cAnodeId.OtherScat
                             If iAnodeTypeTo = PowderFileTypes.cAnodeId.Cu Then
@@ -180,21 +180,21 @@ Partial Public Class PowderFileTypes
                                     ' lAnodeTypeFromOther instead of a fixed constant.
                                     vtwothetatmp(i) = 2.0 * Math.Asin(CuKa1 / CDbl(lAnodeTypeFromOther) * Math.Sin(vtwothetatmp(i) / 2.0 * (Math.PI / 180.0))) * (180.0 / Math.PI)
                                 Next
-                                Alpha1 = CuKa12
-                                Alpha2 = CuKa22
-                                Ratio = cuRatio
+                                Alpha1 = CuKa1
+                                Alpha2 = CuKa2
+                                Ratio = KaRatio
                             ElseIf iAnodeTypeTo = PowderFileTypes.cAnodeId.Co Then
                                 For i = 0 To j
                                     vtwothetatmp(i) = 2.0 * Math.Asin(CoKa1 / CDbl(lAnodeTypeFromOther) * Math.Sin(vtwothetatmp(i) / 2.0 * (Math.PI / 180.0))) * (180.0 / Math.PI)
                                 Next
-                                Alpha1 = coKa12
-                                Alpha2 = CoKa22
+                                Alpha1 = CoKa1
+                                Alpha2 = CoKa2
                             ElseIf iAnodeTypeTo = PowderFileTypes.cAnodeId.Fe Then
                                 For i = 0 To j
                                     vtwothetatmp(i) = 2.0 * Math.Asin(FeKa1 / CDbl(lAnodeTypeFromOther) * Math.Sin(vtwothetatmp(i) / 2.0 * (Math.PI / 180.0))) * (180.0 / Math.PI)
                                 Next
-                                Alpha1 = feKa12
-                                Alpha2 = FeKa22
+                                Alpha1 = FeKa1
+                                Alpha2 = FeKa2
                             End If
                     End Select
                     ' The converted angles are no longer evenly spaced, because asin is not
@@ -225,9 +225,9 @@ Partial Public Class PowderFileTypes
                     LStep = ldoubletmp / arrtmp.Length
 
                     'Preparo le x con step costante
-                    vtwotheta = ConvScale(CDbl(LStart), CDbl(LStop), CDbl(LStep), numpunti)
+                    vtwotheta = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), numpunti)
                     'Faccio la conversione dei vecchi conteggi ai nuovi 2theta con step costante
-                    vcounts = ConvData(vtwothetatmp, vcountstmp, j, vtwotheta, numpunti)
+                    vcounts = dataLib.CSplineAFunc(vtwothetatmp, vcountstmp, j + 1, vtwotheta, numpunti)
 
                     'Lorentz-polarization correction
                     If LPCorrection Then
@@ -266,7 +266,7 @@ Partial Public Class PowderFileTypes
                 End If
 
 
-                l_vote = VOTE & " " & PowderFileTypes.VersionID & vbCrLf & Fname & vbCrLf & "project = " & Chr(34) & "Prefereed Orientation Correction" & Chr(34) & vbCrLf & _
+                l_vote = SaxsPLV & " " & PowderFileTypes.VersionID & vbCrLf & Fname & vbCrLf & "project = " & Chr(34) & "Prefereed Orientation Correction" & Chr(34) & vbCrLf & _
                          "PreferredOrientationCorrection = " & Chr(34) & Now.ToString("yyyy-MM-dd HH:mm:ss") & Chr(34) & vbCrLf & "FrV = " & Chr(34) & _
                          Now.ToString("yyyy-MM-dd HH:mm:ss") & Chr(34) & vbCrLf & _
                          "start = " & Format(LStart, "0.00000") & " eV" & vbCrLf & "stop = " & Format(LStop, "0.00000") & " eV" & vbCrLf & "step = " & Format(LStep, "0.00000") & " eV" & vbCrLf & _
