@@ -253,6 +253,7 @@ Partial Public Class PowderFileTypes
                             sd.Write(" ")
                         Next
                         sd.Write("")
+                        Hasonloksagbanvan = True
                     Else
                         ' Write adds no line breaks, so successive passes are concatenated.
                         sd.Write(st & "")
