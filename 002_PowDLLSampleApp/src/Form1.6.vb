@@ -6,7 +6,6 @@ Imports PowDLL
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
     Private Shared MainFormWidth As Integer
-    Public Shared Property GlobalForm() As Form1
 
     ''' <summary>
     ''' Each branch ends with Exit Sub. Without it, the second If would see the item just unchecked
