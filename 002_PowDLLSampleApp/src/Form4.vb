@@ -29,16 +29,11 @@ Public Class Form4
 
     ''' <summary>
     ''' Stores the factors of energy = channel * A + B, which the batch conversion of edx and cin
-    ''' files passes to the library. Text that is not a number keeps the form open.
+    ''' files passes to the library.
     ''' </summary>
     Private Sub btnEdxOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEdxOK.Click
-        Dim A, B As Decimal
-        If Not (Decimal.TryParse(txtEdxA.Text, A) And Decimal.TryParse(txtEdxB.Text, B)) Then
-            MsgBox("A and B must be numbers")
-            Exit Sub
-        End If
-        Form1.ChannelA = A
-        Form1.ChannelB = B
+        Form1.ChannelA = txtEdxA.Text
+        Form1.ChannelB = txtEdxB.Text
         Me.Close()
     End Sub
 
