@@ -178,10 +178,11 @@ Public Class C1Chart
 
     ''' <summary>The drawn line nearest to a client point inside the plot, within 5 pixels, and the
     ''' nearer data point of that line's segment. False (and -1, -1) when no line is that close.</summary>
-    Friend Function NearestSeries(x As Integer, y As Integer, ByRef seriesIndex As Integer, ByRef pointIndex As Integer) As Boolean
-        seriesIndex = -1 : pointIndex = -1
+    ''' <summary>The drawn line nearest to (x, y) inside the plot, and its distance in pixels.</summary>
+    Friend Function NearestSeries(x As Integer, y As Integer, ByRef seriesIndex As Integer, ByRef distance As Integer) As Boolean
+        seriesIndex = -1 : distance = -1
         If _plot.IsEmpty OrElse x < _plot.Left OrElse x > _plot.Right OrElse y < _plot.Top OrElse y > _plot.Bottom Then Return False
-        Dim best As Double = 5
+        Dim best As Double = Double.MaxValue
         Dim list = Series()
         For si = 0 To list.Count - 1
             Dim s = list(si)
@@ -196,7 +197,7 @@ Public Class C1Chart
                 If d <= best Then
                     best = d
                     seriesIndex = si
-                    pointIndex = If(t > 0.5, i + 1, i)
+                    distance = CInt(Math.Round(d))
                 End If
             Next
         Next
@@ -335,8 +336,8 @@ Public Class ChartGroup
 
     Public ReadOnly Property ChartData As ChartData
 
-    Public Function CoordToSeriesIndex(x As Integer, y As Integer, element As PlotElementEnum, ByRef seriesIndex As Integer, ByRef pointIndex As Integer) As Boolean
-        Return _owner.NearestSeries(x, y, seriesIndex, pointIndex)
+    Public Function CoordToSeriesIndex(x As Integer, y As Integer, element As PlotElementEnum, ByRef seriesIndex As Integer, ByRef distance As Integer) As Boolean
+        Return _owner.NearestSeries(x, y, seriesIndex, distance)
     End Function
 
     Public Function CoordToDataCoord(x As Integer, y As Integer, ByRef dataX As Single, ByRef dataY As Single) As Boolean
