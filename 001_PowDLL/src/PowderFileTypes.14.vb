@@ -21,7 +21,7 @@ Partial Public Class PowderFileTypes
                 ' The whole file is read as one flat list of alternating x, y values. Fewer than
                 ' three values makes the index below throw, which is reported as
                 ' ExceptionInGeneral.
-                If Not ReadNextLineInto1dArray(sIn.ReadToEnd(), yTempHolderForMultChannels) Then
+                If Not CutStringIntoIntegers(sIn.ReadToEnd(), yTempHolderForMultChannels) Then
                     sIn.Close()
                     Return PowderError.SinCouldNotReadNextLineAsSingle
                 End If
@@ -89,7 +89,7 @@ Partial Public Class PowderFileTypes
             Dim yTempHolderForMultChannels() As Decimal
             Try
                 sIn = New StreamReader(Fname)
-                If Not ReadNextLineInto1dArray(sIn.ReadToEnd(), yTempHolderForMultChannels) Then
+                If Not CutStringIntoIntegers(sIn.ReadToEnd(), yTempHolderForMultChannels) Then
                     sIn.Close()
                     Return PowderError.SinCouldNotReadNextLineAsSingle
                 End If
@@ -154,7 +154,7 @@ Partial Public Class PowderFileTypes
                 ' The first line must hold start, step and stop in that order. Unlike CIN and EDX,
                 ' the step is read here, not derived.
                 Dim HoldInArray(2) As Decimal
-                If Not ReadNextLineInto1dArray(sIn.ReadLine(), HoldInArray) Then
+                If Not CutStringIntoIntegers(sIn.ReadLine(), HoldInArray) Then
                     sIn.Close()
                     Return PowderError.SinCouldNotReadNextLineAsSingle
                 End If
@@ -167,7 +167,7 @@ Partial Public Class PowderFileTypes
                 Ratio = 1.0F
                 ' Everything after the header line is read as sample values only, with no x
                 ' column.
-                If Not ReadNextLineInto1dArray(sIn.ReadToEnd(), Samples) Then
+                If Not CutStringIntoIntegers(sIn.ReadToEnd(), Samples) Then
                     sIn.Close()
                     Return PowderError.SinCouldNotReadNextLineAsSingle
                 End If

@@ -18,7 +18,7 @@ Partial Public Class PowderFileTypes
                 Dim stepx As Decimal = LStep
                 ' The loops below run 0 To icount, so icount is used as the last index of Samples,
                 ' not as its count.
-                Dim icount = CheckEqualLengths(Samples)
+                Dim icount = UBound(Samples)
                 ' second is Decimal, so repeated adding of the step keeps decimal steps exact. For
                 ' example, start 5 and step 0.02 give xsfak(3) = 5.06 with no binary drift.
                 second = start
@@ -55,18 +55,18 @@ Partial Public Class PowderFileTypes
                         LStep = stepx
                     End If
                     '
-                    newy = Linspace(LStart, LStop, LStep, numelements)
+                    newy = dataLib.createX0data(LStart, LStop, LStep, numelements)
                     ' Here newy holds the new angle grid and newx the intensities resampled onto
                     ' it.
-                    newx = ResampleY(ysfak, yorig, icount, newy, numelements) ' resample y-values
+                    newx = dataLib.CSplineAFunc(ysfak, yorig, icount + 1, newy, numelements) ' resample y-values
 
                     ' any transform?
                     For j = 0 To numelements - 1
                         Select Case itype
                             Case PowderFileTypes.TransformType.aaXRD
-                                newx(j) = fwhm2aa(newx(j))
+                                newx(j) = Sqrt(newx(j))
                             Case PowderFileTypes.TransformType.d
-                                newx(j) = aa2d(newx(j))
+                                newx(j) = Log10(newx(j))
                             ' Any other itype leaves the resampled intensities unchanged.
                             Case Else
                                 newx(j) = newx(j)
@@ -190,19 +190,19 @@ Partial Public Class PowderFileTypes
                     For j = icount To 2 Step -1
                         step2(j) = CDec(ysfak(j) - ysfak(j - 1))
                     Next
-                    Dim nnn = getLength(step2, 1)
+                    Dim nnn = step2.GetLength(0)
                     For j = 2 To nnn
                         step2(j - 1) = step2(j)
                     Next
-                    ReDim Preserve step2(getLength(step2, 1) - 1)
+                    ReDim Preserve step2(step2.GetLength(0) - 1)
                     Dim asum As Decimal = 0
                     For j = 0 To step2.Length - 1
                         asum += step2(j)
                     Next
                     LStep = asum / step2.Length
                     ' resample the newy in the new regime
-                    newy = Linspace(LStart, LStop, LStep, numelements)
-                    newx = ResampleY(ysfak, yorig, icount, newy, numelements) ' resample y-values
+                    newy = dataLib.createX0data(LStart, LStop, LStep, numelements)
+                    newx = dataLib.CSplineAFunc(ysfak, yorig, icount + 1, newy, numelements) ' resample y-values
                     ' if the LPCorrection is on, then remove this correction
                     If LPCorrection = True Then
                         Dim lpOld(), lpNew() As Double
@@ -223,7 +223,7 @@ Partial Public Class PowderFileTypes
                 ' A TimePerStep of zero skips the conversion and avoids dividing by zero. If both
                 ' flags are set, each value is divided and then multiplied again.
                 If TimePerStep <> 0 Then
-                    For k As Integer = 0 To CheckEqualLengths(Samples)
+                    For k As Integer = 0 To UBound(Samples)
                         If COUNTS2CPS Then
                             Samples(k) = CDec(Samples(k) / TimePerStep)
                         End If
@@ -237,11 +237,11 @@ Partial Public Class PowderFileTypes
                 xx(0) = LStart
                 xx(1) = LStep
                 xx(2) = LStop
-                sb.Write(fileFormatID(CByte(1), CByte(2), xx) & vbCrLf)
+                sb.Write(FrmDec(xx(0), CByte(2)) & " " & FrmDec(xx(1), CByte(2)) & " " & FrmDec(xx(2), CByte(2)) & vbCrLf)
                 Dim nn As Boolean = False
                 Dim i, ipos, j2 As Integer
                 Dim strout As String = String.Empty
-                i = CheckEqualLengths(Samples)
+                i = UBound(Samples)
                 ipos = 0
                 ' Values go eight to a row, each followed by a space. When the value count is a
                 ' multiple of eight, the last pass writes an empty line.
@@ -252,7 +252,7 @@ Partial Public Class PowderFileTypes
                             nn = True
                             Exit Do
                         End If
-                        strout = strout & fileFormatID(CByte(0), CByte(0), Samples(ipos)) & " "
+                        strout = strout & FrmDec(Samples(ipos), CByte(0)) & " "
                         ipos += 1
                         j2 += 1
                     Loop While j2 <= 7

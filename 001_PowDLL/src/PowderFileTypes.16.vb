@@ -136,7 +136,7 @@ Partial Public Class PowderFileTypes
                                 DefaultCommonStepTime = Single.Parse(XRS.ReadString)
                                 cp = 0
                             ElseIf cp = 11 Then
-                                If StrConversions.StringToNumbers(XRS.ReadString, Y) = False Then
+                                If CutStringIntoIntegers(XRS.ReadString, Y) = False Then
                                     FromFileToObject = CByte(ShowErrors.ShowErr)
                                     Exit Function
                                 End If
@@ -151,7 +151,7 @@ Partial Public Class PowderFileTypes
                                 ' This local Y hides the field, so the positions do not
                                 ' overwrite the intensities. At least two values are needed.
                                 Dim Y As Decimal()
-                                If StrConversions.StringToNumbers(XRS.ReadString, Y) = False Then
+                                If CutStringIntoIntegers(XRS.ReadString, Y) = False Then
                                     FromFileToObject = CByte(ShowErrors.ShowErr)
                                     Exit Function
                                 End If

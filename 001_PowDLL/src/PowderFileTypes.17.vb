@@ -14,8 +14,8 @@ Partial Public Class PowderFileTypes
 
     Private Partial Structure fileXRDML
         ''' <summary>
-        ''' Writes the scan as XRDML. As a side effect it changes LStart, LStop, LStep, YValues,
-        ''' Alpha1, Alpha2 and Ratio on this object. Returns DontShowErr on success and DoShowErr
+        ''' Writes the scan as XRDML. As a side effect it changes LStart, LStop, LStep, Y,
+        ''' Alpha1, Alpha2 and Ratio on this object. Returns DontShowErr on success and ShowErr
         ''' when any exception is caught.
         ''' </summary>
         Public Function FromObjectToFile(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
@@ -29,15 +29,15 @@ Partial Public Class PowderFileTypes
             Dim gSD() As Double
             ' This call sits outside the Try, so an exception here reaches the caller instead of
             ' returning DoShowErr.
-            SetDefaultAlphas(Alpha1, Alpha2, Ratio, DefaultAlpha1, DefaultAlpha2, DefaultRatio)
+            SetValues(Alpha1, Alpha2, Ratio, DefaultAlpha1, DefaultAlpha2, DefaultRatio)
             Try
 
                 Dim lstartT As Decimal = Me.LStart
                 Dim lstopT As Decimal = Me.LStop
                 Dim LStepT As Decimal = Me.LStep
                 ' li is used as the last index, not a count: the loop runs li + 1 times and reads
-                ' YValues(li).
-                Dim li As Integer = GetNoOfData(Me.YValues)
+                ' Y(li).
+                Dim li As Integer = UBound(Me.Y)
                 ' Accumulating in Decimal keeps the grid exact. Start 10 with step 0.02 gives
                 ' 10.02, 10.04, … with no binary rounding drift.
                 Dim ll As Decimal = lstartT
@@ -51,7 +51,7 @@ Partial Public Class PowderFileTypes
                     y(i) = ll
                     ll = ll + LStepT
                     ReDim Preserve w(i)
-                    w(i) = CDbl(Me.YValues(i))
+                    w(i) = CDbl(Me.Y(i))
                 Next
                 ' Resampling onto a constant step. A non-positive xmin, xmax or DeltaX falls back
                 ' to the scan's own start, stop or step. The loops below treat l as the number of
@@ -75,8 +75,8 @@ Partial Public Class PowderFileTypes
                     Else
                         Me.LStep = LStepT
                     End If
-                    xx = ConstantStepScale(CDbl(LStart), CDbl(LStop), CDbl(LStep), l)
-                    yy = LinearInt(x, w, li, xx, l)
+                    xx = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), l)
+                    yy = dataLib.CSplineAFunc(x, w, li + 1, xx, l)
                     For i = 0 To l - 1
                         If itype = 2 Then
                             yy(i) = Math.Sqrt(yy(i))
@@ -90,9 +90,9 @@ Partial Public Class PowderFileTypes
                     For i = 0 To l - 1
                         x(i) = xx(i)
                     Next i
-                    ReDim YValues(l - 1)
+                    ReDim Me.Y(l - 1)
                     For i = 0 To l - 1
-                        YValues(i) = CDec(yy(i))
+                        Me.Y(i) = CDec(yy(i))
                     Next i
 
                 End If
@@ -107,103 +107,103 @@ Partial Public Class PowderFileTypes
                                 Case 1
                                     'select cu2cro
                                     For i = 0 To li
-                                        x(i) = (cKalpha1_Cr / cKalpha2_Cr) * Math.Asin((cKalpha2_Cr / cKalpha1_Cr) * Math.Sin(x(i) / 2 * cRadDeg)) * (360.0 / cRadDeg)
+                                        x(i) = (CrKa1 / CrKa2) * Math.Asin((CrKa2 / CrKa1) * Math.Sin(x(i) / 2 * DTR)) * (2 * RTD)
                                     Next i
-                                    Alpha1 = cKalpha1_Cr
-                                    Alpha2 = cKalpha2_Cr
+                                    Alpha1 = CrKa1
+                                    Alpha2 = CrKa2
                                 Case 2
                                     ' select cu2fe
                                     For i = 0 To li
-                                        x(i) = (cKalpha1_Fe / cKalpha2_Fe * 360.0 / cRadDeg) * Math.Asin((cKalpha2_Fe / cKalpha1_Fe) * Math.Sin(x(i) / 2 * cRadDeg))
+                                        x(i) = (FeKa1 / FeKa2 * 2 * RTD) * Math.Asin((FeKa2 / FeKa1) * Math.Sin(x(i) / 2 * DTR))
                                     Next i
-                                    Alpha1 = cKalpha1_Fe
-                                    Alpha2 = cKalpha2_Fe
+                                    Alpha1 = FeKa1
+                                    Alpha2 = FeKa2
                             End Select
                         Case 1
                             Select Case iAnodeTypeTo
                                 Case 0
                                     ' select cro2cu
                                     For i = 0 To li
-                                        x(i) = (cKalpha1_Cu / cKalpha2_Cu) * Math.Asin((cKalpha2_Cu / cKalpha1_Cu) * Math.Sin(x(i) / 2 * cRadDeg)) * (360.0 / cRadDeg)
+                                        x(i) = (CuKa1 / CuKa2) * Math.Asin((CuKa2 / CuKa1) * Math.Sin(x(i) / 2 * DTR)) * (2 * RTD)
                                     Next i
-                                    Alpha1 = cKalpha1_Cu
-                                    Alpha2 = cKalpha2_Cu
-                                    Ratio = cKalpha2_Cu
+                                    Alpha1 = CuKa1
+                                    Alpha2 = CuKa2
+                                    Ratio = CuKa2
                                 Case 2
                                     ' select cro2fe
                                     For i = 0 To li
-                                        x(i) = (cKalpha1_Fe / cKalpha2_Fe) * Math.Asin((cKalpha2_Fe / cKalpha1_Fe) * Math.Sin(x(i) / 2 * cRadDeg)) * (360.0 / cRadDeg)
+                                        x(i) = (FeKa1 / FeKa2) * Math.Asin((FeKa2 / FeKa1) * Math.Sin(x(i) / 2 * DTR)) * (2 * RTD)
                                     Next i
-                                    Alpha1 = cKalpha1_Fe
-                                    Alpha2 = cKalpha2_Fe
+                                    Alpha1 = FeKa1
+                                    Alpha2 = FeKa2
                             End Select
                         Case 2
                             Select Case iAnodeTypeTo
                                 Case 0
                                     ' select fe2cu
                                     For i = 0 To li
-                                        x(i) = (cKalpha1_Cu / cKalpha2_Cu) * Math.Asin((cKalpha2_Cu / cKalpha1_Cu) * Math.Sin(x(i) / 2 * cRadDeg)) * (360.0 / cRadDeg)
+                                        x(i) = (CuKa1 / CuKa2) * Math.Asin((CuKa2 / CuKa1) * Math.Sin(x(i) / 2 * DTR)) * (2 * RTD)
                                     Next i
-                                    Alpha1 = cKalpha1_Cu
-                                    Alpha2 = cKalpha2_Cu
-                                    Ratio = cKalpha2_Cu
+                                    Alpha1 = CuKa1
+                                    Alpha2 = CuKa2
+                                    Ratio = CuKa2
                                 Case 1
                                     ' select fe2cro
                                     For i = 0 To li
-                                        x(i) = (cKalpha1_Cr / cKalpha2_Cr) * Math.Asin((cKalpha2_Cr / cKalpha1_Cr) * Math.Sin(x(i) / 2 * cRadDeg)) * (360.0 / cRadDeg)
+                                        x(i) = (CrKa1 / CrKa2) * Math.Asin((CrKa2 / CrKa1) * Math.Sin(x(i) / 2 * DTR)) * (2 * RTD)
                                     Next i
-                                    Alpha1 = cKalpha1_Cr
-                                    Alpha2 = cKalpha2_Cr
+                                    Alpha1 = CrKa1
+                                    Alpha2 = CrKa2
                             End Select
                         Case 3
                             Select Case iAnodeTypeTo
                                 Case 0
                                     ' select mo2cu
                                     For i = 0 To li
-                                        x(i) = (cKalpha1_Cu / cKalpha2_Cu) * Math.Asin((cKalpha2_Cu / cKalpha1_Cu) * Math.Sin(x(i) / 2 * cRadDeg)) * (360.0 / cRadDeg)
+                                        x(i) = (CuKa1 / CuKa2) * Math.Asin((CuKa2 / CuKa1) * Math.Sin(x(i) / 2 * DTR)) * (2 * RTD)
                                     Next i
-                                    Alpha1 = cKalpha1_Cu
-                                    Alpha2 = cKalpha2_Cu
-                                    Ratio = cKalpha2_Cu
+                                    Alpha1 = CuKa1
+                                    Alpha2 = CuKa2
+                                    Ratio = CuKa2
                                 Case 1
                                     ' select mo2cro
                                     For i = 0 To li
-                                        x(i) = (cKalpha1_Cr / cKalpha2_Cr) * Math.Asin((cKalpha2_Cr / cKalpha1_Cr) * Math.Sin(x(i) / 2 * cRadDeg)) * (360.0 / cRadDeg)
+                                        x(i) = (CrKa1 / CrKa2) * Math.Asin((CrKa2 / CrKa1) * Math.Sin(x(i) / 2 * DTR)) * (2 * RTD)
                                     Next i
-                                    Alpha1 = cKalpha1_Cr
-                                    Alpha2 = cKalpha2_Cr
+                                    Alpha1 = CrKa1
+                                    Alpha2 = CrKa2
                                 Case 2
                                     ' select mo2fe
                                     For i = 0 To li
-                                        x(i) = (cKalpha1_Fe / cKalpha2_Fe) * Math.Asin((cKalpha2_Fe / cKalpha1_Fe) * Math.Sin(x(i) / 2 * cRadDeg)) * (360.0 / cRadDeg)
+                                        x(i) = (FeKa1 / FeKa2) * Math.Asin((FeKa2 / FeKa1) * Math.Sin(x(i) / 2 * DTR)) * (2 * RTD)
                                     Next i
-                                    Alpha1 = cKalpha1_Fe
-                                    Alpha2 = cKalpha2_Fe
+                                    Alpha1 = FeKa1
+                                    Alpha2 = FeKa2
                             End Select
                         Case 5  ' user defined
                             Select Case iAnodeTypeTo
                                 Case 0
                                     ' select user2cu
                                     For i = 0 To li
-                                        x(i) = (cKalpha1_Cu / cKalpha2_Cu) * Math.Asin(cKalpha1_Cu / CDbl(lAnodeTypeFromOther) * Math.Sin(x(i) / 2 * cRadDeg)) * (360.0 / cRadDeg)
+                                        x(i) = (CuKa1 / CuKa2) * Math.Asin(CuKa1 / CDbl(lAnodeTypeFromOther) * Math.Sin(x(i) / 2 * DTR)) * (2 * RTD)
                                     Next i
-                                    Alpha1 = cKalpha1_Cu
-                                    Alpha2 = cKalpha2_Cu
-                                    Ratio = cKalpha2_Cu
+                                    Alpha1 = CuKa1
+                                    Alpha2 = CuKa2
+                                    Ratio = CuKa2
                                 Case 1
                                     ' select user2cro
                                     For i = 0 To li
-                                        x(i) = (cKalpha1_Cr / cKalpha2_Cr) * Math.Asin(cKalpha1_Cr / CDbl(lAnodeTypeFromOther) * Math.Sin(x(i) / 2 * cRadDeg)) * (360.0 / cRadDeg)
+                                        x(i) = (CrKa1 / CrKa2) * Math.Asin(CrKa1 / CDbl(lAnodeTypeFromOther) * Math.Sin(x(i) / 2 * DTR)) * (2 * RTD)
                                     Next i
-                                    Alpha1 = cKalpha1_Cr
-                                    Alpha2 = cKalpha2_Cr
+                                    Alpha1 = CrKa1
+                                    Alpha2 = CrKa2
                                 Case 2
                                     ' select user2fe
                                     For i = 0 To li
-                                        x(i) = (cKalpha1_Fe / cKalpha2_Fe) * Math.Asin(cKalpha1_Fe / CDbl(lAnodeTypeFromOther) * Math.Sin(x(i) / 2 * cRadDeg)) * (360.0 / cRadDeg)
+                                        x(i) = (FeKa1 / FeKa2) * Math.Asin(FeKa1 / CDbl(lAnodeTypeFromOther) * Math.Sin(x(i) / 2 * DTR)) * (2 * RTD)
                                     Next i
-                                    Alpha1 = cKalpha1_Fe
-                                    Alpha2 = cKalpha2_Fe
+                                    Alpha1 = FeKa1
+                                    Alpha2 = FeKa2
                             End Select
                     End Select
                     Me.LStart = CDec(x(0))
@@ -223,21 +223,21 @@ Partial Public Class PowderFileTypes
                     ' The converted angles are no longer evenly spaced because Asin is not linear,
                     ' so the new step is an average spacing.
                     LStep = CDec(lsum / CDec(CDec(lavir.Length)))
-                    xx = ConstantStepScale(CDbl(LStart), CDbl(LStop), CDbl(LStep), l)
+                    xx = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), l)
                     ' Original intensities w are interpolated against the converted positions x
                     ' onto the constant-step grid xx.
-                    yy = LinearInt(x, w, li, xx, l)
+                    yy = dataLib.CSplineAFunc(x, w, li + 1, xx, l)
                     If LPCorrection Then
                         For i = 0 To li
                             ReDim Preserve gPol(i), gSD(i)
-                            gPol(i) = (1.0 + cosRad2ThetaM / Math.Sin(y(i) * 2.0 * PI / cRadDeg) * Math.Cos(y(i) * PI / cRadDeg) ^ 2) / Math.Sin(y(i) * PI / cRadDeg)
-                            gSD(i) = (1.0 + cosRad2ThetaM / Math.Sin(xx(i) * 2.0 * PI / cRadDeg) * Math.Cos(xx(i) * PI / cRadDeg) ^ 2) / Math.Sin(xx(i) * PI / cRadDeg)
+                            gPol(i) = (1.0 + cosRad2ThetaM / Math.Sin(y(i) * 2.0 * DTR) * Math.Cos(y(i) * DTR) ^ 2) / Math.Sin(y(i) * DTR)
+                            gSD(i) = (1.0 + cosRad2ThetaM / Math.Sin(xx(i) * 2.0 * DTR) * Math.Cos(xx(i) * DTR) ^ 2) / Math.Sin(xx(i) * DTR)
                             yy(i) = yy(i) * (gSD(i) / gPol(i))
                         Next i
                     End If
-                    ReDim YValues(li)
+                    ReDim Me.Y(li)
                     For i = 0 To li
-                        YValues(i) = CDec(yy(i))
+                        Me.Y(i) = CDec(yy(i))
                     Next i
 
                 End If
@@ -245,12 +245,12 @@ Partial Public Class PowderFileTypes
                 ' COUNTS2CPS and CPS2COUNTS are set, the values are divided and then multiplied
                 ' back.
                 If TimePerStep <> 0 Then
-                    For k As Integer = 0 To GetNoOfData(Me.YValues)
+                    For k As Integer = 0 To UBound(Me.Y)
                         If COUNTS2CPS Then
-                            Me.YValues(k) = CDbl(Me.YValues(k)) / PowderFileTypes.TimePerStep
+                            Me.Y(k) = CDbl(Me.Y(k)) / PowderFileTypes.TimePerStep
                         End If
                         If CPS2COUNTS Then
-                            Me.YValues(k) = CDbl(Me.YValues(k)) * PowderFileTypes.TimePerStep
+                            Me.Y(k) = CDbl(Me.Y(k)) * PowderFileTypes.TimePerStep
                         End If
                     Next
                 End If
@@ -276,17 +276,17 @@ Partial Public Class PowderFileTypes
                 fstream.WriteAttributeString(cMeasurementType, cMeasurementTypeValue)
                 fstream.WriteStartElement(cKalpha1)
                 fstream.WriteAttributeString(cUnit, cWavelengthUnit)
-                fstream.WriteString(CFS(Alpha1))
+                fstream.WriteString(CStr(Alpha1))
                 fstream.WriteEndElement()
                 fstream.WriteStartElement(cKalpha2)
                 fstream.WriteAttributeString(cUnit, cWavelengthUnit)
-                fstream.WriteString(CFS(Alpha2))
+                fstream.WriteString(CStr(Alpha2))
                 fstream.WriteEndElement()
                 fstream.WriteStartElement(cKbeta)
                 fstream.WriteAttributeString(cUnit, cWavelengthUnit)
                 fstream.WriteString(cKbetaValue)
                 fstream.WriteEndElement()
-                fstream.WriteElementString(cKalphaRatio, CFS(Ratio))
+                fstream.WriteElementString(cKalphaRatio, CStr(Ratio))
                 fstream.WriteEndElement()
                 fstream.WriteComment(cWavelengthComment)
                 ' Radius elements are written only when the radius differs from 317.5.
@@ -294,13 +294,13 @@ Partial Public Class PowderFileTypes
                     fstream.WriteStartElement(cIncidentBeam)
                     fstream.WriteStartElement(cRad)
                     fstream.WriteAttributeString(cUnit, cRadiusUnit)
-                    fstream.WriteString(CFS(PowderFileTypes.DefaultGoniometerRadius))
+                    fstream.WriteString(CStr(PowderFileTypes.DefaultGoniometerRadius))
                     fstream.WriteEndElement()
                     fstream.WriteEndElement()
                     fstream.WriteStartElement(cDiffractedBeam)
                     fstream.WriteStartElement(cRad)
                     fstream.WriteAttributeString(cUnit, cRadiusUnit)
-                    fstream.WriteString(CFS(PowderFileTypes.DefaultGoniometerRadius))
+                    fstream.WriteString(CStr(PowderFileTypes.DefaultGoniometerRadius))
                     fstream.WriteEndElement()
                     fstream.WriteEndElement()
                 End If
@@ -336,7 +336,7 @@ Partial Public Class PowderFileTypes
                 If PowderFileTypes.DefaultCommonStepTime <> 300 Then
                     fstream.WriteStartElement(cStepTime)
                     fstream.WriteAttributeString(cUnit, cSec)
-                    fstream.WriteString(CFS(PowderFileTypes.DefaultCommonStepTime))
+                    fstream.WriteString(CStr(PowderFileTypes.DefaultCommonStepTime))
                     fstream.WriteEndElement()
                 Else
                     fstream.WriteStartElement(cStepTime)
@@ -347,10 +347,10 @@ Partial Public Class PowderFileTypes
                 End If
                 fstream.WriteStartElement(cIntensity)
                 fstream.WriteAttributeString(cUnit, cCounts)
-                For l = 0 To GetNoOfData(Me.YValues) - 1
-                    fstream.WriteString(Me.YValues(l).ToString(cNumberFormat) & cSeparator)
+                For l = 0 To UBound(Me.Y) - 1
+                    fstream.WriteString(Me.Y(l).ToString(cNumberFormat) & cSeparator)
                 Next
-                fstream.WriteString(CStr(Me.YValues(l)))
+                fstream.WriteString(CStr(Me.Y(l)))
                 fstream.WriteEndElement()
                 ' These four calls close the data-points, scan, sample and root elements, in that
                 ' order. Their count must match the opens above.
