@@ -85,7 +85,7 @@ Partial Public Class PowderFileTypes
                             If XRS.Name = "kAlpha2" Then
                                 cp = 20
                             End If
-                            If XRS.Name = "ratioKAlpha1Alpha2" Then
+                            If XRS.Name = "ratioKAlpha2KAlpha1" Then
                                 cp = 30
                             End If
                             ' Only the first startPosition and endPosition are taken.
@@ -97,7 +97,7 @@ Partial Public Class PowderFileTypes
                                 cp = 50
                                 FoundEndPosition = True
                             End If
-                            If XRS.Name = "communeCountingTime" Then
+                            If XRS.Name = "commonCountingTime" Then
                                 cp = 2
                             End If
                             If XRS.Name = "intensities" Or XRS.Name = "counts" Then
