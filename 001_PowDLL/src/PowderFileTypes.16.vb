@@ -85,7 +85,7 @@ Partial Public Class PowderFileTypes
                             If XRS.Name = "kAlpha2" Then
                                 cp = 20
                             End If
-                            If XRS.Name = "ratioKAlpha1Alpha2" Then
+                            If XRS.Name = "ratioKAlpha2KAlpha1" Then
                                 cp = 30
                             End If
                             ' Only the first startPosition and endPosition are taken.
@@ -97,7 +97,7 @@ Partial Public Class PowderFileTypes
                                 cp = 50
                                 FoundEndPosition = True
                             End If
-                            If XRS.Name = "communeCountingTime" Then
+                            If XRS.Name = "commonCountingTime" Then
                                 cp = 2
                             End If
                             If XRS.Name = "intensities" Or XRS.Name = "counts" Then
@@ -136,7 +136,7 @@ Partial Public Class PowderFileTypes
                                 DefaultCommonStepTime = Single.Parse(XRS.ReadString)
                                 cp = 0
                             ElseIf cp = 11 Then
-                                If StrConversions.StringToNumbers(XRS.ReadString, Y) = False Then
+                                If CutStringIntoIntegers(XRS.ReadString, Y) = False Then
                                     FromFileToObject = CByte(ShowErrors.ShowErr)
                                     Exit Function
                                 End If
@@ -151,7 +151,7 @@ Partial Public Class PowderFileTypes
                                 ' This local Y hides the field, so the positions do not
                                 ' overwrite the intensities. At least two values are needed.
                                 Dim Y As Decimal()
-                                If StrConversions.StringToNumbers(XRS.ReadString, Y) = False Then
+                                If CutStringIntoIntegers(XRS.ReadString, Y) = False Then
                                     FromFileToObject = CByte(ShowErrors.ShowErr)
                                     Exit Function
                                 End If
