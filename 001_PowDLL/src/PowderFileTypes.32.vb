@@ -23,15 +23,15 @@ Partial Public Class PowderFileTypes
                     line += l
                     l = sr.ReadLine
                 End While
-                Me.LStart = ToDecimal(Extract(line, "#Lstart#"))
-                Me.LStop = ToDecimal(Extract(line, "#Lstop#"))
-                Me.LStep = ToDecimal(Extract(line, "#Lstep#"))
-                Me.Alpha1 = ToSingle(Extract(line, "<UDF>#Alpha1:", "#"))
-                Me.Alpha2 = ToSingle(Extract(line, "#Alpha2:", "#"))
-                Me.Ratio = ToSingle(Extract(line, "#Ratio:", "#"))
+                Me.LStart = CDec(ReturnFirstValueFromString(line, "#Lstart#", ControlChars.NullChar))
+                Me.LStop = CDec(ReturnFirstValueFromString(line, "#Lstop#", ControlChars.NullChar))
+                Me.LStep = CDec(ReturnFirstValueFromString(line, "#Lstep#", ControlChars.NullChar))
+                Me.Alpha1 = CSng(ReturnFirstValueFromString(line, "<UDF>#Alpha1:", "#"c))
+                Me.Alpha2 = CSng(ReturnFirstValueFromString(line, "#Alpha2:", "#"c))
+                Me.Ratio = CSng(ReturnFirstValueFromString(line, "#Ratio:", "#"c))
                 ' Only the single line after the blank one holds the intensity points.
                 l = sr.ReadLine
-                If _toDataPoints(l, Me.YValues) = False Then
+                If CutStringIntoIntegers(l, Me.YValues) = False Then
                     sr.Close()
                     Return ERR_READ
                 End If

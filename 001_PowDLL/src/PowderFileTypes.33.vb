@@ -18,9 +18,9 @@ Partial Public Class PowderFileTypes
             Dim numel As Integer
             ' This runs before the Try, so an exception here reaches the caller instead of the
             ' error handler below.
-            Call SetDefaultAnodeDouble(Alpha1, Alpha2, Ratio, DefaultAlpha1, DefaultAlpha2, DefaultRatio)
+            Call SetValues(Alpha1, Alpha2, Ratio, DefaultAlpha1, DefaultAlpha2, DefaultRatio)
             Try
-                Dim fs As StreamWriter = filesave(Fname)
+                Dim fs As StreamWriter = New StreamWriter(Fname)
                 '************************************************************************************
                 Dim xtmp As Decimal
                 Dim i As Integer, NumOfChar As Integer
@@ -57,15 +57,15 @@ Partial Public Class PowderFileTypes
                     If DeltaX > NumericBlobReader.ReadDouble(21052) Then LStep = DeltaX Else LStep = LStepTmp
                     ' numel is passed in uninitialised and the loops below read it as the size of
                     ' the new grid.
-                    xnew2 = IntervaloFine(LStart, LStop, LStep, numel) '**** Cria vetor para atender ao intervalo perante as caixas Lstart, lstop e lstep
-                    ynew = Interpolar(xold, yold, NumOfChar, xnew2, numel)
-                    ' Counts and counts-per-second conversion here happens only on the re-grid
+                    xnew2 = dataLib.createX0data(LStart, LStop, LStep, numel) '**** Cria vetor para atender ao intervalo perante as caixas Lstart, lstop e lstep
+                    ynew = dataLib.CSplineAFunc(xold, yold, NumOfChar + 1, xnew2, numel)
+                    ' The itype transform (square root or log) happens only on the re-grid
                     ' path. Any other itype leaves the values unchanged.
                     For i = NumericBlobReader.ReadInt32(21064) To numel - NumericBlobReader.ReadInt32(21060) Step NumericBlobReader.ReadInt32(21076)
                         If itype = NumericBlobReader.ReadInt32(21068) Then
-                            ynew(i) = CountsToCPS(ynew(i))
+                            ynew(i) = Sqrt(ynew(i))
                         ElseIf itype = NumericBlobReader.ReadInt32(21072) Then
-                            ynew(i) = CPStoCounts(ynew(i))
+                            ynew(i) = Log10(ynew(i))
                         Else
                             ynew(i) = ynew(i)
                         End If
@@ -208,8 +208,8 @@ Partial Public Class PowderFileTypes
                     LStep = CDec(DifMedia / DifVet.Length)
 
                     ' This re-grids again on the converted limits. numel and xnew2 are replaced.
-                    xnew2 = IntervaloFine(LStart, LStop, LStep, numel)
-                    ynew = Interpolar(xold, yold, NumOfChar, xnew2, numel)
+                    xnew2 = dataLib.createX0data(LStart, LStop, LStep, numel)
+                    ynew = dataLib.CSplineAFunc(xold, yold, NumOfChar + 1, xnew2, numel)
                     '==========================================================================
                     If LPCorrection Then
                         Dim LPCorr() As Double, LPCorrnew() As Double
@@ -251,7 +251,7 @@ Partial Public Class PowderFileTypes
                 ' The header is built after the anode step, so it records the target wavelengths
                 ' and the grid actually written.
                 ComboExportTXT = StringBlobReader.ReadString(13941) & CStr(Alpha1) & StringBlobReader.ReadString(14157) & Format(Alpha1, StringBlobReader.ReadString(4334)) & StringBlobReader.ReadString(14192) & Format(Alpha2, StringBlobReader.ReadString(4334)) & StringBlobReader.ReadString(14227) & Format(Ratio, StringBlobReader.ReadString(4334)) & StringBlobReader.ReadString(14264) & Format(FileDateTime, StringBlobReader.ReadString(5689)) & StringBlobReader.ReadString(14536) & Format(LStart, StringBlobReader.ReadString(1813)) & StringBlobReader.ReadString(14579) & Format(LStop, StringBlobReader.ReadString(1813)) & StringBlobReader.ReadString(14584) & Format(LStep, StringBlobReader.ReadString(1813)) & StringBlobReader.ReadString(14627)
-                Call WriteData(fs, ComboExportTXT)
+                Call fs.Write(ComboExportTXT)
 
                 '------------------------------- Faz a Concatenação das séries de Data para salvar --------------------------------------
                 Dim N As Integer, whiledone As Boolean, NN As Integer, NNmax As Integer
@@ -275,21 +275,21 @@ Partial Public Class PowderFileTypes
                         ' Only positions below the limit get the trailing separator, so the last
                         ' value on a full line has none.
                         If N < NumericBlobReader.ReadInt32(22192) Then
-                            M = M & Bytes(CByte(NumericBlobReader.ReadInt32(22196)), CByte(NumericBlobReader.ReadInt32(22200)), YValues(NN)) & StringBlobReader.ReadString(1743)
+                            M = M & FormHeader(CByte(NumericBlobReader.ReadInt32(22196)), CByte(NumericBlobReader.ReadInt32(22200)), YValues(NN)) & StringBlobReader.ReadString(1743)
                             NN = NN + NumericBlobReader.ReadInt32(22212)
                         Else
-                            M = M & Bytes(CByte(NumericBlobReader.ReadInt32(22216)), CByte(NumericBlobReader.ReadInt32(22220)), YValues(NN))
+                            M = M & FormHeader(CByte(NumericBlobReader.ReadInt32(22216)), CByte(NumericBlobReader.ReadInt32(22220)), YValues(NN))
                             NN = NN + NumericBlobReader.ReadInt32(22232)
                         End If
                         N = N + NumericBlobReader.ReadInt32(22236)
                     Loop While N <= NumericBlobReader.ReadInt32(22240)
                     If whiledone Then
-                        Call WriteData(fs, M)
-                        Call WriteData(fs, StringBlobReader.ReadString(2027))
+                        Call fs.Write(M)
+                        Call fs.Write(StringBlobReader.ReadString(2027))
                     Else
                         ' Each full line gets its terminator and M is cleared. The last line
                         ' instead goes through the whiledone branch with the closing text.
-                        Call WriteData(fs, M & StringBlobReader.ReadString(5624))
+                        Call fs.Write(M & StringBlobReader.ReadString(5624))
                         M = ""
                     End If
                 End While
@@ -308,7 +308,7 @@ Partial Public Class PowderFileTypes
                 Exit Function
             End Try
             '************************************************************************************
-            FlushMemory()
+            GC.Collect()
             FromObjectToFile = CByte(NumericBlobReader.ReadInt32(22252))
         End Function
 

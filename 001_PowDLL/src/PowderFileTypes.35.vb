@@ -11,7 +11,7 @@ Partial Public Class PowderFileTypes
         ''' ShowErr.
         ''' </summary>
         Public Function FromObjectToFile(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
-            GetDefaults(Alpha1, Alpha2, Ratio, PowderFileTypes.DefaultAlpha1, PowderFileTypes.DefaultAlpha2, PowderFileTypes.DefaultRatio)
+            SetValues(Alpha1, Alpha2, Ratio, PowderFileTypes.DefaultAlpha1, PowderFileTypes.DefaultAlpha2, PowderFileTypes.DefaultRatio)
             Dim ang(), chan(), cnts() As Double
             Dim cn As Integer
             Try
@@ -21,10 +21,10 @@ Partial Public Class PowderFileTypes
                 Dim sc As Decimal
                 Dim sd As Decimal
                 Dim i As Integer
-                sb = PowderFileTypes.LStart
-                sc = PowderFileTypes.LStop
-                sd = PowderFileTypes.LStep
-                Dim Nstp As Integer = UBound(PowderFileTypes.Y)
+                sb = LStart
+                sc = LStop
+                sd = LStep
+                Dim Nstp As Integer = UBound(Y)
                 Dim ll As Decimal
                 ll = sb
                 Dim shiny() As Double
@@ -39,37 +39,37 @@ Partial Public Class PowderFileTypes
                     chan(i) = ll
                     ll = ll + sd
                     ReDim Preserve cnts(i)
-                    cnts(i) = PowderFileTypes.Y(i)
+                    cnts(i) = Y(i)
                 Next
                 ' A value of zero or less for xmin, xmax or DeltaX keeps the current start, stop
                 ' or step.
                 If PowderFileTypes.Transform Then
                     If PowderFileTypes.xmin > 0 Then
-                        PowderFileTypes.LStart = CDec(PowderFileTypes.xmin)
+                        LStart = CDec(PowderFileTypes.xmin)
                     Else
-                        PowderFileTypes.LStart = sb
+                        LStart = sb
                     End If
                     If PowderFileTypes.xmax > 0 Then
-                        PowderFileTypes.LStop = CDec(PowderFileTypes.xmax)
+                        LStop = CDec(PowderFileTypes.xmax)
                     Else
-                        PowderFileTypes.LStop = sc
+                        LStop = sc
                     End If
                     If PowderFileTypes.DeltaX > 0 Then
-                        PowderFileTypes.LStep = CDec(PowderFileTypes.DeltaX)
+                        LStep = CDec(PowderFileTypes.DeltaX)
                     Else
-                        PowderFileTypes.LStep = sd
+                        LStep = sd
                     End If
                     ' The interpolated intensities replace Y, so every later step and the written
                     ' rows use the new grid.
-                    shiny = PowderFind.CalcNewAng(CDbl(PowderFileTypes.LStart), CDbl(PowderFileTypes.LStop), CDbl(PowderFileTypes.LStep), cn)
-                    neew = PowderTransform.InterpolateToNew(ang, cnts, Nstp, shiny, cn)
+                    shiny = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), cn)
+                    neew = dataLib.CSplineAFunc(ang, cnts, Nstp + 1, shiny, cn)
                     For i = 0 To cn - 1
                         ' itype 1 and 2 choose between the two intensity conversions. Any other
                         ' value leaves the interpolated intensities as they are.
                         If PowderFileTypes.itype = 1 Then
-                            neew(i) = PowderFileTypes.getCPS(neew(i))
+                            neew(i) = Math.Sqrt(neew(i))
                         ElseIf PowderFileTypes.itype = 2 Then
-                            neew(i) = PowderFileTypes.CPS2(neew(i))
+                            neew(i) = Math.Log10(neew(i))
                         Else
                             neew(i) = neew(i)
                         End If
@@ -78,7 +78,7 @@ Partial Public Class PowderFileTypes
                     For i = 0 To cn - 1
                         ang(i) = shiny(i)
                     Next
-                    ReDim PowderFileTypes.Y(cn - 1)
+                    ReDim Y(cn - 1)
                     For i = 0 To cn - 1
                         Y(i) = CDec(neew(i))
                     Next
@@ -97,96 +97,96 @@ Partial Public Class PowderFileTypes
                                         ' 2·asin(λnew/λold · sin(2θ/2)). For example, Cr to Cu
                                         ' with 2θ = 30°: 0.673 × sin 15° = 0.174, which gives 2θ'
                                         ' ≈ 20.05°.
-                                        ang(i) = 180.0# / PI * ASin(PowderFileTypes.CuKalpha1 / PowderFileTypes.CrKalpha1 * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
+                                        ang(i) = 180.0# / PI * ASin(CuKa1 / CrKa1 * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
                                     Next
                                     ' Ratio is reassigned only when the target is Cr. For every
                                     ' other target it keeps the value it already had.
-                                    PowderFileTypes.Alpha1 = CSng(1.5405927)
-                                    PowderFileTypes.Alpha2 = CSng(1.5443133)
+                                    Alpha1 = CSng(1.5405927)
+                                    Alpha2 = CSng(1.5443133)
                                 Case PowderFileTypes.AnodeType.Fe
                                     For i = 0 To Nstp
                                         ' This is the same Bragg mapping as the other branches,
                                         ' written with 360/π in place of 180/π·2.
-                                        ang(i) = 360.0# / PI * ASin(PowderFileTypes.FeKalpha1 / PowderFileTypes.CrKalpha1 * Math.Sin(ang(i) / 360.0# * PI))
+                                        ang(i) = 360.0# / PI * ASin(FeKa1 / CrKa1 * Math.Sin(ang(i) / 360.0# * PI))
                                     Next
-                                    PowderFileTypes.Alpha1 = CSng(1.9360038)
-                                    PowderFileTypes.Alpha2 = CSng(1.9399641)
+                                    Alpha1 = CSng(1.9360038)
+                                    Alpha2 = CSng(1.9399641)
                             End Select
                         Case PowderFileTypes.AnodeType.Cu
                             Select Case PowderFileTypes.iAnodeTypeTo
                                 Case PowderFileTypes.AnodeType.Cr
                                     For i = 0 To Nstp
-                                        ang(i) = 180.0# / PI * ASin(PowderFileTypes.CrKalpha1 / PowderFileTypes.CuKalpha1 * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
+                                        ang(i) = 180.0# / PI * ASin(CrKa1 / CuKa1 * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
                                     Next
-                                    PowderFileTypes.Alpha1 = CSng(2.28965)
-                                    PowderFileTypes.Alpha2 = CSng(2.2934656)
-                                    PowderFileTypes.Ratio = CSng(0.087600705)
+                                    Alpha1 = CSng(2.28965)
+                                    Alpha2 = CSng(2.2934656)
+                                    Ratio = CSng(0.087600705)
                                 Case PowderFileTypes.AnodeType.Fe
                                     For i = 0 To Nstp
-                                        ang(i) = 180.0# / PI * ASin(PowderFileTypes.FeKalpha1 / PowderFileTypes.CuKalpha1 * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
+                                        ang(i) = 180.0# / PI * ASin(FeKa1 / CuKa1 * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
                                     Next
-                                    PowderFileTypes.Alpha1 = CSng(1.9360038)
-                                    PowderFileTypes.Alpha2 = CSng(1.9399641)
+                                    Alpha1 = CSng(1.9360038)
+                                    Alpha2 = CSng(1.9399641)
                             End Select
                         Case PowderFileTypes.AnodeType.Fe
                             Select Case PowderFileTypes.iAnodeTypeTo
                                 Case PowderFileTypes.AnodeType.Cr
                                     For i = 0 To Nstp
-                                        ang(i) = 180.0# / PI * ASin(PowderFileTypes.CrKalpha1 / PowderFileTypes.FeKalpha1 * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
+                                        ang(i) = 180.0# / PI * ASin(CrKa1 / FeKa1 * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
                                     Next
-                                    PowderFileTypes.Alpha1 = CSng(2.28965)
-                                    PowderFileTypes.Alpha2 = CSng(2.2934656)
-                                    PowderFileTypes.Ratio = CSng(0.087600705)
+                                    Alpha1 = CSng(2.28965)
+                                    Alpha2 = CSng(2.2934656)
+                                    Ratio = CSng(0.087600705)
                                 Case PowderFileTypes.AnodeType.Cu
                                     For i = 0 To Nstp
-                                        ang(i) = 180.0# / PI * ASin(PowderFileTypes.CuKalpha1 / PowderFileTypes.FeKalpha1 * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
+                                        ang(i) = 180.0# / PI * ASin(CuKa1 / FeKa1 * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
                                     Next
-                                    PowderFileTypes.Alpha1 = CSng(1.5405927)
-                                    PowderFileTypes.Alpha2 = CSng(1.5443133)
+                                    Alpha1 = CSng(1.5405927)
+                                    Alpha2 = CSng(1.5443133)
                             End Select
                         Case PowderFileTypes.AnodeType.Co
                             Select Case PowderFileTypes.iAnodeTypeTo
                                 Case PowderFileTypes.AnodeType.Cr
                                     For i = 0 To Nstp
-                                        ang(i) = 180.0# / PI * ASin(PowderFileTypes.CrKalpha1 / PowderFileTypes.CoKalpha1 * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
+                                        ang(i) = 180.0# / PI * ASin(CrKa1 / CoKa1 * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
                                     Next
-                                    PowderFileTypes.Alpha1 = CSng(2.28965)
-                                    PowderFileTypes.Alpha2 = CSng(2.2934656)
-                                    PowderFileTypes.Ratio = CSng(0.087600705)
+                                    Alpha1 = CSng(2.28965)
+                                    Alpha2 = CSng(2.2934656)
+                                    Ratio = CSng(0.087600705)
                                 Case PowderFileTypes.AnodeType.Fe
                                     For i = 0 To Nstp
-                                        ang(i) = 180.0# / PI * ASin(PowderFileTypes.FeKalpha1 / PowderFileTypes.CoKalpha1 * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
+                                        ang(i) = 180.0# / PI * ASin(FeKa1 / CoKa1 * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
                                     Next
-                                    PowderFileTypes.Alpha1 = CSng(1.9360038)
-                                    PowderFileTypes.Alpha2 = CSng(1.9399641)
+                                    Alpha1 = CSng(1.9360038)
+                                    Alpha2 = CSng(1.9399641)
                                 Case PowderFileTypes.AnodeType.Cu
                                     For i = 0 To Nstp
-                                        ang(i) = 180.0# / PI * ASin(PowderFileTypes.CuKalpha1 / PowderFileTypes.CoKalpha1 * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
+                                        ang(i) = 180.0# / PI * ASin(CuKa1 / CoKa1 * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
                                     Next
-                                    PowderFileTypes.Alpha1 = CSng(1.5405927)
-                                    PowderFileTypes.Alpha2 = CSng(1.5443133)
+                                    Alpha1 = CSng(1.5405927)
+                                    Alpha2 = CSng(1.5443133)
                             End Select
                         Case PowderFileTypes.AnodeType.Other
                             Select Case PowderFileTypes.iAnodeTypeTo
                                 Case PowderFileTypes.AnodeType.Cr
                                     For i = 0 To Nstp
-                                        ang(i) = 180.0# / PI * ASin(PowderFileTypes.CrKalpha1 / CDbl(PowderFileTypes.lAnodeTypeFromOther) * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
+                                        ang(i) = 180.0# / PI * ASin(CrKa1 / CDbl(PowderFileTypes.lAnodeTypeFromOther) * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
                                     Next
-                                    PowderFileTypes.Alpha1 = CSng(2.28965)
-                                    PowderFileTypes.Alpha2 = CSng(2.2934656)
-                                    PowderFileTypes.Ratio = CSng(0.087600705)
+                                    Alpha1 = CSng(2.28965)
+                                    Alpha2 = CSng(2.2934656)
+                                    Ratio = CSng(0.087600705)
                                 Case PowderFileTypes.AnodeType.Cu
                                     For i = 0 To Nstp
-                                        ang(i) = 180.0# / PI * ASin(PowderFileTypes.CuKalpha1 / CDbl(PowderFileTypes.lAnodeTypeFromOther) * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
+                                        ang(i) = 180.0# / PI * ASin(CuKa1 / CDbl(PowderFileTypes.lAnodeTypeFromOther) * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
                                     Next
-                                    PowderFileTypes.Alpha1 = CSng(1.5405927)
-                                    PowderFileTypes.Alpha2 = CSng(1.5443133)
+                                    Alpha1 = CSng(1.5405927)
+                                    Alpha2 = CSng(1.5443133)
                                 Case PowderFileTypes.AnodeType.Fe
                                     For i = 0 To Nstp
-                                        ang(i) = 180.0# / PI * ASin(PowderFileTypes.FeKalpha1 / CDbl(PowderFileTypes.lAnodeTypeFromOther) * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
+                                        ang(i) = 180.0# / PI * ASin(FeKa1 / CDbl(PowderFileTypes.lAnodeTypeFromOther) * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
                                     Next
-                                    PowderFileTypes.Alpha1 = CSng(1.9360038)
-                                    PowderFileTypes.Alpha2 = CSng(1.9399641)
+                                    Alpha1 = CSng(1.9360038)
+                                    Alpha2 = CSng(1.9399641)
                             End Select
                     End Select
                     ' A converted grid is no longer evenly spaced, so the step is the mean of
@@ -194,8 +194,8 @@ Partial Public Class PowderFileTypes
                     ' / Nstp. For example, angles 10, 10.5 and 11.2 give differences 0.5 and 0.7,
                     ' so the step is 0.6. With fewer than two points the array is left empty, the
                     ' division throws, and the function returns 2.
-                    PowderFileTypes.LStart = CDec(ang(0))
-                    PowderFileTypes.LStop = CDec(ang(Nstp))
+                    LStart = CDec(ang(0))
+                    LStop = CDec(ang(Nstp))
                     Dim yyz() As Decimal
                     ReDim yyz(Nstp)
                     For i = Nstp To 1 Step -1
@@ -210,9 +210,9 @@ Partial Public Class PowderFileTypes
                     For i = 0 To yyz.Length - 1
                         avg = avg + yyz(i)
                     Next i
-                    PowderFileTypes.LStep = avg / yyz.Length
-                    shiny = PowderFind.CalcNewAng(CDbl(PowderFileTypes.LStart), CDbl(PowderFileTypes.LStop), CDbl(PowderFileTypes.LStep), cn)
-                    neew = PowderTransform.InterpolateToNew(ang, cnts, Nstp, shiny, cn)
+                    LStep = avg / yyz.Length
+                    shiny = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), cn)
+                    neew = dataLib.CSplineAFunc(ang, cnts, Nstp + 1, shiny, cn)
                     ' Rescales each point by the factor at its new angle divided by the factor at
                     ' its original angle. chan still holds the angles from before conversion,
                     ' which is why it was kept separate from ang.
@@ -235,9 +235,9 @@ Partial Public Class PowderFileTypes
                 ' example, 1200 counts at 2 s per step become 600 cps. If both flags are set, the
                 ' division is followed by the multiplication.
                 If PowderFileTypes.TimePerStep <> 0 Then
-                    For i = 0 To UBound(PowderFileTypes.Y)
-                        If PowderFileTypes.COUNTS2CPS Then PowderFileTypes.Y(i) = CDec(CDbl(PowderFileTypes.Y(i)) / PowderFileTypes.TimePerStep)
-                        If PowderFileTypes.CPS2COUNTS Then PowderFileTypes.Y(i) = CDec(CDbl(PowderFileTypes.Y(i)) * PowderFileTypes.TimePerStep)
+                    For i = 0 To UBound(Y)
+                        If PowderFileTypes.COUNTS2CPS Then Y(i) = CDec(CDbl(Y(i)) / PowderFileTypes.TimePerStep)
+                        If PowderFileTypes.CPS2COUNTS Then Y(i) = CDec(CDbl(Y(i)) * PowderFileTypes.TimePerStep)
                     Next
                 End If
                 ' The first line holds the three wavelength-header values, each formatted with
@@ -255,7 +255,7 @@ Partial Public Class PowderFileTypes
                 Dim k(5) As String
                 ' The range line is built from LStart, LStep and LStop as they stand after any
                 ' regridding or anode change.
-                k(0) = PowderFileTypes.NewHeader(10, 4, PowderFileTypes.LStart, PowderFileTypes.LStep, PowderFileTypes.LStop)
+                k(0) = PowderFileTypes.FormHeader(10, 4, LStart, LStep, LStop)
                 k(1) = " DAT2 FILE Created at "
                 ' The header records both the scan's FileDateTime and the moment of writing.
                 k(2) = Format(PowderFileTypes.FileDateTime, "General Date")
@@ -267,7 +267,7 @@ Partial Public Class PowderFileTypes
                 st = ""
                 Dim px As Boolean
                 px = False
-                Dim nv As Integer = UBound(PowderFileTypes.Y)
+                Dim nv As Integer = UBound(Y)
                 Dim v As Integer = 0
                 Dim rd As Integer
                 ' Writes up to five values per row, each row ending in ": 1". The end is detected
@@ -280,7 +280,7 @@ Partial Public Class PowderFileTypes
                             px = True
                             Exit For
                         End If
-                        st = st & PowderFileTypes.NewHeader(10, 0, PowderFileTypes.Y(v))
+                        st = st & PowderFileTypes.FormHeader(10, 0, Y(v))
                         v = v + 1
                     Next rd
                     n.WriteLine(st & ": 1")

@@ -35,17 +35,17 @@ Partial Public Class PowderFileTypes
                     Line = objReader.ReadLine
                 End While
                 'Analish...
-                LStart = DecimalFromChr(Buffer, "Start: ", Chr(10))
-                LStop = DecimalFromChr(Buffer, "End: ", Chr(10))
-                LStep = DecimalFromChr(Buffer, "Step: ", Chr(10))
-                Alpha1 = DecimalFromChr(Buffer, "Alpha1: ", Chr(10))
-                Alpha2 = DecimalFromChr(Buffer, "Alpha2: ", Chr(10))
+                LStart = ReturnFirstValueFromString(Buffer, "Start: ", Chr(10))
+                LStop = ReturnFirstValueFromString(Buffer, "End: ", Chr(10))
+                LStep = ReturnFirstValueFromString(Buffer, "Step: ", Chr(10))
+                Alpha1 = ReturnFirstValueFromString(Buffer, "Alpha1: ", Chr(10))
+                Alpha2 = ReturnFirstValueFromString(Buffer, "Alpha2: ", Chr(10))
                 ' The ratio is fixed and not read from the file.
                 Ratio = 0.5
                 ' Only the one line after the marker is parsed, so all intensities must be on that
                 ' line.
                 Line = objReader.ReadLine
-                If StringToDecimalArray(Line, Y) = False Then
+                If CutStringIntoIntegers(Line, Y) = False Then
                     objReader.Close()
                     Return 1
                 End If

@@ -13,7 +13,7 @@ Partial Public Class PowderFileTypes
         ''' <summary>
         ''' Compares the leading identifier of the file with a sequence of signatures, and reads the
         ''' header and intensities of the matching layout. Values are joined into text with a
-        ''' separator and handed to DoIntensities. A True result jumps to Bye and the shared final
+        ''' separator and handed to CutStringIntoIntegers. A True result jumps to Bye and the shared final
         ''' code, while False returns the branch's own code. Any exception is caught and returned as
         ''' a code, never rethrown.
         ''' </summary>
@@ -59,7 +59,7 @@ Partial Public Class PowderFileTypes
                     For i As Integer = NumericBlobReader.ReadInt32(25008) To dl - NumericBlobReader.ReadInt32(25004) Step NumericBlobReader.ReadInt32(25012)
                         dt.Append(br.ReadSingle.ToString & StringBlobReader.ReadString(1802))
                     Next i
-                    If DoIntensities(dt.ToString, YValues) Then GoTo Bye
+                    If CutStringIntoIntegers(dt.ToString, YValues) Then GoTo Bye
                     br.Close()
                     Return CByte(NumericBlobReader.ReadInt32(25016))
 
@@ -85,7 +85,7 @@ Partial Public Class PowderFileTypes
                         If LstartTest > CSng(LStop) Then Exit For
                         Data.Append(br.ReadInt32.ToString & StringBlobReader.ReadString(1802))
                     Next k
-                    If DoIntensities(Data.ToString, YValues) Then GoTo Bye
+                    If CutStringIntoIntegers(Data.ToString, YValues) Then GoTo Bye
                     br.Close()
                     Return CByte(NumericBlobReader.ReadInt32(25064))
 
@@ -165,7 +165,7 @@ Partial Public Class PowderFileTypes
                                 End If
                             End If
                         Next iCount
-                        If DoIntensities(tj6Str.ToString, YValues) Then GoTo Bye
+                        If CutStringIntoIntegers(tj6Str.ToString, YValues) Then GoTo Bye
                         br.Close()
                         Return CByte(NumericBlobReader.ReadInt32(25208))
                     End If
@@ -228,7 +228,7 @@ Partial Public Class PowderFileTypes
                         ' The sense is reversed from the single-scan branches. Here a False result
                         ' ends the whole read with this branch's code, while True goes on to write
                         ' the scan file.
-                        If Not DoIntensities(ScanData.ToString, YValues) Then
+                        If Not CutStringIntoIntegers(ScanData.ToString, YValues) Then
                             br.Close()
                             Return CByte(NumericBlobReader.ReadInt32(25296))
                         End If
@@ -273,7 +273,7 @@ Partial Public Class PowderFileTypes
                     For k As Integer = NumericBlobReader.ReadInt32(25392) To NumPoints Step NumericBlobReader.ReadInt32(25396)
                         PointData.Append(br.ReadSingle.ToString & StringBlobReader.ReadString(1802))
                     Next k
-                    If DoIntensities(PointData.ToString, YValues) Then GoTo Bye
+                    If CutStringIntoIntegers(PointData.ToString, YValues) Then GoTo Bye
                     br.Close()
                     Return CByte(NumericBlobReader.ReadInt32(25400))
 
@@ -323,7 +323,7 @@ Partial Public Class PowderFileTypes
                             If LstartTest > CSng(LStop) Then Exit For
                             tj6Str.Append(br.ReadSingle.ToString & StringBlobReader.ReadString(1802))
                         Next iCount
-                        If DoIntensities(tj6Str.ToString, YValues) Then GoTo Bye
+                        If CutStringIntoIntegers(tj6Str.ToString, YValues) Then GoTo Bye
                         br.Close()
                         Return CByte(NumericBlobReader.ReadInt32(25468))
                     ElseIf notday >= NumericBlobReader.ReadInt32(25472) AndAlso notday <= NumericBlobReader.ReadInt32(25476) Then
@@ -343,7 +343,7 @@ Partial Public Class PowderFileTypes
                             If LstartTest > CSng(LStop) Then Exit For
                             tj6Str.Append(br.ReadSingle.ToString & StringBlobReader.ReadString(1802))
                         Next iCount
-                        If DoIntensities(tj6Str.ToString, YValues) Then GoTo Bye
+                        If CutStringIntoIntegers(tj6Str.ToString, YValues) Then GoTo Bye
                         br.Close()
                         Return CByte(NumericBlobReader.ReadInt32(25500))
                     End If
@@ -363,7 +363,7 @@ Partial Public Class PowderFileTypes
                     For k As Integer = NumericBlobReader.ReadInt32(25528) To NumPoints Step NumericBlobReader.ReadInt32(25532)
                         PointData.Append(br.ReadSingle.ToString & StringBlobReader.ReadString(1802))
                     Next k
-                    If DoIntensities(PointData.ToString, YValues) Then GoTo Bye
+                    If CutStringIntoIntegers(PointData.ToString, YValues) Then GoTo Bye
                     br.Close()
                     Return CByte(NumericBlobReader.ReadInt32(25536))
 
@@ -479,7 +479,7 @@ Partial Public Class PowderFileTypes
                             For iCount As Integer = NumericBlobReader.ReadInt32(25684) To NumPoints Step NumericBlobReader.ReadInt32(25688)
                                 ScanData.Append(br.ReadSingle.ToString & StringBlobReader.ReadString(1802))
                             Next iCount
-                            If Not DoIntensities(ScanData.ToString, YValues) Then
+                            If Not CutStringIntoIntegers(ScanData.ToString, YValues) Then
                                 br.Close()
                                 Return CByte(NumericBlobReader.ReadInt32(25692))
                             End If
@@ -594,7 +594,7 @@ Partial Public Class PowderFileTypes
                                 fr.Position = fr.Position + NumericBlobReader.ReadInt32(25952)
                             Next iCount
                         End If
-                        If DoIntensities(ScanData.ToString, YValues) Then GoTo Bye
+                        If CutStringIntoIntegers(ScanData.ToString, YValues) Then GoTo Bye
                         br.Close()
                         Return CByte(NumericBlobReader.ReadInt32(25960))
                     End If
@@ -700,7 +700,7 @@ Partial Public Class PowderFileTypes
                                 tj6Str.Append(br.ReadInt32.ToString & StringBlobReader.ReadString(1802))
                                 DefaultCommonStepTime = br.ReadInt32 / NumericBlobReader.ReadSingle(26128)
                             Next iCount
-                            If DoIntensities(tj6Str.ToString, YValues) Then GoTo Bye
+                            If CutStringIntoIntegers(tj6Str.ToString, YValues) Then GoTo Bye
                             br.Close()
                             Return CByte(NumericBlobReader.ReadInt32(26136))
                         ElseIf notday = NumericBlobReader.ReadInt32(26140) Then
@@ -727,7 +727,7 @@ Partial Public Class PowderFileTypes
                                 tj6Str.Append(br.ReadInt32.ToString & StringBlobReader.ReadString(1802))
                                 junk = br.ReadBytes(NumericBlobReader.ReadInt32(26180))
                             Next iCount
-                            If DoIntensities(tj6Str.ToString, YValues) Then GoTo Bye
+                            If CutStringIntoIntegers(tj6Str.ToString, YValues) Then GoTo Bye
                             br.Close()
                             Return CByte(NumericBlobReader.ReadInt32(26188))
                         End If
@@ -760,7 +760,7 @@ Partial Public Class PowderFileTypes
                             If LstartTest > CSng(LStop) Then Exit For
                             tj6Str.Append((br.ReadSingle / NumericBlobReader.ReadSingle(26256)).ToString & StringBlobReader.ReadString(1802))
                         Next iCount
-                        If DoIntensities(tj6Str.ToString, YValues) Then GoTo Bye
+                        If CutStringIntoIntegers(tj6Str.ToString, YValues) Then GoTo Bye
                         br.Close()
                         Return CByte(NumericBlobReader.ReadInt32(26264))
                     End If
@@ -810,10 +810,10 @@ Partial Public Class PowderFileTypes
                         For k As Integer = NumericBlobReader.ReadInt32(26340) To NumPoints Step NumericBlobReader.ReadInt32(26344)
                             ' This branch formats each intensity with a format string. The others
                             ' use the current culture's default ToString, so the parser behind
-                            ' DoIntensities has to accept both.
+                            ' CutStringIntoIntegers has to accept both.
                             PointData.Append(br.ReadSingle.ToString(StringBlobReader.ReadString(21619)) & StringBlobReader.ReadString(1802))
                         Next k
-                        If DoIntensities(PointData.ToString, YValues) Then GoTo Bye
+                        If CutStringIntoIntegers(PointData.ToString, YValues) Then GoTo Bye
                         br.Close()
                         Return CByte(NumericBlobReader.ReadInt32(26348))
                     End If
@@ -853,7 +853,7 @@ Partial Public Class PowderFileTypes
                         For iCount As Integer = NumericBlobReader.ReadInt32(26392) To NumPoints Step NumericBlobReader.ReadInt32(26396)
                             ScanData.Append(br.ReadSingle.ToString & StringBlobReader.ReadString(1802))
                         Next iCount
-                        If Not DoIntensities(ScanData.ToString, YValues) Then
+                        If Not CutStringIntoIntegers(ScanData.ToString, YValues) Then
                             br.Close()
                             Return CByte(NumericBlobReader.ReadInt32(26400))
                         End If

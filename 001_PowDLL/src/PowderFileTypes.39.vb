@@ -50,7 +50,7 @@ Partial Public Class PowderFileTypes
                     For j = 0 To 0
                         ' Exactly 1800 singles are read, whatever LStop holds.
                         For i = 1 To 1801 - 1
-                            ' ReplaceTableText separates the values so that ReadDecimalArray can
+                            ' ReplaceTableText separates the values so that CutStringIntoIntegers can
                             ' split them into Points.
                             buf.Append(CStr(CStr(binR.ReadSingle) & ReplaceTableText))
                         Next i
@@ -59,7 +59,7 @@ Partial Public Class PowderFileTypes
                         End If
                         binR.ReadInt32()
                     Next
-                    If ReadDecimalArray(buf.ToString, Me.Points) = False Then
+                    If CutStringIntoIntegers(buf.ToString, Me.Points) = False Then
                         binR.Close()
                         Return ReadErrors.NoDatasetEnteredErr
                     End If
@@ -68,7 +68,7 @@ Partial Public Class PowderFileTypes
             Catch ex As Exception
                 Dim F As Exception = ex
                 If sh = ShowErrors.ShowErr Then
-                    MsgBox(ErrHand.ErrorToString(F), MsgBoxStyle.Critical)
+                    MsgBox(F.Message, MsgBoxStyle.Critical)
                 End If
                 Return ReadErrors.ErrorInFileErr
             End Try
@@ -131,7 +131,7 @@ Partial Public Class PowderFileTypes
                         buf.Append(CStr(CStr(buf10) & ReplaceTableText))
                     Catch
                     End Try
-                    If ReadDecimalArray(buf.ToString, Me.Points) = False Then
+                    If CutStringIntoIntegers(buf.ToString, Me.Points) = False Then
                         binR.Close()
                         Return ReadErrors.ThereIsNotCooefficientInFileErr
                     End If
@@ -159,7 +159,7 @@ Partial Public Class PowderFileTypes
                         ' Only the last step time stays in DefaultCommonStepTime.
                         DefaultCommonStepTime = CSng(binR.ReadUInt32) / 1000
                     Next j
-                    If ReadDecimalArray(buf12.ToString, Me.Points) = False Then
+                    If CutStringIntoIntegers(buf12.ToString, Me.Points) = False Then
                         binR.Close()
                         Return ReadErrors.ThereIsNotCooefficientInFileErr
                     End If
@@ -168,7 +168,7 @@ Partial Public Class PowderFileTypes
             Catch ex As Exception
                 Dim F As Exception = ex
                 If sh = ShowErrors.ShowErr Then
-                    MsgBox(ErrHand.ErrorToString(F))
+                    MsgBox(F.Message)
                 End If
                 Return ReadErrors.ErrorInFileErr
 
@@ -224,7 +224,7 @@ Partial Public Class PowderFileTypes
                         Dim buf10 = (CSng(binR.ReadUInt32) * (1000)) / 1000
                         buf.Append(CStr(CStr(buf10) & ReplaceTableText))
                     Next i
-                    If ReadDecimalArray(buf.ToString, Me.Points) = False Then
+                    If CutStringIntoIntegers(buf.ToString, Me.Points) = False Then
                         binR.Close()
                         Return ReadErrors.ThereIsNotCooefficientInFileErr
                     End If
@@ -233,7 +233,7 @@ Partial Public Class PowderFileTypes
             Catch ex As Exception
                 Dim F As Exception = ex
                 If sh = ShowErrors.ShowErr Then
-                    MsgBox(ErrHand.ErrorToString(F), MsgBoxStyle.Critical)
+                    MsgBox(F.Message, MsgBoxStyle.Critical)
                 End If
                 Return ReadErrors.ErrorInFileErr
             End Try

@@ -19,7 +19,7 @@ Partial Public Class PowderFileTypes
 
             ' This call sits outside the Try block, so an exception thrown here reaches the caller
             ' instead of returning 1.
-            CalculateRatio(Alpha1, Alpha2, Ratio, DefaultAlpha1, DefaultAlpha2, DefaultRatio)
+            SetValues(Alpha1, Alpha2, Ratio, DefaultAlpha1, DefaultAlpha2, DefaultRatio)
             Try
 
                 ' The StreamWriter(path) constructor creates the file or overwrites an existing
@@ -73,14 +73,14 @@ Partial Public Class PowderFileTypes
                             LStep = stepOrig
                     End Select
                     ' From here on, n1 is used as the number of points in the new grid buf.
-                    buf = NiceRange(CDbl(LStart), CDbl(LStop), CDbl(LStep), n1)
-                    Y1a = InterpolateDataArrays(x, lambda, n, buf, n1)
+                    buf = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), n1)
+                    Y1a = dataLib.CSplineAFunc(x, lambda, n + 1, buf, n1)
 
                     For i = 0 To n1 - 1
                         If itype = 2 Then
-                            Y1a(i) = MolB2Ang(Y1a(i))
+                            Y1a(i) = Math.Log10(Y1a(i))
                         ElseIf itype = 1 Then
-                            Y1a(i) = MolRad2Ang(Y1a(i))
+                            Y1a(i) = Math.Sqrt(Y1a(i))
                         Else
                             Y1a(i) = Y1a(i)
                         End If
@@ -223,8 +223,8 @@ Partial Public Class PowderFileTypes
                         ' With a single point there are no gaps. The Decimal division then throws
                         ' and the function returns 1.
                         LStep = sum / step_ar.Length
-                        buf = NiceRange(CDbl(LStart), CDbl(LStop), CDbl(LStep), n1)
-                        Y1a = InterpolateDataArrays(x, lambda, n, buf, n1)
+                        buf = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), n1)
+                        Y1a = dataLib.CSplineAFunc(x, lambda, n + 1, buf, n1)
                         If LPCorrection Then
                             Dim yk() As Double
                             For i = 0 To n
@@ -252,7 +252,7 @@ Partial Public Class PowderFileTypes
 
                 With sw
                     .WriteLine(C0100000)
-                    .WriteLine(PSeudoInteger(C1036, C4040, New Decimal() {LStart, LStop, LStep, LStart, CDec(Alpha1)}))
+                    .WriteLine(FormHeader(C1036, C4040, New Decimal() {LStart, LStop, LStep, LStart, CDec(Alpha1)}))
                     ' The point count in the header comes from the final length of Points.
                     .WriteLine(C1037 & CStr(Points.Length) & C40)
                     .WriteLine(C8 & Format(PowderFileTypes.FileDateTime, ""))
@@ -266,7 +266,7 @@ Partial Public Class PowderFileTypes
 
                 For k As Integer = 0 To UBound(Points)
                     ' Each row holds the angle, the intensity and a fixed zero column.
-                    sw.WriteLine(PSeudoInteger(C1038, C4040, New Decimal() {l}) & PSeudoInteger(C1039, C4040, New Decimal() {Points(k)}) & C0X00M1699 & PSeudoInteger(C1039, C4040, New Decimal() {0}) & C0X00M1699)
+                    sw.WriteLine(FormHeader(C1038, C4040, New Decimal() {l}) & FormHeader(C1039, C4040, New Decimal() {Points(k)}) & C0X00M1699 & FormHeader(C1039, C4040, New Decimal() {0}) & C0X00M1699)
                     l = l + LStep
                 Next k
 
@@ -275,7 +275,7 @@ Partial Public Class PowderFileTypes
             Catch ex As Exception
                 ' The message appears only with ShowErr. The return code is 1 either way.
                 If sh = ShowErrors.ShowErr Then
-                    MsgBox(GetExceptionInfo(ex), vbAbort)
+                    MsgBox(ex.Message, vbAbort)
                 End If
                 Return 1
             End Try

@@ -36,28 +36,28 @@ Partial Public Class PowderFileTypes
             Loop
 
             ' Only header lines before the wavelength tag are searched.
-            LStep = CDec(ReplaceInLn(RawData, "_pd_proc_2theta_range_increment", mqok))
-            LStart = CDec(ReplaceInLn(RawData, "_pd_proc_2theta_range_min", mqok))
-            LStop = CDec(ReplaceInLn(RawData, "_pd_proc_2theta_range_max", mqok))
-            Alpha1 = CSng(ReplaceInLn(RawData, "_pd_meas_wavelength_ka1", mqok))
+            LStep = CDec(ReturnFirstValueFromString(RawData, "_pd_proc_2theta_range_increment", mqok))
+            LStart = CDec(ReturnFirstValueFromString(RawData, "_pd_proc_2theta_range_min", mqok))
+            LStop = CDec(ReturnFirstValueFromString(RawData, "_pd_proc_2theta_range_max", mqok))
+            Alpha1 = CSng(ReturnFirstValueFromString(RawData, "_pd_meas_wavelength_ka1", mqok))
             ' Fixed, not read from the file.
             Alpha2 = 1.54429F
             Ratio = 0.5F
 
             Dim sbST As System.Text.StringBuilder = New System.Text.StringBuilder("")
             Dim ll As Int32
-            Dim lastPt As Int32 = CInt(ToInt64(LStart, LStop, LStep) + 2)
+            Dim lastPt As Int32 = CInt(CalcHowManyY(LStart, LStop, LStep) + 2)
             For ll = 0 To lastPt
                lin = RTrim(LTrim(fr.ReadLine))
                Dim r As Double
                ' The first non-numeric line switches to multi-column parsing of the rest of the
                ' file.
-               If toDbl(lin, r) Then
-                  sbST.Append(toStr(r) & NL)
+               If Double.TryParse(lin, r) Then
+                  sbST.Append(CStr(r) & NL)
                Else
                   ll = lastPt
                   lin = lin & fr.ReadToEnd()
-                  If Not toArr(lin, numbers) Then
+                  If Not CutStringIntoIntegers(lin, numbers) Then
                      fr.Close()
                      Return CByte(PowFileErr.UnSpecifiedError)
                   End If
@@ -96,7 +96,7 @@ Partial Public Class PowderFileTypes
                End If
             Next
 
-            If Not toArr(sbST.ToString, YValues) Then fr.Close() : Return CByte(PowFileErr.IDsetButNoArrayWrittenErr)
+            If Not CutStringIntoIntegers(sbST.ToString, YValues) Then fr.Close() : Return CByte(PowFileErr.IDsetButNoArrayWrittenErr)
 
             fr.Close()
 

@@ -13,10 +13,10 @@ Partial Public Class PowderFileTypes
             Dim IndXNew As Integer
             Dim dcalc As Double()
             Dim Ycor As Double()
-            LorentzianPolarization.Tools.SetAlphas(Alpha1, Alpha2, Ratio, DefaultAlpha1, DefaultAlpha2, DefaultRatio)
+            SetValues(Alpha1, Alpha2, Ratio, DefaultAlpha1, DefaultAlpha2, DefaultRatio)
             Dim sw As StreamWriter
             Try
-                sw = LorentzianPolarization.Tools.WriteTXT(Fname)
+                sw = New StreamWriter(Fname)
                 ' The original range is kept here because LStart, LStop, LStep and Y of this
                 ' object are overwritten below and stay changed after the call returns.
                 Dim tstart As Decimal = Me.LStart
@@ -62,13 +62,13 @@ Partial Public Class PowderFileTypes
 
                     ' doXConversion returns the new uniform angle grid and sets IndXNew to its
                     ' point count; the intensities are then interpolated onto that grid.
-                    YNew = doXConversion(CDbl(Me.LStart), CDbl(Me.LStop), CDbl(Me.LStep), IndXNew)
-                    ZZ = interpolateData(X, XRaw, cnt, YNew, IndXNew)
+                    YNew = dataLib.createX0data(CDbl(Me.LStart), CDbl(Me.LStop), CDbl(Me.LStep), IndXNew)
+                    ZZ = dataLib.CSplineAFunc(X, XRaw, cnt + 1, YNew, IndXNew)
                     For j = 0 To IndXNew - 1
                         If itype = 2 Then
-                            ZZ(j) = two_theta_to_q(ZZ(j))
+                            ZZ(j) = Log10(ZZ(j))
                         ElseIf itype = 3 Then
-                            ZZ(j) = q_to_two_theta(ZZ(j))
+                            ZZ(j) = Sqrt(ZZ(j))
                         Else
                             ZZ(j) = ZZ(j)
                         End If
@@ -203,8 +203,8 @@ Partial Public Class PowderFileTypes
                         te = te + difX(j)
                     Next
                     Me.LStep = te / difX.Length
-                    YNew = doXConversion(CDbl(Me.LStart), CDbl(Me.LStop), CDbl(Me.LStep), IndXNew)
-                    ZZ = interpolateData(X, XRaw, cnt, YNew, IndXNew)
+                    YNew = dataLib.createX0data(CDbl(Me.LStart), CDbl(Me.LStop), CDbl(Me.LStep), IndXNew)
+                    ZZ = dataLib.CSplineAFunc(X, XRaw, cnt + 1, YNew, IndXNew)
                     If LPCorrection Then
                         For j = 0 To cnt Step 1
                             ReDim Preserve dcalc(j)
@@ -252,17 +252,17 @@ Partial Public Class PowderFileTypes
                 OneLine(4) = "_pd_meas_intensity_beta="
                 OneLine(5) = Format(Alpha2, "0.000")
                 OneLine(6) = "_pd_meas_2theta_range_min="
-                OneLine(7) = tools.FormatDecimal(LStart, 4)
+                OneLine(7) = FrmDec(LStart, 4)
                 OneLine(8) = "_pd_meas_2theta_range_max="
-                OneLine(9) = tools.FormatDecimal(LStop, 4)
+                OneLine(9) = FrmDec(LStop, 4)
                 OneLine(10) = "_pd_meas_2theta_range_inc="
-                OneLine(11) = tools.FormatDecimal(LStep, 4)
+                OneLine(11) = FrmDec(LStep, 4)
                 ' This label keeps its trailing space, unlike the other labels.
                 OneLine(12) = "_pd_meas_number_of_points= "
                 OneLine(13) = Y.Length.ToString()
                 OneLine(14) = "loop_"
 
-                Dim kk As String = LorentzianPolarization.Tools.CreatOneLine(OneLine)
+                Dim kk As String = String.Concat(OneLine)
                 sw.WriteLine(kk)
                 kk = ""
                 Dim finish As Boolean = False
@@ -300,14 +300,14 @@ Partial Public Class PowderFileTypes
 
             Catch ex As Exception
                 ' The message box appears only when sh equals 0. The error path returns before
-                ' Dim_Default is called, so the defaults are reset only after a successful write.
+                ' RestroreFileDateTime is called, so FileDateTime is reset only after a successful write.
                 If sh = 0 Then
                     MsgBox(ex.Message)
                 End If
                 FromObjectToFile = 0
                 Exit Function
             End Try
-            Call LorentzianPolarization.Tools.Dim_Default()
+            Call RestroreFileDateTime()
 
             ' The function returns 0 on success and on failure alike.
             FromObjectToFile = 0
