@@ -54,10 +54,9 @@ Partial Public Class PowderFileTypes
 
                         For i = 0 To DataCount
 
-                            ' The running angle is advanced before the check, so reading stops
-                            ' once it passes LStop. With start 10, stop 10.2 and step 0.1, two
-                            ' values are read.
-                            LstartTest = LstartTest + LStep
+                            ' The running angle is checked before each read and advanced after it,
+                            ' so every angle from LStart to LStop is read. With start 10, stop 10.2
+                            ' and step 0.1, three values are read.
                             'following should never happen.
                             Dim x As Integer
                             If LstartTest > LStop Then Exit For
@@ -65,6 +64,7 @@ Partial Public Class PowderFileTypes
                             ' CutStringIntoIntegers can parse them.
                             x = BR.ReadInt32()
                             inten.Append(x.ToString & " ")
+                            LstartTest = LstartTest + LStep
                         Next
                         If Not CutStringIntoIntegers(inten.ToString, Y) Then
                             BR.Close()
@@ -95,7 +95,7 @@ Partial Public Class PowderFileTypes
                         temp = tReader.ReadToEnd
                         Dim tempArray() As Decimal
                         If Not CutStringIntoIntegers(temp, tempArray) Then tReader.Close() : Return 6
-                        LStep = (tempArray(1) - tempArray(2))
+                        LStep = (tempArray(2) - tempArray(0))
                         LStart = tempArray(0)
                         LStop = tempArray(tempArray.GetUpperBound(0) - 1)
                         ' Values alternate angle, intensity. Six values give upper bound 5, so
