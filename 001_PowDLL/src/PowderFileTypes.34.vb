@@ -54,19 +54,19 @@ Partial Public Class PowderFileTypes
 
                         For i = 0 To DataCount
 
-                            ' The running angle is advanced before the check, so reading stops
-                            ' once it passes LStop. With start 10, stop 10.2 and step 0.1, two
-                            ' values are read.
-                            LstartTest = LstartTest + LStep
+                            ' The running angle is checked before each read and advanced after it,
+                            ' so every angle from LStart to LStop is read. With start 10, stop 10.2
+                            ' and step 0.1, three values are read.
                             'following should never happen.
                             Dim x As Integer
                             If LstartTest > LStop Then Exit For
                             ' Intensities are stored as 4 byte integers and joined with spaces so
-                            ' getThemDecimal can parse them.
+                            ' CutStringIntoIntegers can parse them.
                             x = BR.ReadInt32()
                             inten.Append(x.ToString & " ")
+                            LstartTest = LstartTest + LStep
                         Next
-                        If Not getThemDecimal(inten.ToString, Y) Then
+                        If Not CutStringIntoIntegers(inten.ToString, Y) Then
                             BR.Close()
                             Return 5
                         End If
@@ -94,8 +94,8 @@ Partial Public Class PowderFileTypes
                         temp = String.Empty
                         temp = tReader.ReadToEnd
                         Dim tempArray() As Decimal
-                        If Not getThemDecimal(temp, tempArray) Then tReader.Close() : Return 6
-                        LStep = (tempArray(1) - tempArray(2))
+                        If Not CutStringIntoIntegers(temp, tempArray) Then tReader.Close() : Return 6
+                        LStep = (tempArray(2) - tempArray(0))
                         LStart = tempArray(0)
                         LStop = tempArray(tempArray.GetUpperBound(0) - 1)
                         ' Values alternate angle, intensity. Six values give upper bound 5, so
@@ -126,12 +126,12 @@ Partial Public Class PowderFileTypes
                         temp = tReader.ReadLine
                         ' Reads the 11th line, which holds start, step, stop and the wavelength
                         ' settings at fixed positions.
-                        If Not getThemDecimal(temp, tempArray) Then tReader.Close() : Return 3
+                        If Not CutStringIntoIntegers(temp, tempArray) Then tReader.Close() : Return 3
                         LStart = tempArray(1) : LStep = tempArray(3)
                         LStop = tempArray(7) : Alpha1 = tempArray(10)
                         Alpha2 = tempArray(9) : Ratio = tempArray(11)
                         temp = tReader.ReadToEnd
-                        If Not getThemDecimal(temp, Y) Then tReader.Close() : Return 4
+                        If Not CutStringIntoIntegers(temp, Y) Then tReader.Close() : Return 4
 
                         tReader.Close()
                 End Select
