@@ -181,9 +181,12 @@ Partial Public Class PowderFileTypes
             .LStart = xs(0)
             .LStop = xs(UBound(xs))
             .LStep = If(UBound(xs) > 0, (xs(UBound(xs)) - xs(0)) / UBound(xs), 0D)
-            .Alpha1 = Sobj.Wavelength(0)
-            .Alpha2 = Sobj.Wavelength(1)
-            .Ratio = Sobj.Wavelength(2)
+            ' EDX and CIN files hold no wavelengths.
+            If fileExt <> ".EDX" AndAlso fileExt <> ".CIN" Then
+                .Alpha1 = Sobj.Wavelength(0)
+                .Alpha2 = Sobj.Wavelength(1)
+                .Ratio = Sobj.Wavelength(2)
+            End If
         End With
         ' dFile may now hold a numbered name, and the caller is not told it because the path is
         ' passed ByVal. The result is True only when the chosen writer reports its own success.
