@@ -6,11 +6,13 @@ root=$(cd "$(dirname "$0")/.." && pwd)
 cd "$root"
 dotnet build PowDLL.slnx -c Release -nologo -v q || exit 1
 out="$root/tests/PowDLL.Tests/bin/Release/net48"
-runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
+# The runner is copied beside the tests, so that the program's own folder (where it keeps its
+# Pow.xml) is the test output folder, not the NuGet cache.
+cp "${NUGET_PACKAGES:-$HOME/.nuget/packages}"/xunit.runner.console/2.9.3/tools/net48/* "$out"/ || exit 1
 export HOME="$root/tests/.home" MONO_IOMAP=all
 rm -rf "$HOME" && mkdir -p "$HOME"
 run() {
-  (cd "$out" && xvfb-run -a mono --debug "$runner" PowDLL.Tests.dll -nologo -noshadow -parallel none -xml "$HOME/results.xml") 2>&1 | tee "$HOME/run.log"
+  (cd "$out" && xvfb-run -a mono --debug xunit.console.exe PowDLL.Tests.dll -nologo -noshadow -parallel none -xml "$HOME/results.xml") 2>&1 | tee "$HOME/run.log"
   return "${PIPESTATUS[0]}"
 }
 run; rc=$?

@@ -1,0 +1,140 @@
+Imports System.IO
+Imports System.Reflection
+Imports PowDLL
+Imports PowDLLSampleApp
+
+''' <summary>
+''' The program's jobs through its main window, as a user drives them. Each test starts with no
+''' saved settings (the run has a HOME of its own).
+''' </summary>
+<Collection("Program")>
+Public Class ProgramTests
+    Implements IDisposable
+
+    Private ReadOnly programSettings As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Pow.xml")
+    Private ReadOnly userSettings As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "PowDLL", "Pow.xml")
+    Private main As Form1
+
+    Public Sub New()
+        File.Delete(programSettings)
+        If File.Exists(userSettings) Then File.Delete(userSettings)
+        Form1.xHDF = "x_axis" : Form1.yHDF = "nxdata"
+        Form1.ChannelA = 0 : Form1.ChannelB = 0
+        PowderFileTypes.DefaultAlpha1 = 0 : PowderFileTypes.DefaultAlpha2 = 0 : PowderFileTypes.DefaultRatio = 0
+        main = Start()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Not main.IsDisposed Then main.Close()
+        Application.DoEvents()
+    End Sub
+
+    Private Shared Function Start() As Form1
+        Dim f As New Form1
+        f.Show()
+        Application.DoEvents()
+        Return f
+    End Function
+
+    ''' <summary>A control, menu item or other part of a form, by its field name.</summary>
+    Private Shared Function Part(Of T)(ByVal f As Form, ByVal name As String) As T
+        Return CType(f.GetType().GetProperty(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(f), T)
+    End Function
+
+    Private Shared Sub Click(ByVal f As Form, ByVal name As String)
+        Dim item As Object = Part(Of Object)(f, name)
+        If TypeOf item Is MenuItem Then CType(item, MenuItem).PerformClick() Else CType(item, Button).PerformClick()
+        Application.DoEvents()
+    End Sub
+
+    <Fact>
+    Public Sub TheMainWindowOpensWithItsDefaultsAndAgainAfterAClose()
+        For pass As Integer = 1 To 2
+            Assert.True(main.Visible)
+            Assert.Equal({"File", "Options", "View", "Help"}, main.Menu.MenuItems.Cast(Of MenuItem)().Select(Function(m) m.Text).ToArray())
+            Assert.Equal({"Convert Single File", "Convert Multiple Files"}, Part(Of TabControl)(main, "Tab").TabPages.Cast(Of TabPage)().Select(Function(p) p.Text).ToArray())
+            Assert.Equal(0, Part(Of ComboBox)(main, "ComboWL").SelectedIndex)
+            Assert.Equal("1.54056", Part(Of TextBox)(main, "txtalpha1").Text)
+            main.Close()
+            Assert.True(File.Exists(userSettings))
+            main = Start()
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub SettingsSurviveACloseAndANewWindow()
+        main.Location = New Point(150, 120)
+        Click(main, "MenuItem9")
+        Part(Of ComboBox)(main, "ComboWL").SelectedIndex = 1
+        Part(Of CheckBox)(main, "CheckBoxDefaultWL").Checked = True
+        Click(main, "btnApply")
+        Form1.xHDF = "two_theta"
+        Form1.ChannelA = 0.02D
+        Part(Of TextBox)(main, "txtPrefix").Text = "a_"
+        main.Close()
+
+        Form1.xHDF = "x_axis"
+        Form1.ChannelA = 0
+        PowderFileTypes.DefaultAlpha1 = 0
+        main = Start()
+        Assert.Equal(1, Part(Of ComboBox)(main, "ComboWL").SelectedIndex)
+        Assert.Equal("1.78897", Part(Of TextBox)(main, "txtalpha1").Text)
+        Assert.Equal(1.78897F, PowderFileTypes.DefaultAlpha1)
+        Assert.Equal(New Point(150, 120), main.Location)
+        Assert.Equal("two_theta", Form1.xHDF)
+        Assert.Equal(0.02D, Form1.ChannelA)
+        Assert.Equal("a_", Part(Of TextBox)(main, "txtPrefix").Text)
+    End Sub
+
+    <Fact>
+    Public Sub ApplySetsTheLibrarysDefaultWavelengths()
+        Click(main, "MenuItem9")
+        Part(Of ComboBox)(main, "ComboWL").SelectedIndex = 1
+        Click(main, "btnApply")
+        Assert.Equal({1.78897F, 1.79285F, 0.5F}, {PowderFileTypes.DefaultAlpha1, PowderFileTypes.DefaultAlpha2, PowderFileTypes.DefaultRatio})
+        Assert.StartsWith("Current Ka: 1.788 Å (", Part(Of Label)(main, "lblShowDefaultWL").Text)
+    End Sub
+
+    <Fact>
+    Public Sub HdfModuleOkSetsTheFieldNames()
+        Click(main, "MenuItem11")
+        Dim hdf As Form5 = Form5.GlobalForm
+        Assert.True(hdf.Visible)
+        Part(Of TextBox)(hdf, "txtNexX").Text = "two_theta"
+        Part(Of TextBox)(hdf, "txtNexY").Text = "counts"
+        Click(hdf, "btnNexOK")
+        Assert.Equal({"two_theta", "counts"}, {Form1.xHDF, Form1.yHDF})
+        Assert.False(Part(Of MenuItem)(main, "MenuItem11").Checked)
+    End Sub
+
+    <Fact>
+    Public Sub EdxrdModuleOkSetsTheChannelFactors()
+        Click(main, "MenuItem16")
+        Dim edx As Form4 = Form4.GlobalForm
+        Assert.True(edx.Visible)
+        Part(Of TextBox)(edx, "txtEdxA").Text = "0.02"
+        Part(Of TextBox)(edx, "txtEdxB").Text = "0.1"
+        Click(edx, "btnEdxOK")
+        Assert.Equal({0.02D, 0.1D}, {Form1.ChannelA, Form1.ChannelB})
+        Assert.False(Part(Of MenuItem)(main, "MenuItem16").Checked)
+    End Sub
+
+    <Fact>
+    Public Sub PrefixAndSuffixShowInTheStatusStrip()
+        Part(Of TextBox)(main, "txtPrefix").Text = "a_"
+        Part(Of TextBox)(main, "txtSuffix").Text = "_b"
+        Assert.Equal("P: a_  |  S: _b", Part(Of ToolStripStatusLabel)(main, "ToolStripStatusLabel1").Text)
+    End Sub
+
+    <Fact>
+    Public Sub PatternPreviewOpensAndClosingItUnticksTheMenu()
+        Click(main, "MenuItem12")
+        Dim preview As Form2 = Form2.GlobalForm
+        Assert.True(preview.Visible)
+        Assert.True(Part(Of MenuItem)(main, "MenuItem12").Checked)
+        Assert.Equal({"File", "View", "Anode"}, preview.Menu.MenuItems.Cast(Of MenuItem)().Select(Function(m) m.Text).ToArray())
+        preview.Close()
+        Application.DoEvents()
+        Assert.False(Part(Of MenuItem)(main, "MenuItem12").Checked)
+    End Sub
+End Class
