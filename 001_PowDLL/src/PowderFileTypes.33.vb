@@ -298,9 +298,9 @@ Partial Public Class PowderFileTypes
                 '************************************************************************************
             Catch ex As Exception
                 Dim ans As MsgBoxResult
-                ' Only a ShowErrors value of zero shows the message box. Otherwise the error is
-                ' reported only through the return value.
-                If CInt(sh) = 0 Then
+                ' Only ShowErr shows the message box. Otherwise the error is reported only
+                ' through the return value.
+                If sh = ShowErrors.ShowErr Then
                     ans = MsgBox(ex.Message, CType(NumericBlobReader.ReadInt32(22244), MsgBoxStyle))
                 End If
                 FromObjectToFile = CByte(NumericBlobReader.ReadInt32(22248))

@@ -87,8 +87,8 @@ Partial Public Class PowderFileTypes
                 Next
                 rd.Close()
             Catch ex As Exception
-                ' The message box appears only when sh equals zero.
-                If sh = 0 Then
+                ' The message box appears only with ShowErr.
+                If sh = ShowErrors.ShowErr Then
                     MsgBox(ex.Message, CType(NumericBlobReader.ReadInt32(29240), MsgBoxStyle))
                 End If
                 Return CByte(NumericBlobReader.ReadInt32(29244))

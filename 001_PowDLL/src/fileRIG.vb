@@ -299,9 +299,9 @@ Partial Public Class PowderFileTypes
                 sw.Close()
 
             Catch ex As Exception
-                ' The message box appears only when sh equals 0. The error path returns before
+                ' The message box appears only with ShowErr. The error path returns before
                 ' RestroreFileDateTime is called, so FileDateTime is reset only after a successful write.
-                If sh = 0 Then
+                If sh = ShowErrors.ShowErr Then
                     MsgBox(ex.Message)
                 End If
                 FromObjectToFile = 0
