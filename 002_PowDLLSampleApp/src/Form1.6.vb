@@ -633,7 +633,6 @@ Partial Public Class Form1
             If Not rbcounts2cps.Checked Then
                 Me.rbcps2counts.PerformClick()
             End If
-            PowderFileTypes.CPS2COUNTS = True
         End If
     End Sub
     ''' <summary>

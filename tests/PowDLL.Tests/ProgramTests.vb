@@ -137,4 +137,64 @@ Public Class ProgramTests
         Application.DoEvents()
         Assert.False(Part(Of MenuItem)(main, "MenuItem12").Checked)
     End Sub
+    <Fact>
+    Public Sub OptionsReachTheLibrarysSettings()
+        Click(main, "MenuItem15")
+        Click(main, "MenuItem17")
+        Click(main, "MenuItem25")
+        Assert.True(PowderFileTypes.ProtectOverwrite And PowderFileTypes.Correct0to1counts And PowderFileTypes.alwaysXY)
+        Assert.Equal("Convert (now files are treated as XY)", Part(Of Button)(main, "btnConvert").Text)
+        Part(Of NumericUpDown)(main, "numericLinestoIgnore").Value = 2
+        Part(Of CheckBox)(main, "checkboxFlipXY").Checked = True
+        Assert.Equal(2, PowderFileTypes.LinesToIgnoreXY)
+        Assert.True(PowderFileTypes.FlipXY)
+
+        Part(Of CheckBox)(main, "CheckBox3").Checked = True
+        Part(Of NumericUpDown)(main, "spinDx").Value = 0.05D
+        Part(Of CheckBox)(main, "CheckBox4").Checked = True
+        Part(Of ComboBox)(main, "comboType").SelectedIndex = 1
+        Assert.Equal({0.05, 1.0, 1.0}, {PowderFileTypes.DeltaX, CDbl(PowderFileTypes.itype), If(PowderFileTypes.Transform, 1.0, 0.0)})
+        Part(Of CheckBox)(main, "CheckBox5").Checked = True
+        Part(Of ComboBox)(main, "comboAnodeTo").SelectedIndex = 2
+        Assert.True(PowderFileTypes.DoChangeAnode)
+        Assert.False(PowderFileTypes.Transform)
+        Assert.Equal(2, PowderFileTypes.iAnodeTypeTo)
+
+        ' Counts to cps stays chosen when the time per step is changed afterwards.
+        Dim time As TextBox = Part(Of TextBox)(main, "txtCpsCounts")
+        time.Text = "2"
+        Part(Of RadioButton)(main, "rbcounts2cps").Checked = True
+        time.Text = "4"
+        Assert.Equal(4.0F, PowderFileTypes.TimePerStep)
+        Assert.True(PowderFileTypes.COUNTS2CPS)
+        Assert.False(PowderFileTypes.CPS2COUNTS)
+        time.Text = ""
+        Assert.Equal(1.0F, PowderFileTypes.TimePerStep)
+        Assert.False(PowderFileTypes.COUNTS2CPS Or PowderFileTypes.CPS2COUNTS)
+        For Each item As String In {"MenuItem15", "MenuItem17", "MenuItem25"} : Click(main, item) : Next
+        For Each box As String In {"CheckBox3", "CheckBox4", "CheckBox5", "checkboxFlipXY"} : Part(Of CheckBox)(main, box).Checked = False : Next
+    End Sub
+
+    <Fact>
+    Public Sub AboutAndCheckForUpdatesShowTheRunningVersions()
+        Dim version As String = GetType(Form1).Assembly.GetName().Version.ToString()
+        Dim seen As New List(Of String)
+        Dim closer As New Timer With {.Interval = 100}
+        AddHandler closer.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+                                        If TypeOf f Is AboutBox OrElse TypeOf f Is Form3 Then
+                                            seen.AddRange(f.Controls.OfType(Of Label)().Select(Function(l) l.Text))
+                                            f.Close()
+                                        End If
+                                    Next
+                                End Sub
+        closer.Start()
+        Click(main, "MenuItem8")
+        Click(main, "MenuItem13")
+        closer.Stop()
+        Assert.Contains("PowDLLSampleApp", seen)
+        Assert.Contains("Version " & version, seen)
+        Assert.Contains("PowDLLSampleApp: " & version, seen)
+        Assert.Contains("PowDLL.dll: " & GetType(PowderFileTypes).Assembly.GetName().Version.ToString(), seen)
+    End Sub
 End Class
