@@ -28,7 +28,7 @@ Partial Public Class PowderFileTypes
             Dim gPol() As Double
             Dim gSD() As Double
             ' This call sits outside the Try, so an exception here reaches the caller instead of
-            ' returning DoShowErr.
+            ' returning ShowErr.
             SetValues(Alpha1, Alpha2, Ratio, DefaultAlpha1, DefaultAlpha2, DefaultRatio)
             Try
 

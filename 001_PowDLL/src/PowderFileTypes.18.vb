@@ -54,7 +54,7 @@ Partial Public Class PowderFileTypes
 
                 sr.Close()
             Catch ex As Exception
-                ' The error is shown to the user only with Show_All_Errors.
+                ' The error is shown to the user only with ShowErr.
                 If sh = ShowErrors.ShowErr Then
                     MsgBox(ex.Message, CType(Singletons.NumericBlobReader.ReadInt32(11400), MsgBoxStyle))
                 End If

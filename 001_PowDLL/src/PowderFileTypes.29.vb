@@ -4,7 +4,7 @@ Partial Public Class PowderFileTypes
     Partial Private Structure fileGSAS
         ''' <summary>
         ''' Writes Y to Fname. Returns Successful, or ErrorS after any exception, and shows a
-        ''' message box only when sh is DoShowErr.
+        ''' message box only when sh is ShowErr.
         ''' </summary>
         Public Function FromObjectToFile(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
             Try

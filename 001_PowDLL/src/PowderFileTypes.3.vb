@@ -173,9 +173,9 @@ Partial Public Class PowderFileTypes
                 End If
                 Return False
         End Select
-        ' Each case above gave the writer its intensities under its own field name; the scan
-        ' range and wavelengths have the same names in every writer. The record's angles are
-        ' evenly spaced, so the step is the mean spacing.
+        ' Each case above (but RAW, which has no writer) gave the writer its intensities under its
+        ' own field name; the scan range and wavelengths have the same names in every writer. The
+        ' record's angles are evenly spaced, so the step is the mean spacing.
         Dim xs() As Decimal = Sobj.XValues
         With Fobj
             .LStart = xs(0)

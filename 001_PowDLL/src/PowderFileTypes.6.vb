@@ -12,7 +12,7 @@ Partial Public Class PowderFileTypes
 
         ''' <summary>
         ''' Returns 1 on success, 52 when the profile text cannot be turned into numbers, and 53
-        ''' on any exception. A message is shown only when sh is DoShowError.
+        ''' on any exception. A message is shown only when sh is ShowErr.
         ''' </summary>
         Function FromFileToObject(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
             Try

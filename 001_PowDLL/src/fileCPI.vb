@@ -102,7 +102,7 @@ Partial Public Class PowderFileTypes
                                     dp(ii) = 1.5418 * Math.Atan(1.5406 * Math.Tan(dp(ii) / 360 * Math.PI)) * (360 / Math.PI)
                                 Next ii
                                 ' Alpha1 and Alpha2 are overwritten here, so the header is written
-                                ' with the target values, not the defaults set by CheckAlphaRatio.
+                                ' with the target values, not the defaults set by SetValues.
                                 Alpha1 = 1.5445
                                 Alpha2 = 1.5433
                             ElseIf iAnodeTypeTo = 2 Then

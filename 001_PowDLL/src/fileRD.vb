@@ -5,7 +5,7 @@ Partial Public Class PowderFileTypes
         ''' <summary>
         ''' Writes the pattern in the layout FromFileToObject reads: the RD signature and its padding,
         ''' Alpha1, Alpha2 and Ratio, four spare bytes, LStep, LStart and LStop as Doubles, four spare
-        ''' bytes, then each intensity as an unsigned integer in thousandths.
+        ''' bytes, then each intensity (after counts <-> cps) as an unsigned integer in thousandths.
         ''' </summary>
         Public Function FromObjectToFile(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
             Try
@@ -21,6 +21,13 @@ Partial Public Class PowderFileTypes
                 binW.Write(CDbl(Me.LStart))
                 binW.Write(CDbl(Me.LStop))
                 binW.Write(New Byte(3) {})
+                ' The counts <-> cps stage of every writer. A TimePerStep of zero skips it.
+                If TimePerStep <> 0 Then
+                    For t As Integer = 0 To UBound(Me.Points)
+                        If COUNTS2CPS Then Me.Points(t) = CDec(CSng(Me.Points(t)) / TimePerStep)
+                        If CPS2COUNTS Then Me.Points(t) = CDec(CSng(Me.Points(t)) * TimePerStep)
+                    Next
+                End If
                 For Each v As Decimal In Me.Points
                     binW.Write(CUInt(v * 1000))
                 Next

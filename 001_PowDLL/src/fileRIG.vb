@@ -60,7 +60,7 @@ Partial Public Class PowderFileTypes
 
                     End If
 
-                    ' doXConversion returns the new uniform angle grid and sets IndXNew to its
+                    ' createX0data returns the new uniform angle grid and sets IndXNew to its
                     ' point count; the intensities are then interpolated onto that grid.
                     YNew = dataLib.createX0data(CDbl(Me.LStart), CDbl(Me.LStop), CDbl(Me.LStep), IndXNew)
                     ZZ = dataLib.CSplineAFunc(X, XRaw, cnt + 1, YNew, IndXNew)
