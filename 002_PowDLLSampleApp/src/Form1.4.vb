@@ -223,7 +223,7 @@ Partial Public Class Form1
                 Select Case TabOptions.SelectedTab.Text
                     Case "Wavelength"
                         .SaveSetting("Pow", "Settings", "TabOptionsTab", 0)
-                    Case "XY(E) Files info"
+                    Case "XY(E)"
                         .SaveSetting("Pow", "Settings", "TabOptionsTab", 1)
                     Case "Prefix/Suffix"
                         .SaveSetting("Pow", "Settings", "TabOptionsTab", 2)

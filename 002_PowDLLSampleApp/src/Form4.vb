@@ -32,9 +32,13 @@ Public Class Form4
     ''' files passes to the library.
     ''' </summary>
     Private Sub btnEdxOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEdxOK.Click
-        Form1.ChannelA = txtEdxA.Text
-        Form1.ChannelB = txtEdxB.Text
-        Me.Close()
+        Try
+            Form1.ChannelA = txtEdxA.Text
+            Form1.ChannelB = txtEdxB.Text
+            Me.Close()
+        Catch ex As Exception
+            MsgBox(ex.Message)
+        End Try
     End Sub
 
     Private Sub Form4_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load

@@ -5,7 +5,7 @@ Imports PowDLLSampleApp
 
 ''' <summary>
 ''' The program's jobs through its main window, as a user drives them. Each test starts with no
-''' saved settings (the run has a HOME of its own).
+''' per-user settings (the run has a HOME of its own), only the Pow.xml shipped beside the program.
 ''' </summary>
 <Collection("Program")>
 Public Class ProgramTests
@@ -16,7 +16,6 @@ Public Class ProgramTests
     Private main As Form1
 
     Public Sub New()
-        File.Delete(programSettings)
         If File.Exists(userSettings) Then File.Delete(userSettings)
         Form1.xHDF = "x_axis" : Form1.yHDF = "nxdata"
         Form1.ChannelA = 0 : Form1.ChannelB = 0
@@ -63,11 +62,20 @@ Public Class ProgramTests
 
     <Fact>
     Public Sub SettingsSurviveACloseAndANewWindow()
+        ' A first session without Apply: the shipped Pow.xml beside the program keeps the
+        ' wavelengths saved later readable at every start.
+        Assert.True(File.Exists(programSettings))
+        main.Close()
+        main = Start()
+
         main.Location = New Point(150, 120)
         Click(main, "MenuItem9")
         Part(Of ComboBox)(main, "ComboWL").SelectedIndex = 1
         Part(Of CheckBox)(main, "CheckBoxDefaultWL").Checked = True
         Click(main, "btnApply")
+        Assert.Equal({1.78897F, 1.79285F, 0.5F}, {PowderFileTypes.DefaultAlpha1, PowderFileTypes.DefaultAlpha2, PowderFileTypes.DefaultRatio})
+        Assert.StartsWith("Current Ka: 1.788 Å (", Part(Of Label)(main, "lblShowDefaultWL").Text)
+        Click(main, "MenuItem18")
         Form1.xHDF = "two_theta"
         Form1.ChannelA = 0.02D
         Part(Of TextBox)(main, "txtPrefix").Text = "a_"
@@ -80,19 +88,12 @@ Public Class ProgramTests
         Assert.Equal(1, Part(Of ComboBox)(main, "ComboWL").SelectedIndex)
         Assert.Equal("1.78897", Part(Of TextBox)(main, "txtalpha1").Text)
         Assert.Equal(1.78897F, PowderFileTypes.DefaultAlpha1)
+        Assert.StartsWith("Current Ka: 1.788 Å (", Part(Of Label)(main, "lblShowDefaultWL").Text)
+        Assert.Equal(1, Part(Of TabControl)(main, "TabOptions").SelectedIndex)
         Assert.Equal(New Point(150, 120), main.Location)
         Assert.Equal("two_theta", Form1.xHDF)
         Assert.Equal(0.02D, Form1.ChannelA)
         Assert.Equal("a_", Part(Of TextBox)(main, "txtPrefix").Text)
-    End Sub
-
-    <Fact>
-    Public Sub ApplySetsTheLibrarysDefaultWavelengths()
-        Click(main, "MenuItem9")
-        Part(Of ComboBox)(main, "ComboWL").SelectedIndex = 1
-        Click(main, "btnApply")
-        Assert.Equal({1.78897F, 1.79285F, 0.5F}, {PowderFileTypes.DefaultAlpha1, PowderFileTypes.DefaultAlpha2, PowderFileTypes.DefaultRatio})
-        Assert.StartsWith("Current Ka: 1.788 Å (", Part(Of Label)(main, "lblShowDefaultWL").Text)
     End Sub
 
     <Fact>
@@ -117,6 +118,25 @@ Public Class ProgramTests
         Click(edx, "btnEdxOK")
         Assert.Equal({0.02D, 0.1D}, {Form1.ChannelA, Form1.ChannelB})
         Assert.False(Part(Of MenuItem)(main, "MenuItem16").Checked)
+
+        ' A factor that is no number shows the message and keeps the module open.
+        Click(main, "MenuItem16")
+        edx = Form4.GlobalForm
+        Part(Of TextBox)(edx, "txtEdxA").Text = ""
+        Dim shown As New List(Of String)
+        Dim closer As New Timer With {.Interval = 100}
+        AddHandler closer.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+                                        If Not (TypeOf f Is Form1 OrElse TypeOf f Is Form4) Then shown.Add(f.GetType().Name) : f.Close()
+                                    Next
+                                End Sub
+        closer.Start()
+        Click(edx, "btnEdxOK")
+        closer.Stop()
+        Assert.NotEmpty(shown)
+        Assert.True(edx.Visible)
+        Assert.Equal(0.02D, Form1.ChannelA)
+        edx.Close()
     End Sub
 
     <Fact>
