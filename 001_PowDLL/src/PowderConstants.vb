@@ -14,8 +14,6 @@ Namespace PowderDFile
         Public Const CrKa2 As Double = 2.29361
         Public Const MoKa1 As Double = 0.7093
         Public Const MoKa2 As Double = 0.71359
-        Public Const AgKa1 As Double = 0.55941
-        Public Const AgKa2 As Double = 0.5674
         Public Const KaRatio As Single = 0.5
         ''' <summary>Degrees to radians.</summary>
         Public Const DTR As Double = Math.PI / 180

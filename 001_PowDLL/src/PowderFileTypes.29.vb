@@ -121,7 +121,7 @@ Partial Public Class PowderFileTypes
                                 Alpha1 = CSng(1.936) : Alpha2 = CSng(1.939)
                             End If
                         ' lAnodeTypeFromOther is the source wavelength. It must be nonzero and in
-                        ' the same unit as Lam.
+                        ' the same unit (Å) as the K-alpha constants.
                         Case 5 'other
                             If iAnodeTypeTo = 0 Then
                                 For i = 0 To N

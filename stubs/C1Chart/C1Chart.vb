@@ -176,8 +176,6 @@ Public Class C1Chart
         Return True
     End Function
 
-    ''' <summary>The drawn line nearest to a client point inside the plot, within 5 pixels, and the
-    ''' nearer data point of that line's segment. False (and -1, -1) when no line is that close.</summary>
     ''' <summary>The drawn line nearest to (x, y) inside the plot, and its distance in pixels.</summary>
     Friend Function NearestSeries(x As Integer, y As Integer, ByRef seriesIndex As Integer, ByRef distance As Integer) As Boolean
         seriesIndex = -1 : distance = -1
@@ -535,60 +533,37 @@ Public Class ChartArea
     Public ReadOnly Property AxisY As ChartAxis
 End Class
 
-''' <summary>Min and Max follow the data while AutoMin / AutoMax are True; setting one turns its Auto off.</summary>
+''' <summary>Min and Max follow the data: the stand-in does not zoom, so both axes always scale
+''' automatically, and turning AutoMin / AutoMax back on (all the program does) changes nothing.</summary>
 <TypeConverter(GetType(ExpandableObjectConverter))>
 Public Class ChartAxis
     Private ReadOnly _owner As C1Chart
     Private ReadOnly _isX As Boolean
-    Private _min, _max As Double
-    Private _autoMin As Boolean = True, _autoMax As Boolean = True
 
     Friend Sub New(owner As C1Chart, isX As Boolean)
         _owner = owner
         _isX = isX
     End Sub
 
-    Public Property Min As Double
+    Public ReadOnly Property Min As Double
         Get
-            Return If(_autoMin, _owner.DataRange(_isX)(0), _min)
+            Return _owner.DataRange(_isX)(0)
         End Get
-        Set(value As Double)
-            _min = value
-            _autoMin = False
-            _owner.Invalidate()
-        End Set
     End Property
 
-    Public Property Max As Double
+    Public ReadOnly Property Max As Double
         Get
-            Return If(_autoMax, _owner.DataRange(_isX)(1), _max)
+            Return _owner.DataRange(_isX)(1)
         End Get
-        Set(value As Double)
-            _max = value
-            _autoMax = False
-            _owner.Invalidate()
-        End Set
     End Property
 
-    Public Property AutoMin As Boolean
-        Get
-            Return _autoMin
-        End Get
+    Public WriteOnly Property AutoMin As Boolean
         Set(value As Boolean)
-            If Not value AndAlso _autoMin Then _min = Min
-            _autoMin = value
-            _owner.Invalidate()
         End Set
     End Property
 
-    Public Property AutoMax As Boolean
-        Get
-            Return _autoMax
-        End Get
+    Public WriteOnly Property AutoMax As Boolean
         Set(value As Boolean)
-            If Not value AndAlso _autoMax Then _max = Max
-            _autoMax = value
-            _owner.Invalidate()
         End Set
     End Property
 End Class

@@ -1,7 +1,8 @@
 ' Replacement for the commercial C1.C1Excel component. It is a small working stand-in, written only
 ' from the library's own calls (fileXLS.FromObjectToFile in PowderFileTypes.11.vb), and it holds only
 ' the members the library uses. The work is done through NPOI, which reads and writes .xls (BIFF8)
-' workbooks. The wrappers resolve the NPOI objects each time, so they stay valid after Load.
+' workbooks. The wrappers resolve the NPOI objects each time, so they stay valid after Load. The library
+' only sets names, values and styles, so those are write-only.
 Imports System.IO
 Imports NPOI.HSSF.UserModel
 Imports NPOI.SS.UserModel
@@ -63,10 +64,7 @@ Public Class XLSheet
         End Get
     End Property
 
-    Public Property Name As String
-        Get
-            Return book.Workbook.GetSheetName(index)
-        End Get
+    Public WriteOnly Property Name As String
         Set(ByVal value As String)
             book.Workbook.SetSheetName(index, value)
         End Set
@@ -102,15 +100,7 @@ Public Class XLCell
     End Function
 
     ' Text is written as text, anything else (the library writes Decimals) as a number.
-    Public Property Value As Object
-        Get
-            Dim c As ICell = GetCell()
-            Select Case c.CellType
-                Case CellType.Numeric : Return c.NumericCellValue
-                Case CellType.String : Return c.StringCellValue
-                Case Else : Return Nothing
-            End Select
-        End Get
+    Public WriteOnly Property Value As Object
         Set(ByVal value As Object)
             Dim c As ICell = GetCell()
             If TypeOf value Is String Then
@@ -121,7 +111,6 @@ Public Class XLCell
         End Set
     End Property
 
-    ' The library only sets a cell's style.
     Public WriteOnly Property Style As XLStyle
         Set(ByVal value As XLStyle)
             GetCell().CellStyle = value.ToCellStyle()
@@ -135,38 +124,29 @@ Public Class XLStyle
     Private ReadOnly book As C1XLBook
     Private mBorderLeft As XLLineStyleEnum
     Private mAlignHorz As XLAlignHorzEnum
-    ' The NPOI style, made in the book's current workbook when the style is first given to a cell.
+    ' The NPOI style, made when the style is first given to a cell; the library sets the border and
+    ' the alignment before that.
     Private CellStyle As ICellStyle
-    Private Workbook As HSSFWorkbook
 
     Public Sub New(ByVal book As C1XLBook)
         Me.book = book
     End Sub
 
-    Public Property BorderLeft As XLLineStyleEnum
-        Get
-            Return mBorderLeft
-        End Get
+    Public WriteOnly Property BorderLeft As XLLineStyleEnum
         Set(ByVal value As XLLineStyleEnum)
             mBorderLeft = value
-            If CellStyle IsNot Nothing Then CellStyle.BorderLeft = CType(value, BorderStyle)
         End Set
     End Property
 
-    Public Property AlignHorz As XLAlignHorzEnum
-        Get
-            Return mAlignHorz
-        End Get
+    Public WriteOnly Property AlignHorz As XLAlignHorzEnum
         Set(ByVal value As XLAlignHorzEnum)
             mAlignHorz = value
-            If CellStyle IsNot Nothing Then CellStyle.Alignment = CType(value, HorizontalAlignment)
         End Set
     End Property
 
     Friend Function ToCellStyle() As ICellStyle
-        If CellStyle Is Nothing OrElse Workbook IsNot book.Workbook Then
-            Workbook = book.Workbook
-            CellStyle = Workbook.CreateCellStyle()
+        If CellStyle Is Nothing Then
+            CellStyle = book.Workbook.CreateCellStyle()
             CellStyle.BorderLeft = CType(mBorderLeft, BorderStyle)
             CellStyle.Alignment = CType(mAlignHorz, HorizontalAlignment)
         End If
