@@ -46,6 +46,22 @@ Public Class ProgramTests
         Application.DoEvents()
     End Sub
 
+    ''' <summary>
+    ''' Clicks while closing, every 100 ms, each window other than the main window and f that is
+    ''' open (a modal dialog or message box would block the test); look sees each before it closes.
+    ''' </summary>
+    Private Shared Sub ClickClosingDialogs(ByVal f As Form, ByVal name As String, ByVal look As Action(Of Form))
+        Dim closer As New Timer With {.Interval = 100}
+        AddHandler closer.Tick, Sub()
+                                    For Each d As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+                                        If d IsNot f AndAlso Not TypeOf d Is Form1 Then look(d) : d.Close()
+                                    Next
+                                End Sub
+        closer.Start()
+        Click(f, name)
+        closer.Stop()
+    End Sub
+
     <Fact>
     Public Sub TheMainWindowOpensWithItsDefaultsAndAgainAfterAClose()
         For pass As Integer = 1 To 2
@@ -123,16 +139,8 @@ Public Class ProgramTests
         Click(main, "MenuItem16")
         edx = Form4.GlobalForm
         Part(Of TextBox)(edx, "txtEdxA").Text = ""
-        Dim shown As New List(Of String)
-        Dim closer As New Timer With {.Interval = 100}
-        AddHandler closer.Tick, Sub()
-                                    For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-                                        If Not (TypeOf f Is Form1 OrElse TypeOf f Is Form4) Then shown.Add(f.GetType().Name) : f.Close()
-                                    Next
-                                End Sub
-        closer.Start()
-        Click(edx, "btnEdxOK")
-        closer.Stop()
+        Dim shown As New List(Of Form)
+        ClickClosingDialogs(edx, "btnEdxOK", AddressOf shown.Add)
         Assert.NotEmpty(shown)
         Assert.True(edx.Visible)
         Assert.Equal(0.02D, Form1.ChannelA)
@@ -199,19 +207,9 @@ Public Class ProgramTests
     Public Sub AboutAndCheckForUpdatesShowTheRunningVersions()
         Dim version As String = GetType(Form1).Assembly.GetName().Version.ToString()
         Dim seen As New List(Of String)
-        Dim closer As New Timer With {.Interval = 100}
-        AddHandler closer.Tick, Sub()
-                                    For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-                                        If TypeOf f Is AboutBox OrElse TypeOf f Is Form3 Then
-                                            seen.AddRange(f.Controls.OfType(Of Label)().Select(Function(l) l.Text))
-                                            f.Close()
-                                        End If
-                                    Next
-                                End Sub
-        closer.Start()
-        Click(main, "MenuItem8")
-        Click(main, "MenuItem13")
-        closer.Stop()
+        Dim labels As Action(Of Form) = Sub(d) seen.AddRange(d.Controls.OfType(Of Label)().Select(Function(l) l.Text))
+        ClickClosingDialogs(main, "MenuItem8", labels)
+        ClickClosingDialogs(main, "MenuItem13", labels)
         Assert.Contains("PowDLLSampleApp", seen)
         Assert.Contains("Version " & version, seen)
         Assert.Contains("PowDLLSampleApp: " & version, seen)
