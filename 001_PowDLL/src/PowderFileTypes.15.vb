@@ -92,11 +92,11 @@ Partial Public Class PowderFileTypes
                                 For j = 0 To icount
                                     ysfak(j) = convCu2Mo * Cos(convCu2Mo * Asin(CDbl(ysfak(j) / convCu2Mo * convCu2Mo))) * convCu2Mo
                                 Next
-                                Alpha1 = CSng(CDec(CuKa1))
-                                Alpha2 = CSng(CDec(CuKa2))
+                                Alpha1 = CSng(CDec(CrKa1))
+                                Alpha2 = CSng(CDec(CrKa2))
                             ElseIf iAnodeTypeTo = 2 Then
                                 For j = 0 To icount
-                                    ysfak(j) = convCu2Mo * Cos(convCu2Mo * Asin(CDbl(ysfak(j) / convCu2Mo * convCu2Mo)))
+                                    ysfak(j) = convCu2Mo * Cos(convCu2Mo * Asin(CDbl(ysfak(j) / convCu2Mo * convCu2Mo))) * convCu2Mo
                                 Next
                                 Alpha1 = CSng(CDec(MoKa1))
                                 Alpha2 = CSng(CDec(MoKa2))
@@ -184,17 +184,17 @@ Partial Public Class PowderFileTypes
                     LStart = CDec(ysfak(0))
                     LStop = CDec(ysfak(icount))
                     ' step2 collects differences between neighbouring converted angles. These are
-                    ' shifted down one place, the array is trimmed, and the new step is their
-                    ' mean. For example, differences 0.5 and 0.6 give LStep 0.55.
+                    ' shifted down one place and trimmed to the icount differences, and the new step
+                    ' is their mean. For example, differences 0.5 and 0.6 give LStep 0.55.
                     Dim step2(icount + 1) As Decimal
-                    For j = icount To 2 Step -1
+                    For j = icount To 1 Step -1
                         step2(j) = CDec(ysfak(j) - ysfak(j - 1))
                     Next
                     Dim nnn = step2.GetLength(0)
-                    For j = 2 To nnn
+                    For j = 1 To nnn - 1
                         step2(j - 1) = step2(j)
                     Next
-                    ReDim Preserve step2(step2.GetLength(0) - 1)
+                    ReDim Preserve step2(icount - 1)
                     Dim asum As Decimal = 0
                     For j = 0 To step2.Length - 1
                         asum += step2(j)
@@ -209,8 +209,8 @@ Partial Public Class PowderFileTypes
                         For j = 0 To icount
                             ReDim Preserve lpOld(j)
                             ReDim Preserve lpNew(j)
-                            lpOld(j) = (1 + 1 / Sin(xsfak(j) * 0.5 * pi / 180) * Cos(xsfak(j) * pi / 180) ^ 2) / Sin(xsfak(j) * pi / 180)
-                            lpNew(j) = (1 + 1 / Sin(newy(j) * 0.5 * pi / 180) * Cos(newy(j) * pi / 180) ^ 2) / Sin(newy(j) * pi / 180)
+                            lpOld(j) = (1 + 1 * Cos(xsfak(j) * pi / 180) ^ 2) / Sin(xsfak(j) * 0.5 * pi / 180) / Sin(xsfak(j) * pi / 180)
+                            lpNew(j) = (1 + 1 * Cos(newy(j) * pi / 180) ^ 2) / Sin(newy(j) * 0.5 * pi / 180) / Sin(newy(j) * pi / 180)
                             newx(j) = newx(j) * (lpNew(j) / lpOld(j))
                         Next
                     End If

@@ -128,7 +128,7 @@ Partial Public Class PowderFileTypes
                                     Next i
                                     Alpha1 = CuKa1
                                     Alpha2 = CuKa2
-                                    Ratio = CuKa2
+                                    Ratio = KaRatio
                                 Case 2
                                     ' select cro2fe
                                     For i = 0 To li
@@ -146,7 +146,7 @@ Partial Public Class PowderFileTypes
                                     Next i
                                     Alpha1 = CuKa1
                                     Alpha2 = CuKa2
-                                    Ratio = CuKa2
+                                    Ratio = KaRatio
                                 Case 1
                                     ' select fe2cro
                                     For i = 0 To li
@@ -164,7 +164,7 @@ Partial Public Class PowderFileTypes
                                     Next i
                                     Alpha1 = CuKa1
                                     Alpha2 = CuKa2
-                                    Ratio = CuKa2
+                                    Ratio = KaRatio
                                 Case 1
                                     ' select mo2cro
                                     For i = 0 To li
@@ -189,7 +189,7 @@ Partial Public Class PowderFileTypes
                                     Next i
                                     Alpha1 = CuKa1
                                     Alpha2 = CuKa2
-                                    Ratio = CuKa2
+                                    Ratio = KaRatio
                                 Case 1
                                     ' select user2cro
                                     For i = 0 To li
@@ -217,7 +217,7 @@ Partial Public Class PowderFileTypes
                     Next
                     ReDim Preserve lavir(UBound(lavir) - 1)
                     Dim lsum As Decimal = 0
-                    For i = 0 To lavir.Length - 2
+                    For i = 0 To lavir.Length - 1
                         lsum = lsum + lavir(i)
                     Next
                     ' The converted angles are no longer evenly spaced because Asin is not linear,
@@ -230,8 +230,8 @@ Partial Public Class PowderFileTypes
                     If LPCorrection Then
                         For i = 0 To li
                             ReDim Preserve gPol(i), gSD(i)
-                            gPol(i) = (1.0 + cosRad2ThetaM / Math.Sin(y(i) * 2.0 * DTR) * Math.Cos(y(i) * DTR) ^ 2) / Math.Sin(y(i) * DTR)
-                            gSD(i) = (1.0 + cosRad2ThetaM / Math.Sin(xx(i) * 2.0 * DTR) * Math.Cos(xx(i) * DTR) ^ 2) / Math.Sin(xx(i) * DTR)
+                            gPol(i) = (1.0 + cosRad2ThetaM * Math.Cos(y(i) * DTR) ^ 2) / Math.Sin(y(i) * 2.0 * DTR) / Math.Sin(y(i) * DTR)
+                            gSD(i) = (1.0 + cosRad2ThetaM * Math.Cos(xx(i) * DTR) ^ 2) / Math.Sin(xx(i) * 2.0 * DTR) / Math.Sin(xx(i) * DTR)
                             yy(i) = yy(i) * (gSD(i) / gPol(i))
                         Next i
                     End If

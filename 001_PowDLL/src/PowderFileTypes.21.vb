@@ -148,7 +148,7 @@ Partial Public Class PowderFileTypes
                                 Next k
                                 Alpha1 = 2.28970
                                 Alpha2 = 2.293606
-                                Ratio = 4.0
+                                Ratio = 0.497
                             ElseIf iAnodeTypeTo = 1 Then 'to Cu
                                 For k = 0 To Max
                                     xtheta(k) = 2 * Math.Asin((1.541862 / 1.936041) * Math.Sin((xtheta(k) / 180.0) * (Math.PI / 2.0))) * (180.0 / Math.PI)
@@ -171,7 +171,7 @@ Partial Public Class PowderFileTypes
                                 Next k
                                 Alpha1 = 2.2897
                                 Alpha2 = 2.293606
-                                Ratio = 35.0
+                                Ratio = 0.497
                             ElseIf iAnodeTypeTo = 1 Then 'to Cu
                                 For k = 0 To Max
                                     xtheta(k) = 2 * Math.Asin(1.541862 / CDbl(lAnodeTypeFromOther) * Math.Sin((xtheta(k) / 180.0) * (Math.PI / 2.0))) * (180.0 / Math.PI)
@@ -232,8 +232,8 @@ Partial Public Class PowderFileTypes
                             ' The intensity is scaled by the factor at the new angle divided by
                             ' the factor at the original angle with the same index. Both terms
                             ' compute θ in radians.
-                            xtheta_cor(k) = (1 + 1 / Math.Sin(xtheta2(k) * 0.5 * Math.PI / 180.0) * Math.Cos(xtheta2(k) * Math.PI / 180.0) ^ 2) / Math.Sin(xtheta2(k) * Math.PI / 360.0)
-                            ycalc(k) = (1 + 1 / Math.Sin(xdouble(k) * 0.5 * Math.PI / 180.0) * Math.Cos(xdouble(k) * Math.PI / 180.0) ^ 2) / Math.Sin(xdouble(k) * Math.PI / 360.0)
+                            xtheta_cor(k) = (1 + 1 * Math.Cos(xtheta2(k) * Math.PI / 180.0) ^ 2) / Math.Sin(xtheta2(k) * 0.5 * Math.PI / 180.0) / Math.Sin(xtheta2(k) * Math.PI / 360.0)
+                            ycalc(k) = (1 + 1 * Math.Cos(xdouble(k) * Math.PI / 180.0) ^ 2) / Math.Sin(xdouble(k) * 0.5 * Math.PI / 180.0) / Math.Sin(xdouble(k) * Math.PI / 360.0)
                             yint(k) = yint(k) * (ycalc(k) / xtheta_cor(k))
                         Next k
                     End If

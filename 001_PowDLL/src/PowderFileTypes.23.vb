@@ -80,7 +80,7 @@ Partial Public Class PowderFileTypes
                                 Alpha1 = 1.54051 : Alpha2 = 1.54433
                             ElseIf iAnodeTypeTo = AnodeTypes.Cu1Ka Then
                                 For i = 0 To iDt
-                                    Energy(i) = 5.47657 * Math.Asin(1.0168 * Math.Sin(Energy(i) / 5.47657 * DTR))
+                                    Energy(i) = 5.47657 * Math.Asin(1.0168 * Math.Sin(Energy(i) / 5.47657 * DTR)) * RTD
                                 Next
                                 Alpha1 = 1.540562 : Alpha2 = 1.540562
                             End If
@@ -169,8 +169,8 @@ Partial Public Class PowderFileTypes
                     If LPCorrection Then
                         For i = 0 To iDt
                             ReDim Preserve pol1(i), pol2(i)
-                            pol1(i) = (1 + 1 / Math.Sin(Tx(i) * 2 * DTR / 2) * Math.Cos(Tx(i) * DTR / 1) ^ 2) / Math.Sin(Tx(i) * DTR / 2)
-                            pol2(i) = (1 + 1 / Math.Sin(Eng(i) * 2 * DTR / 2) * Math.Cos(Eng(i) * DTR / 1) ^ 2) / Math.Sin(Eng(i) * DTR / 2)
+                            pol1(i) = (1 + 1 * Math.Cos(Tx(i) * DTR / 1) ^ 2) / Math.Sin(Tx(i) * 2 * DTR / 2) / Math.Sin(Tx(i) * DTR / 2)
+                            pol2(i) = (1 + 1 * Math.Cos(Eng(i) * DTR / 1) ^ 2) / Math.Sin(Eng(i) * 2 * DTR / 2) / Math.Sin(Eng(i) * DTR / 2)
                             Coun(i) = Coun(i) * (pol2(i) / pol1(i))
                         Next
                     End If

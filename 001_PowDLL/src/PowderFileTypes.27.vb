@@ -119,7 +119,7 @@ Partial Public Class PowderFileTypes
                                 Alpha2 = 0.38
                             ElseIf iAnodeTypeTo = AnodeSubType.Mo Then
                                 For i = 0 To Nmax 'assume a constant background and no attenuation
-                                    X(i) = 22.703 * Asin(22.845 * Sin(X(i) / 2 * (PI / 180)))
+                                    X(i) = 22.703 * Asin(22.845 * Sin(X(i) / 2 * (PI / 180))) * (180 / PI)
                                 Next
                                 Alpha1 = 0.711
                                 Alpha2 = 0.711
@@ -213,21 +213,19 @@ Partial Public Class PowderFileTypes
                     For i = Nmax To 1 Step -1
                         tempA(i) = X(i) - X(i - 1)
                     Next
-                    ' These lines shift left by four and then trim, which drops the zero and the
-                    ' first three gaps. With six points (Nmax 5), only the gaps before points 4
-                    ' and 5 remain.
-                    For i = 4 To UBound(tempA)
-                        tempA(i - 4) = tempA(i)
+                    ' These lines shift left by one and then trim, which drops the zero and keeps
+                    ' all Nmax gaps.
+                    For i = 1 To UBound(tempA)
+                        tempA(i - 1) = tempA(i)
                     Next
-                    ' With fewer than five points, this trim or the later division throws, and the
-                    ' function returns 0.
-                    ReDim Preserve tempA(UBound(tempA) - 4)
+                    ' With a single point, the later division throws, and the function returns 0.
+                    ReDim Preserve tempA(UBound(tempA) - 1)
 
                     sum = 0
                     For i = 0 To tempA.Length - 1
                         sum += tempA(i)
                     Next
-                    ' The new step is the mean of the remaining gaps. For example, gaps of 0.021
+                    ' The new step is the mean of the gaps. For example, gaps of 0.021
                     ' and 0.023 give a step of 0.022.
                     LStep = Decimal.Divide(sum, tempA.Length)
                     xi = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), kk)
@@ -238,8 +236,8 @@ Partial Public Class PowderFileTypes
                         For i = 0 To Nmax
                             ReDim Preserve g(i)
                             ReDim Preserve h(i)
-                            g(i) = (1.0 + 1.0 / Sin(Xad(i) * 2 * PI / 360) * Cos((Xad(i) * PI / 180) ^ 2)) / Sin(Xad(i) * PI / 360)
-                            h(i) = (1.0 + 1.0 / Sin(xi(i) * 2 * PI / 360) * Cos((xi(i) * PI / 180) ^ 2)) / Sin(xi(i) * PI / 360)
+                            g(i) = (1.0 + 1.0 * Cos(Xad(i) * PI / 180) ^ 2) / Sin(Xad(i) * 2 * PI / 360) / Sin(Xad(i) * PI / 360)
+                            h(i) = (1.0 + 1.0 * Cos(xi(i) * PI / 180) ^ 2) / Sin(xi(i) * 2 * PI / 360) / Sin(xi(i) * PI / 360)
                             xTemp(i) = xTemp(i) * (h(i) / g(i))
                         Next
                     End If

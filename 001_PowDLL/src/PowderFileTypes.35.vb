@@ -221,8 +221,8 @@ Partial Public Class PowderFileTypes
                         For i = 0 To Nstp
                             ReDim Preserve l1(i)
                             ReDim Preserve l2(i)
-                            l1(i) = (0.5 + 0.5 / Math.Sin(chan(i) * 2.0# * PI / 180.0#) * Math.Cos(chan(i) * PI / 180.0#) ^ 2) / Math.Sin(chan(i) * PI / 180.0#)
-                            l2(i) = (0.5 + 0.5 / Math.Sin(shiny(i) * 2.0# * PI / 180.0#) * Math.Cos(shiny(i) * PI / 180.0#) ^ 2) / Math.Sin(shiny(i) * PI / 180.0#)
+                            l1(i) = (0.5 + 0.5 * Math.Cos(chan(i) * PI / 180.0#) ^ 2) / Math.Sin(chan(i) * 2.0# * PI / 180.0#) / Math.Sin(chan(i) * PI / 180.0#)
+                            l2(i) = (0.5 + 0.5 * Math.Cos(shiny(i) * PI / 180.0#) ^ 2) / Math.Sin(shiny(i) * 2.0# * PI / 180.0#) / Math.Sin(shiny(i) * PI / 180.0#)
                             neew(i) = neew(i) * (l2(i) / l1(i))
                         Next
                     End If

@@ -107,7 +107,7 @@ Partial Public Class PowderFileTypes
                                 Alpha2 = 1.5433
                             ElseIf iAnodeTypeTo = 2 Then
                                 For ii = 0 To lent
-                                    dp(ii) = 1.788965 * Math.Atan(1.792424 * Math.Tan(dp(ii) / 360 * Math.PI))
+                                    dp(ii) = 1.788965 * Math.Atan(1.792424 * Math.Tan(dp(ii) / 360 * Math.PI)) * (360 / Math.PI)
                                 Next ii
                                 Alpha1 = 1.79283
                                 Alpha2 = 1.788965
@@ -197,14 +197,14 @@ Partial Public Class PowderFileTypes
                     Next ii
                     Dim nexto As Integer
                     nexto = UBound(diffs)
-                    ' Shifting down and trimming two entries keeps only the first lent-1 spacings.
-                    ' For lent = 4: spacings d1..d4 become d1, d2, d3, and LStep is their mean.
-                    For ii = 2 To nexto
+                    ' Shifting down and trimming the last entry keeps all lent spacings.
+                    ' For lent = 4: spacings d1..d4 stay, and LStep is their mean.
+                    For ii = 1 To nexto
                         diffs(ii - 1) = diffs(ii)
                     Next ii
-                    ' With fewer than three points this leaves no spacings, and the trim or the
-                    ' division throws into the Catch.
-                    ReDim Preserve diffs(UBound(diffs) - 2)
+                    ' With a single point this leaves no spacings, and the division throws into
+                    ' the Catch.
+                    ReDim Preserve diffs(UBound(diffs) - 1)
                     Dim dsum As Decimal
                     For ii = 0 To diffs.Length - 1
                         dsum = dsum + diffs(ii)
@@ -219,8 +219,8 @@ Partial Public Class PowderFileTypes
                         Dim Numer() As Double
                         For ii = 0 To lent
                             ReDim Preserve Denom(ii), Numer(ii)
-                            Denom(ii) = (1.0# + 1.0# / Math.Tan(Bricks(ii) * Math.PI * 2.0# / 360.0#) * Math.Cos(Bricks(ii) * Math.PI / 180.0#) ^ 2.0#) / Math.Tan(Bricks(ii) * Math.PI / 360.0#)
-                            Numer(ii) = (1.0# + 1.0# / Math.Tan(Windows(ii) * Math.PI * 2.0# / 360.0#) * Math.Cos(Windows(ii) * Math.PI / 180.0#) ^ 2.0#) / Math.Tan(Windows(ii) * Math.PI / 360.0#)
+                            Denom(ii) = (1.0# + 1.0# * Math.Cos(Bricks(ii) * Math.PI / 180.0#) ^ 2.0#) / Math.Tan(Bricks(ii) * Math.PI * 2.0# / 360.0#) / Math.Tan(Bricks(ii) * Math.PI / 360.0#)
+                            Numer(ii) = (1.0# + 1.0# * Math.Cos(Windows(ii) * Math.PI / 180.0#) ^ 2.0#) / Math.Tan(Windows(ii) * Math.PI * 2.0# / 360.0#) / Math.Tan(Windows(ii) * Math.PI / 360.0#)
                             Data(ii) = Data(ii) * (Numer(ii) / Denom(ii))
                         Next ii
                     End If

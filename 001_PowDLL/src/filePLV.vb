@@ -236,8 +236,8 @@ Partial Public Class PowderFileTypes
                             ReDim Preserve vlorenz(i)
                             ' Each count is scaled by the factor at the new angle divided by the
                             ' factor at the original angle with the same index.
-                            vlorenztmp(i) = (1 + 0.4371 / Math.Sin(vtwotheta_ori(i) * 0.5 * Math.PI / 180) * Math.Cos(vtwotheta_ori(i) * Math.PI / 180) ^ 2) / Math.Sin(vtwotheta_ori(i) * Math.PI / 360)
-                            vlorenz(i) = (1 + 0.4371 / Math.Sin(vtwotheta(i) * 0.5 * Math.PI / 180) * Math.Cos(vtwotheta(i) * Math.PI / 180) ^ 2) / Math.Sin(vtwotheta(i) * Math.PI / 360)
+                            vlorenztmp(i) = (1 + 0.4371 * Math.Cos(vtwotheta_ori(i) * Math.PI / 180) ^ 2) / Math.Sin(vtwotheta_ori(i) * 0.5 * Math.PI / 180) / Math.Sin(vtwotheta_ori(i) * Math.PI / 360)
+                            vlorenz(i) = (1 + 0.4371 * Math.Cos(vtwotheta(i) * Math.PI / 180) ^ 2) / Math.Sin(vtwotheta(i) * 0.5 * Math.PI / 180) / Math.Sin(vtwotheta(i) * Math.PI / 360)
                             vcounts(i) = vcounts(i) * (vlorenz(i) / vlorenztmp(i))
                         Next
                     End If
