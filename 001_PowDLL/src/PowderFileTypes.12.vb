@@ -5,8 +5,8 @@ Partial Public Class PowderFileTypes
 
 #Region "XY File Type"
     ''' <summary>
-    ''' One scan read from a single row of values. The wavelength fields always take the defaults,
-    ''' not values from the file.
+    ''' One scan read from rows of X Y pairs (Y X with FlipXY). The wavelength fields always take
+    ''' the defaults, not values from the file.
     ''' </summary>
     Private Structure fileXY
         Dim LStart As Decimal
@@ -18,7 +18,7 @@ Partial Public Class PowderFileTypes
         Dim Ratio As Single
 
         ''' <summary>
-        ''' Returns 0 on success and 1 on any exception. Returns 2 or 4 when the data row fails to
+        ''' Returns 0 on success and 1 on any exception. Returns 2 or 4 when the data rows fail to
         ''' parse, depending on FlipXY.
         ''' </summary>
         Function FromFileToObject(ByVal Fname As String, _
@@ -33,7 +33,7 @@ Partial Public Class PowderFileTypes
 
 
                 Dim Str As String = ""
-                ' Reads and discards the header lines so the next ReadLine lands on the data row.
+                ' Reads and discards the header lines so the rest of the file is the data rows.
                 If LinesToIgnoreXY Then
                     For i As Integer = 1 To LinesToIgnoreXY
                         Str += sr.ReadLine
@@ -41,22 +41,21 @@ Partial Public Class PowderFileTypes
                 End If
 
                 If FlipXY = False Then
-                    If CutStringIntoIntegers(sr.ReadLine, t) = False Then
+                    If CutStringIntoIntegers(sr.ReadToEnd, t) = False Then
                         sr.Close()
                         Return 2
                     End If
                     LStart = t(0)
-                    LStop = t(t.Length - 1)
+                    LStop = t(t.Length - 2)
                     Alpha1 = DefaultAlpha1 'Default Value
                     Alpha2 = DefaultAlpha2
                     Ratio = DefaultRatio
-                    ' The upper bound is t.Length, so YValues has one slot more than the values
-                    ' read, and the last slot stays zero. With 5 values there are 6 slots and
-                    ' LStep = (LStop - LStart) / 5.
-                    ReDim YValues(CInt(t.Length - 1) \ 1 + 1)
+                    ' Values alternate X, Y, so YValues has one slot per pair. With 5 pairs there
+                    ' are 5 slots and LStep = (LStop - LStart) / 4.
+                    ReDim YValues(CInt(t.Length - 1) \ 2)
                     LStep = ((LStop - LStart) / CDec(YValues.Length - 1))
                     Dim j As Integer = 0
-                    For i As Integer = 0 To t.Length - 1
+                    For i As Integer = 1 To t.Length - 1 Step 2
                         YValues(j) = t(i)
                         j += 1
                     Next
@@ -64,19 +63,19 @@ Partial Public Class PowderFileTypes
 
                     'Reads X coordinates in columns
 
-                    If CutStringIntoIntegers(sr.ReadLine, ah) = False Then
+                    If CutStringIntoIntegers(sr.ReadToEnd, ah) = False Then
                         sr.Close()
                         Return 4
                     End If
-                    LStart = ah(0)
+                    LStart = ah(1)
                     LStop = ah(ah.Length - 1)
                     Alpha1 = DefaultAlpha1
                     Alpha2 = DefaultAlpha2
                     Ratio = DefaultRatio
-                    ReDim YValues(CInt(ah.Length - 1) \ 1 + 1)
+                    ReDim YValues(CInt(ah.Length - 1) \ 2)
                     LStep = ((LStop - LStart) / CDec(YValues.Length - 1))
                     Dim j As Integer = 0
-                    For i As Integer = 0 To ah.Length - 1
+                    For i As Integer = 0 To ah.Length - 1 Step 2
                         YValues(j) = ah(i)
                         j += 1
                     Next

@@ -23,7 +23,7 @@ Partial Public Class PowderFileTypes
                 Do
                     s = String.Concat(sr.ReadLine(), Singletons.StringBlobReader.ReadString(5624))
                     Total = String.Concat(Total, s)
-                Loop While InStr(s, Singletons.StringBlobReader.ReadString(7889), CType(Singletons.NumericBlobReader.ReadInt32(11360), CompareMethod)) <= Singletons.NumericBlobReader.ReadInt32(11364)
+                Loop While InStr(s, Singletons.StringBlobReader.ReadString(7889), CType(Singletons.NumericBlobReader.ReadInt32(11360), CompareMethod)) <= Singletons.NumericBlobReader.ReadInt32(11364) AndAlso Not sr.EndOfStream
                 ' CSng throws on text that is not a number, and the Catch turns that into the
                 ' error return.
                 Dim i As Single = CSng(Singletons.InstanceHolder37.c8b08282afbda98f8e88c2e8f139fa0f1(Total, Singletons.StringBlobReader.ReadString(933), ChrW(Singletons.NumericBlobReader.ReadInt32(11368))))

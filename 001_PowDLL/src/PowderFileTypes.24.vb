@@ -16,7 +16,7 @@ Partial Public Class PowderFileTypes
                 tmp = sfile.ReadLine()
                 ' Header lines are joined with spaces so the key lookups below can search a single
                 ' string.
-                While Trim(tmp) <> Chr(2)
+                While tmp IsNot Nothing AndAlso Trim(tmp) <> Chr(2)
                     dump = dump & tmp & " "
                     tmp = sfile.ReadLine()
                 End While
@@ -69,8 +69,8 @@ Partial Public Class PowderFileTypes
                 Dim tmp As String = String.Empty
                 Dim dump As String = String.Empty
                 tmp = sfile.ReadLine()
-                ' Only files whose first line starts with "NOVAL" are parsed; otherwise a message
-                ' box is shown.
+                ' Only files whose first line starts with "NOVAL" are parsed; otherwise the reader
+                ' returns FileReadingError, with a message box only with ShowErr.
                 If Left(tmp, 5) = "NOVAL" Then
                     Do
                         tmp = String.Empty
@@ -94,12 +94,12 @@ Partial Public Class PowderFileTypes
                             Dim rv As Decimal = CDec(ReturnFirstValueFromString(tmp, "STOP" & Chr(3), Chr(1)))
                             LStop = rv
                         End If
-                    Loop While InStr(tmp, "DATA_START") <= 0
+                    Loop While InStr(tmp, "DATA_START") <= 0 AndAlso Not sfile.EndOfStream
                     tmp = String.Empty
                     dump = String.Empty
                     ' tmp starts empty so the loop runs at least once; data ends at a line holding
-                    ' only Chr(2).
-                    While Trim(tmp) <> Chr(2)
+                    ' only Chr(2), or at the end of the file.
+                    While tmp IsNot Nothing AndAlso Trim(tmp) <> Chr(2)
                         dump = dump & tmp & " "
                         tmp = sfile.ReadLine()
                     End While
@@ -138,7 +138,9 @@ Partial Public Class PowderFileTypes
                         Next
                     End If
                 Else
-                    MsgBox("The Diffraction File has an invalid header. The file maybe invalid. The DLL cannot continue.", MsgBoxStyle.Critical)
+                    If sh = PowderFileTypes.ShowErrors.ShowErr Then MsgBox("The Diffraction File has an invalid header. The file maybe invalid. The DLL cannot continue.", MsgBoxStyle.Critical)
+                    sfile.Close()
+                    Return ReturnTypes.FileReadingError
                 End If
                 sfile.Close()
             Catch ex As Exception

@@ -28,7 +28,7 @@ Partial Public Class PowderFileTypes
 
                 FileBuf1 = sr.ReadLine
                 'Searches for Block 1 data: 
-                Do Until FileBuf1 = "DATASTART"
+                Do Until FileBuf1 = "DATASTART" OrElse FileBuf1 Is Nothing
                     ' Header lines are joined with no separator, so each key below is found in one
                     ' string and its value ends at the next "_" or space.
                     FileBuf2 &= FileBuf1
@@ -42,7 +42,7 @@ Partial Public Class PowderFileTypes
                 If Datablocks Then
                     'Searches for Block 2 data:
                     S1 = "DATASTART"
-                    Do Until FileBuf1 = S1
+                    Do Until FileBuf1 = S1 OrElse FileBuf1 Is Nothing
                         FileBuf2 &= FileBuf1
                         FileBuf1 = sr.ReadLine
                     Loop
@@ -76,8 +76,8 @@ Partial Public Class PowderFileTypes
                 CutStringIntoIntegers(FileBuf1, l)
                 Dim i, k As Integer
                 ' Keeps every tenth value from index 10. With UBound(l) = 35 it copies l(10),
-                ' l(20) and l(30) into Y(0) to Y(2), and Y(3) to Y(13) stay zero.
-                ReDim Y((UBound(l) \ 10) + 10)
+                ' l(20) and l(30) into Y(0) to Y(2).
+                ReDim Y((UBound(l) \ 10) - 1)
                 k = 0
                 For i = 10 To UBound(l) Step 10
                     Y(k) = l(i)

@@ -43,7 +43,7 @@ Partial Public Class PowderFileTypes
                 Alpha2 = 1.54439F
                 Ratio = 0.5F
 
-                Buff = reader.ReadLine()
+                Buff = reader.ReadToEnd()
                 If Not CutStringIntoIntegers(Buff, Y) Then
                     ' This early return must close the reader itself.
                     reader.Close()

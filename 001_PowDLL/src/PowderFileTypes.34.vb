@@ -86,11 +86,12 @@ Partial Public Class PowderFileTypes
                         Dim temp As String = String.Empty
                         Dim [nothing] As String = String.Empty
                         temp = tReader.ReadLine
-                        ' Skips lines up to and including the first one containing " #".
+                        ' Skips lines up to and including the first one containing " #", or to the
+                        ' end of the file.
                         Do
                             temp = String.Empty
                             temp = tReader.ReadLine & " "
-                        Loop While InStr(temp, " #") <= 0
+                        Loop While InStr(temp, " #") <= 0 AndAlso Not tReader.EndOfStream
                         temp = String.Empty
                         temp = tReader.ReadToEnd
                         Dim tempArray() As Decimal

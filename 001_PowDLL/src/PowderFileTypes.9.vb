@@ -79,11 +79,12 @@ Partial Public Class PowderFileTypes
                 Dim b As Long = UBound(s)
 
                 ' ColumnsToIgnoreXY is the row width. With 3 (X Y E), k is 1, 4, 7…: s(0), s(3)…
-                ' go to d1 and s(1), s(4)… go to tmpPIN_ESD_list.
+                ' (X) go to d1 and s(2), s(5)… (E) go to tmpPIN_ESD_list; Values takes s(1), s(4)…
+                ' (Y) below.
                 For k As Long = 1 To b Step ColumnsToIgnoreXY
 
                     Dim tSPsPIN As Integer
-                    tSPsPIN = tmpPIN_ESD_list.Add(s(k))
+                    tSPsPIN = tmpPIN_ESD_list.Add(s(k + 1))
                     Dim f As Long
                     For f = k - 1 To k - 1
                         Dim tttt As Integer
@@ -106,14 +107,14 @@ Partial Public Class PowderFileTypes
 
                     ' When Correct0to1counts is set, a zero is stored as 1.
                     If Correct0to1counts Then
-                        If (d1.Item(i) = 0) Then
+                        If (s(i * ColumnsToIgnoreXY + 1) = 0) Then
                             Values(j) = CDec(1)
 
                         Else
-                            Values(j) = CDec(d1.Item(i))
+                            Values(j) = CDec(s(i * ColumnsToIgnoreXY + 1))
                         End If
                     Else
-                        Values(j) = CDec(d1.Item(i))
+                        Values(j) = CDec(s(i * ColumnsToIgnoreXY + 1))
                     End If
                     j = j + 1
                 Next
@@ -172,7 +173,7 @@ Partial Public Class PowderFileTypes
 
                 ' Option Compare Text makes this marker match case-insensitive. The marker line
                 ' itself is kept in LineAfter.
-                While (t <> Strings.Titles.EndDataBlock)
+                While t IsNot Nothing AndAlso (t <> Strings.Titles.EndDataBlock)
 
 
                     t = d.ReadLine
@@ -181,8 +182,9 @@ Partial Public Class PowderFileTypes
 
                 End While
 
-                ' Everything after the marker is read as intensities.
-                t = d.ReadToEnd
+                ' Everything after the marker is read as intensities. Without the marker t stays
+                ' Nothing, the split fails and False is returned.
+                If t IsNot Nothing Then t = d.ReadToEnd
 
                 If CutStringIntoIntegers(t, YValues) = False Then
 
