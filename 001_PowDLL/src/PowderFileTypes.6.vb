@@ -12,7 +12,7 @@ Partial Public Class PowderFileTypes
 
         ''' <summary>
         ''' Returns 1 on success, 52 when the profile text cannot be turned into numbers, and 53
-        ''' on any exception. A message is shown only when sh is ShowErr.
+        ''' on any exception or a signature mismatch. A message is shown only when sh is ShowErr.
         ''' </summary>
         Function FromFileToObject(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
             Try
@@ -25,7 +25,8 @@ Partial Public Class PowderFileTypes
                 ' only of this call.
                 ChDir(FILE_NAME_TEMP)
 
-                Dim fs As System.IO.FileStream = System.IO.File.Open(Fname, FileMode.Open)
+                ' Read sharing lets ZipFile.Read below open the file while this stream is open.
+                Dim fs As System.IO.FileStream = System.IO.File.Open(Fname, FileMode.Open, FileAccess.Read, FileShare.Read)
                 Dim r As System.IO.BinaryReader = New System.IO.BinaryReader(fs)
 
                 ' The first four characters act as a signature. Only a match at the comparison
@@ -97,6 +98,8 @@ Partial Public Class PowderFileTypes
                     If NumFiles > 1 Then
                         MsgBox(StringBlobReader.ReadString(2631), MsgBoxStyle.Information)
                     End If
+                    r.Close()
+                    Return 53
                 End If
 
                 If NumFiles = 1 Then 'у нас может быть 5 файлов (Profile1, Data1, Script1, ScriptCache1, Settings), нас интересует только файл Profile

@@ -22,15 +22,26 @@ Partial Public Class PowderFileTypes
                     Directory.CreateDirectory(xmlTemp)
                 End If
                 ChDir(xmlTemp)
-                Dim fs As System.IO.FileStream = System.IO.File.Open(Fname, CType(NumericBlobReader.ReadInt32(4208), FileMode))
+                ' Read sharing lets ZipFile.Read below open the file while this stream is open.
+                Dim fs As System.IO.FileStream = System.IO.File.Open(Fname, CType(NumericBlobReader.ReadInt32(4208), FileMode), FileAccess.Read, FileShare.Read)
                 Dim binrd As System.IO.BinaryReader = New System.IO.BinaryReader(fs)
                 Dim StB() As Char = binrd.ReadChars(NumericBlobReader.ReadInt32(4212))
                 Dim Stemp As String = New String(StB)
                 If New String(StB) = StringBlobReader.ReadString(2279) Then
                     Dim zip As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(Fname)
                     Try
+                        ' The trailing separator stops a sibling folder that shares the prefix
+                        ' from passing the check.
+                        Dim baseFull As String = Path.GetFullPath(xmlTemp)
+                        If Not baseFull.EndsWith(Path.DirectorySeparatorChar.ToString()) Then
+                            baseFull &= Path.DirectorySeparatorChar
+                        End If
                         For Each f As Ionic.Zip.ZipEntry In zip
-                            f.Extract(xmlTemp, CType(NumericBlobReader.ReadInt32(4220), Ionic.Zip.ExtractExistingFileAction))
+                            ' Entries whose combined full path falls outside the temp folder
+                            ' are skipped rather than extracted.
+                            If Path.GetFullPath(Path.Combine(baseFull, f.FileName)).StartsWith(baseFull, StringComparison.OrdinalIgnoreCase) Then
+                                f.Extract(xmlTemp, CType(NumericBlobReader.ReadInt32(4220), Ionic.Zip.ExtractExistingFileAction))
+                            End If
                         Next
                     Finally
                         If Not zip Is Nothing Then
@@ -274,6 +285,9 @@ Partial Public Class PowderFileTypes
                     End While
                     nodereader.Close()
 
+                Else
+                    binrd.Close()
+                    Return CByte(NumericBlobReader.ReadInt32(4596))
                 End If
             Catch ex As Exception
                 If sh = ShowErrors.ShowErr Then
