@@ -29,7 +29,7 @@ Partial Public Class PowderFileTypes
 
             Try
                 'Open the file Fname as a FileStream and read
-                Dim fr As FileStream = File.Open(Fname, CType(NumericBlobReader.ReadInt32(24956), FileMode))
+                Dim fr As FileStream = File.Open(Fname, CType(NumericBlobReader.ReadInt32(24956), FileMode), FileAccess.Read)
                 Dim br As BinaryReader = New BinaryReader(fr)
 
                 'Read the ID string and convert to string
@@ -400,9 +400,10 @@ Partial Public Class PowderFileTypes
                         junk = br.ReadBytes(NumericBlobReader.ReadInt32(25572))
                         Ratio = CSng(br.ReadDouble)
                         For scan As Integer = NumericBlobReader.ReadInt32(25576) To NumScans Step NumericBlobReader.ReadInt32(25736)
-                            ' This runs before the tag search below. The fallback searches restart
-                            ' from lastOffset.
-                            lastOffset = CInt(lastOffset + fr.Position)
+                            ' Each scan searches afresh: Found takes its starting value again, and
+                            ' the fallback searches restart from lastOffset, where this search starts.
+                            Found = NumericBlobReader.ReadInt32(25568) <> 0
+                            lastOffset = CInt(fr.Position)
                             ' The tag search has two stages. A char equal to the tag's first char
                             ' triggers a step back and an Int32 compare with the whole tag. On a
                             ' miss, the position is moved back partway and scanning continues.
@@ -427,8 +428,8 @@ Partial Public Class PowderFileTypes
                                             Found = NumericBlobReader.ReadInt32(25612) <> 0
                                             Exit While
                                         End If
+                                        fr.Position = fr.Position - NumericBlobReader.ReadInt32(25616)
                                     End If
-                                    fr.Position = fr.Position - NumericBlobReader.ReadInt32(25616)
                                 End While
                             End If
                             If Not Found Then
@@ -437,6 +438,7 @@ Partial Public Class PowderFileTypes
                                     If Convert.ToInt16(br.ReadChar) = NumericBlobReader.ReadInt32(25620) Then
                                         fr.Position = fr.Position - NumericBlobReader.ReadInt32(25624)
                                         If br.ReadInt32 = NumericBlobReader.ReadInt32(25628) Then
+                                            Found = True
                                             Exit While
                                         End If
                                         fr.Position = fr.Position - NumericBlobReader.ReadInt32(25632)
