@@ -20,7 +20,7 @@ Partial Public Class PowderFileTypes
 			Try
 
 				'determine type of data file.
-				Dim fs As New FileStream(Fname, FileMode.Open)
+				Dim fs As New FileStream(Fname, FileMode.Open, FileAccess.Read)
 				'GTI Patterns.  These are two theta patterns with a varius format
 				Dim BR As BinaryReader = New BinaryReader(fs)
 				Dim magicword() As Char = BR.ReadChars(16)

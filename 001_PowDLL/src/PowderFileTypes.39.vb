@@ -22,7 +22,7 @@ Partial Public Class PowderFileTypes
         ''' </summary>
         Public Function FromFileToObject(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
             Try
-                Dim fs As New FileStream(Fname, FileMode.Open)
+                Dim fs As New FileStream(Fname, FileMode.Open, FileAccess.Read)
                 Dim binR As New BinaryReader(fs)
                 'считывание заголовка
                 Dim buf1 = binR.ReadChars(Len(SignINL))
@@ -63,6 +63,9 @@ Partial Public Class PowderFileTypes
                         binR.Close()
                         Return ReadErrors.NoDatasetEnteredErr
                     End If
+                Else
+                    binR.Close()
+                    Return ReadErrors.ErrorInFileErr
                 End If
                 binR.Close()
             Catch ex As Exception
@@ -87,7 +90,7 @@ Partial Public Class PowderFileTypes
         Public Function FromFileToObject(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
             'Начинка. Само чтение, проверка
             Try
-                Dim fs As New FileStream(Fname, FileMode.Open)
+                Dim fs As New FileStream(Fname, FileMode.Open, FileAccess.Read)
                 Dim binR As New BinaryReader(fs)
                 'считывание заголовка
                 Dim buf1 = binR.ReadChars(Len(SignRD))
@@ -187,7 +190,7 @@ Partial Public Class PowderFileTypes
         Public Ratio As Single
         Public Function FromFileToObject(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
             Try
-                Dim fs As New FileStream(Fname, FileMode.Open)
+                Dim fs As New FileStream(Fname, FileMode.Open, FileAccess.Read)
                 Dim binR As New BinaryReader(fs)
                 'считывание заголовка
                 Dim buf1 = binR.ReadChars(Len(SignSD))
@@ -211,14 +214,14 @@ Partial Public Class PowderFileTypes
                     Dim buf8 = binR.ReadDouble
                     Me.LStop = CDec(buf8)
                     Dim N As Integer
-                    ' N already includes the +1, and Loop 0 To N reads N + 1 more values. Example:
-                    ' start 10, stop 20, step 0.02 gives N = 501 and 502 values.
+                    ' N already includes the +1, so Loop 1 To N reads the scan's N values. Example:
+                    ' start 10, stop 20, step 0.02 gives N = 501 values.
                     N = CInt((Me.LStop - Me.LStart) / Me.LStep + 1)
                     'считывание информации
                     Dim buf9 = binR.ReadBytes(4)
                     Dim i As Integer
                     Dim buf As New StringBuilder("")
-                    For i = 0 To N
+                    For i = 1 To N
                         ' Multiplying and dividing by 1000 leaves the raw count, so SD points are
                         ' not scaled the way RD points are.
                         Dim buf10 = (CSng(binR.ReadUInt32) * (1000)) / 1000
@@ -228,6 +231,9 @@ Partial Public Class PowderFileTypes
                         binR.Close()
                         Return ReadErrors.ThereIsNotCooefficientInFileErr
                     End If
+                Else
+                    binR.Close()
+                    Return ReadErrors.ErrorInFileErr
                 End If
                 binR.Close()
             Catch ex As Exception
