@@ -15,9 +15,9 @@ Partial Public Class PowderFileTypes
 
 
         ''' <summary>
-        ''' Reads one file into this structure. The return value is the ShowErr code only when
-        ''' an intensities or loopPoint list fails to convert. Success and any caught exception
-        ''' both return DontShowErr.
+        ''' Reads one file into this structure. The return value is the ShowErr code when an
+        ''' intensities or loopPoint list fails to convert or any exception is caught, and
+        ''' DontShowErr on success.
         ''' </summary>
         Public Function FromFileToObject(Fname As String, Optional ByVal sh As PowderFileTypes.ShowErrors = PowderFileTypes.ShowErrors.DontShowErr) As Byte
             Dim RewriteOrg As Boolean = True
@@ -109,31 +109,31 @@ Partial Public Class PowderFileTypes
                         Case XmlNodeType.Text
                             If cp = 10 Then
                                 Dim tx As String = XRS.ReadString
-                                Alpha1 = Single.Parse(tx)
+                                Alpha1 = Single.Parse(tx, Globalization.CultureInfo.InvariantCulture)
                                 cp = 0
                             ElseIf cp = 20 Then
-                                Dim tx As Single = Single.Parse(XRS.ReadString)
+                                Dim tx As Single = Single.Parse(XRS.ReadString, Globalization.CultureInfo.InvariantCulture)
                                 Alpha2 = tx
                                 cp = 0
                             ElseIf cp = 30 Then
-                                Dim tx As Single = Single.Parse(XRS.ReadString)
+                                Dim tx As Single = Single.Parse(XRS.ReadString, Globalization.CultureInfo.InvariantCulture)
                                 Ratio = tx
                                 cp = 0
                             ElseIf cp = 40 Then
                                 Dim tx As String = XRS.ReadString
-                                LStart = Decimal.Parse(tx)
+                                LStart = Decimal.Parse(tx, Globalization.CultureInfo.InvariantCulture)
                                 cp = 0
 
                             ElseIf cp = 50 Then
-                                Dim tx As Decimal = Decimal.Parse(XRS.ReadString)
+                                Dim tx As Decimal = Decimal.Parse(XRS.ReadString, Globalization.CultureInfo.InvariantCulture)
                                 LStop = tx
                                 cp = 0
 
                             ElseIf cp = 1 Then
-                                DefaultGoniometerRadius = Single.Parse(XRS.ReadString)
+                                DefaultGoniometerRadius = Single.Parse(XRS.ReadString, Globalization.CultureInfo.InvariantCulture)
                                 cp = 0
                             ElseIf cp = 2 Then
-                                DefaultCommonStepTime = Single.Parse(XRS.ReadString)
+                                DefaultCommonStepTime = Single.Parse(XRS.ReadString, Globalization.CultureInfo.InvariantCulture)
                                 cp = 0
                             ElseIf cp = 11 Then
                                 If CutStringIntoIntegers(XRS.ReadString, Y) = False Then
@@ -173,7 +173,7 @@ Partial Public Class PowderFileTypes
                 If sh = ShowErrors.ShowErr Then
                     Dim b As MsgBoxResult = MsgBox(ex.ToString(), MsgBoxStyle.OkOnly)
                 End If
-                Return CByte(ShowErrors.DontShowErr)
+                Return CByte(ShowErrors.ShowErr)
             End Try
 
 

@@ -114,8 +114,8 @@ Partial Public Class PowderFileTypes
                     Select Case reader2.NodeType
                         Case Xml.XmlNodeType.Element
                             If (String.Compare(reader2.Name, "DataPoint", True) = 0) Then
-                                X(i) = CDec(reader2.GetAttribute("X"))
-                                Y(i) = CDec(reader2.GetAttribute("Y"))
+                                X(i) = Decimal.Parse(reader2.GetAttribute("X"), Globalization.NumberStyles.Any, Globalization.CultureInfo.InvariantCulture)
+                                Y(i) = Decimal.Parse(reader2.GetAttribute("Y"), Globalization.NumberStyles.Any, Globalization.CultureInfo.InvariantCulture)
                                 i = i + 1
                                 ' numAttr holds the last filled index, not the point count.
                                 numAttr = i - 1
