@@ -105,9 +105,9 @@ Partial Public Class Form1
                     lstValues.Items.Add(fids.y(n).ToString())
                 Next
             End If
+            ' The chart is drawn only after a load that succeeded and while the chart form is open.
+            If Form2.GlobalForm.Visible = True And txtSource.Text.Length > 0 Then SetUpChart(fids.y.GetUpperbound(0), fids.LStart, fids.LStep, fids.LStop, txtSource.Text, fids.y)
         End If
-        ' The chart is drawn only while the chart form is open.
-        If Form2.GlobalForm.Visible = True And txtSource.Text.Length > 0 Then SetUpChart(fids.y.GetUpperbound(0), fids.LStart, fids.LStep, fids.LStop, txtSource.Text, fids.y)
 
 
     End Sub
@@ -241,7 +241,7 @@ Partial Public Class Form1
 
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         GlobalForm = Me
-        Dim myFileVersion As FileVersionInfo = FileVersionInfo.GetVersionInfo("PowDLL.dll")
+        Dim myFileVersion As FileVersionInfo = FileVersionInfo.GetVersionInfo(GetType(PowDLL.PowderFileTypes).Assembly.Location)
         ' Captured before LoadCSettings, which can widen the window through Button1_Click.
         MainFormWidth = Me.Width
         OPD.Filter = "Multiple type RAW (*.raw)|*.raw|Bruker BRML (*.brml)|*.brml|Philips RD (*.rd)|*.rd|Philips SD (*.sd)|*.sd|Scintag ARD (*.ard)|*.ard|pCIF (*.cif)|*.cif|Sietronics CPI (*.cpi)|*.cpi|Riet7 DAT (*.dat)|*.dat|DBW (*.dbw)|*.dbw|GSAS STD (*.gsas)|*.gsas|GSAS ESD (*.gsa)|*.gsa|Jade MDI (*.mdi)|*.mdi|INEL Binary (*.inel)|*.inel|INEL ASCII (*.2cl)|*.2cl|Rigaku ASC (*.asc)|*.asc|Rigaku RAS (*.ras)|*.ras|Rigaku RASX (*.rasx)|*.rasx|Philips UDF(*.udf)|*.udf|UXD (*.uxd)|*.uxd|XDA (*.xda)|*.xda|XDD (*.xdd)|*.xdd|XRDML (*.xrdml)|*.xrdml|EDXRD (*.edx)|*.edx|XPowder (*.plv)|*.plv|CIN (*.cin)|*.cin|Mercury XYE (*.xye)|*.xye|XY (*.xy)|*.xy|NEXUS (*.nex)|*.nex|ProtoXRD (*.xml)|*.xml|GNR (*.esg)|*.esg"

@@ -77,10 +77,9 @@ Partial Public Class Form1
 
             'Defaults if no selection from the list is made (CIF files or dimple input)
             'Defaults for text on the label
-            lblShowDefaultWL.Text = "Current Ka: " & PowderFileTypes.DefaultAlpha1.ToString.Substring(0, 5) & " Å (" & PowderFileTypes.WriteAnodeType(PowderFileTypes.DefaultAlpha1.ToString.Substring(0, 3)) & ")"
+            lblShowDefaultWL.Text = "Current Ka: " & Mid(PowderFileTypes.DefaultAlpha1.ToString, 1, 5) & " Å (" & PowderFileTypes.WriteAnodeType(Mid(PowderFileTypes.DefaultAlpha1.ToString, 1, 3)) & ")"
 
-            ' The label texts are set only after the Substring calls above succeed. DefaultAlpha1
-            ' must print with at least five characters, or these stay unset.
+            ' The label texts are set only after the lines above succeed.
             lblremember.Text = "These values will be confirmed by pressing the 'Apply' button and only if such info is not supplied by the source file itself."
             lblLinestoIgnore.Text = "Indicate the number of lines and/or columns to ignore (from the header or beyond XY columns) and close this menu."
             lblflipXY.Text = "Read YX data (2-columnns where X represents intensity and Y represents degrees)"
@@ -124,14 +123,14 @@ Partial Public Class Form1
                 lstValues.Items.Add((Varpad.y(iTwo)).ToString)
             Next
 
-        End If
+            'added to load the drawing in the window used as preview
+            If Form2.GlobalForm.Visible = True And txtDestination.Text.Length > 0 Then
 
-        'added to load the drawing in the window used as preview
-        If Form2.GlobalForm.Visible = True And txtDestination.Text.Length > 0 Then
+                ' The first argument is the last index of y, not the point count.
+                SetUpChart(Varpad.y.GetUpperbound(0), Varpad.LStart, Varpad.LStep, _
+                   Varpad.LStop, txtDestination.Text, Varpad.y)
 
-            ' The first argument is the last index of y, not the point count.
-            SetUpChart(Varpad.y.GetUpperbound(0), Varpad.LStart, Varpad.LStep, _
-               Varpad.LStop, txtDestination.Text, Varpad.y)
+            End If
 
         End If
 
@@ -169,9 +168,9 @@ Partial Public Class Form1
     Private Sub btnDestination_Click(ByVal sender As System.Object, _
             ByVal e As System.EventArgs) Handles btnDestination.Click
 
-        ' Source must contain a dot. LastIndexOf returns -1 otherwise, and Substring then throws.
+        ' The source without its extension; a source with no dot, or an empty one, is taken whole.
         Dim indexDot As Integer = txtSource.Text.LastIndexOf(".")
-        txtDestination.Text = txtSource.Text.Substring(0, indexDot)
+        txtDestination.Text = If(indexDot < 0, txtSource.Text, txtSource.Text.Substring(0, indexDot))
 
         SVD.InitialDirectory = OPDInitialDir
 
@@ -679,10 +678,11 @@ Partial Public Class Form1
                         PowderFileTypes.YHdfPath = yHDF
                     End If
 
-                    objec.LoadDataFromFile((lstMultiSelect.SelectedItems.Item(i2)), Variant1, PowderFileTypes.ShowErrors.DontShowErr)
+                    If objec.LoadDataFromFile((lstMultiSelect.SelectedItems.Item(i2)), Variant1, PowderFileTypes.ShowErrors.DontShowErr) Then
 
-                    SetUpChart(Variant1.y.GetUpperbound(0), Variant1.LStart, _
-                                        Variant1.LStep, Variant1.LStop, lstMultiSelect.SelectedItems.Item(i2), Variant1.y)
+                        SetUpChart(Variant1.y.GetUpperbound(0), Variant1.LStart, _
+                                            Variant1.LStep, Variant1.LStop, lstMultiSelect.SelectedItems.Item(i2), Variant1.y)
+                    End If
                 Next
 
             End If

@@ -108,13 +108,13 @@ Partial Public Class Form1
 
 
     ''' <summary>
-    ''' DefaultAlpha1 must format to at least 5 characters or Substring throws; nothing here catches
-    ''' it. The anode type comes from the first 3 characters, e.g. "1.54056" gives "1.540" for
-    ''' display and 1.5 for WriteAnodeType.
+    ''' The label shows the first 5 characters of DefaultAlpha1 (all of a shorter one). The anode
+    ''' type comes from the first 3 characters, e.g. "1.54056" gives "1.540" for display and 1.5
+    ''' for WriteAnodeType.
     ''' </summary>
     Private Sub btnHide_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnHide.Click
         LoadDefaultWL()
-        lblShowDefaultWL.Text = "Current Ka: " & PowderFileTypes.DefaultAlpha1.ToString().Substring(0, 5) & " Å" & " (" & PowderFileTypes.WriteAnodeType(CSng(PowderFileTypes.DefaultAlpha1.ToString().Substring(0, 3))) & ")"
+        lblShowDefaultWL.Text = "Current Ka: " & Mid(PowderFileTypes.DefaultAlpha1.ToString(), 1, 5) & " Å" & " (" & PowderFileTypes.WriteAnodeType(CSng(Mid(PowderFileTypes.DefaultAlpha1.ToString(), 1, 3))) & ")"
         CheckBoxDefaultWL.Checked = True
     End Sub
 
@@ -131,12 +131,11 @@ Partial Public Class Form1
                     .SaveSetting("Pow", "Settings", "Ratio", txtRatio.Text.Trim())
                 End With
             End If
-            ' These are applied even when not saved, and the label below is built from them. The
-            ' same 5-character rule applies here, but a failure lands in the Catch.
+            ' These are applied even when not saved, and the label below is built from them.
             PowderFileTypes.DefaultAlpha1 = txtalpha1.Text.Trim
             PowderFileTypes.DefaultAlpha2 = txtalpha2.Text.Trim
             PowderFileTypes.DefaultRatio = txtRatio.Text.Trim
-            lblShowDefaultWL.Text = "Current Ka: " & PowderFileTypes.DefaultAlpha1.ToString().Substring(0, 5) & " Å" & " (" & PowderFileTypes.WriteAnodeType(CSng(PowderFileTypes.DefaultAlpha1.ToString().Substring(0, 3))) & ")"
+            lblShowDefaultWL.Text = "Current Ka: " & Mid(PowderFileTypes.DefaultAlpha1.ToString(), 1, 5) & " Å" & " (" & PowderFileTypes.WriteAnodeType(CSng(Mid(PowderFileTypes.DefaultAlpha1.ToString(), 1, 3))) & ")"
             ' Collapsing to MainFormWidth hides the options tab, so every menu item that opens a
             ' tab is unchecked together.
             Me.Width = MainFormWidth
@@ -266,7 +265,7 @@ Partial Public Class Form1
         If CheckBox1.Checked = False Then
             ' The spin control's Minimum must allow 0 or this assignment throws.
             spinXMin.Value = 0
-            PowderFileTypes.Transform = False
+            PowderFileTypes.Transform = CheckBox1.Checked Or CheckBox2.Checked Or CheckBox3.Checked Or CheckBox4.Checked
         End If
         If CheckBox1.Checked = True Then
             CheckBox5.Checked = False
@@ -288,7 +287,7 @@ Partial Public Class Form1
         spinXMax.Enabled = CheckBox2.Checked
         If CheckBox2.Checked = False Then
             spinXMax.Value = 0
-            PowderFileTypes.Transform = False
+            PowderFileTypes.Transform = CheckBox1.Checked Or CheckBox2.Checked Or CheckBox3.Checked Or CheckBox4.Checked
         End If
         If CheckBox2.Checked = True Then
             CheckBox5.Checked = False
@@ -310,7 +309,7 @@ Partial Public Class Form1
         spinDx.Enabled = CheckBox3.Checked
         If CheckBox3.Checked = False Then
             spinDx.Value = 0
-            PowderFileTypes.Transform = False
+            PowderFileTypes.Transform = CheckBox1.Checked Or CheckBox2.Checked Or CheckBox3.Checked Or CheckBox4.Checked
         End If
         If CheckBox3.Checked = True Then
             CheckBox5.Checked = False
@@ -333,7 +332,7 @@ Partial Public Class Form1
         If CheckBox4.Checked = False Then
             ' This raises comboType_SelectedIndexChanged, so itype becomes 0.
             comboType.SelectedIndex = 0
-            PowderFileTypes.Transform = False
+            PowderFileTypes.Transform = CheckBox1.Checked Or CheckBox2.Checked Or CheckBox3.Checked Or CheckBox4.Checked
         End If
         If CheckBox4.Checked = True Then
             CheckBox5.Checked = False
@@ -391,7 +390,8 @@ Partial Public Class Form1
 
     ''' <summary>
     ''' Anode conversion excludes the range, step and type transforms. Each CheckBox1 to CheckBox4
-    ''' uncheck runs that box's handler too, which again clears Transform and zeroes its value.
+    ''' uncheck runs that box's handler too, which zeroes its value and clears Transform once no
+    ''' box is left ticked.
     ''' </summary>
     Private Sub CheckBox5_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox5.CheckedChanged
         If CheckBox5.Checked = True Then
@@ -625,9 +625,13 @@ Partial Public Class Form1
             ' The group is enabled first because RadioButton.PerformClick does nothing while the
             ' button cannot be selected.
             grpIntensity.Enabled = True
-            ' Convert.ToSingle parses with the current culture's decimal separator and throws on
-            ' text it cannot parse.
-            PowderFileTypes.TimePerStep = Convert.ToSingle(txtCpsCounts.Text)
+            ' Convert.ToSingle parses with the current culture's decimal separator. Text it cannot
+            ' parse, such as a lone separator, shows the message and keeps the last time per step.
+            Try
+                PowderFileTypes.TimePerStep = Convert.ToSingle(txtCpsCounts.Text)
+            Catch ex As Exception
+                MsgBox(ex.Message)
+            End Try
             ' When counts-to-cps is not chosen, cps-to-counts is selected as the default. Its
             ' CheckedChanged handler sets the matching flags.
             If Not rbcounts2cps.Checked Then

@@ -46,11 +46,15 @@ Public Class ProgramTests
         Application.DoEvents()
     End Sub
 
+    Private Shared Sub ClickClosingDialogs(ByVal f As Form, ByVal name As String, ByVal look As Action(Of Form))
+        ClosingDialogs(f, Sub() Click(f, name), look)
+    End Sub
+
     ''' <summary>
-    ''' Clicks while closing, every 100 ms, each window other than the main window and f that is
+    ''' Runs act while closing, every 100 ms, each window other than the main window and f that is
     ''' open (a modal dialog or message box would block the test); look sees each before it closes.
     ''' </summary>
-    Private Shared Sub ClickClosingDialogs(ByVal f As Form, ByVal name As String, ByVal look As Action(Of Form))
+    Private Shared Sub ClosingDialogs(ByVal f As Form, ByVal act As Action, ByVal look As Action(Of Form))
         Dim closer As New Timer With {.Interval = 100}
         AddHandler closer.Tick, Sub()
                                     For Each d As Form In Application.OpenForms.Cast(Of Form)().ToArray()
@@ -58,8 +62,11 @@ Public Class ProgramTests
                                     Next
                                 End Sub
         closer.Start()
-        Click(f, name)
-        closer.Stop()
+        Try
+            act()
+        Finally
+            closer.Stop()
+        End Try
     End Sub
 
     <Fact>
@@ -72,7 +79,14 @@ Public Class ProgramTests
             Assert.Equal("1.54056", Part(Of TextBox)(main, "txtalpha1").Text)
             main.Close()
             Assert.True(File.Exists(userSettings))
-            main = Start()
+            ' The next window starts from another working folder, one without PowDLL.dll.
+            Dim folder As String = Environment.CurrentDirectory
+            Environment.CurrentDirectory = Environment.GetFolderPath(Environment.SpecialFolder.UserProfile)
+            Try
+                main = Start()
+            Finally
+                Environment.CurrentDirectory = folder
+            End Try
         Next
     End Sub
 
@@ -110,6 +124,23 @@ Public Class ProgramTests
         Assert.Equal("two_theta", Form1.xHDF)
         Assert.Equal(0.02D, Form1.ChannelA)
         Assert.Equal("a_", Part(Of TextBox)(main, "txtPrefix").Text)
+
+        ' A wavelength shorter than five characters is applied, kept, and shown at the next start
+        ' and by Reset.
+        Part(Of TabControl)(main, "TabOptions").SelectedIndex = 0
+        Part(Of ComboBox)(main, "ComboWL").SelectedIndex = 6
+        For Each box As String In {"txtalpha1", "txtalpha2", "txtRatio"} : Part(Of TextBox)(main, box).Text = "1.5" : Next
+        Part(Of CheckBox)(main, "CheckBoxDefaultWL").Checked = True
+        Dim shown As New List(Of Form)
+        ClickClosingDialogs(main, "btnApply", AddressOf shown.Add)
+        Assert.Empty(shown)
+        main.Close()
+        main = Start()
+        Assert.StartsWith("Current Ka: 1.5 Å (", Part(Of Label)(main, "lblShowDefaultWL").Text)
+        Part(Of TabControl)(main, "TabOptions").SelectedIndex = 0
+        Click(main, "btnHide")
+        Assert.Equal(1.5F, PowderFileTypes.DefaultAlpha1)
+        Assert.StartsWith("Current Ka: 1.5 Å (", Part(Of Label)(main, "lblShowDefaultWL").Text)
     End Sub
 
     <Fact>
@@ -155,12 +186,35 @@ Public Class ProgramTests
     End Sub
 
     <Fact>
+    Public Sub SaveAsOpensItsDialogWithNoSourceOrOneWithoutADot()
+        For Each source As String In {"", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "scan")}
+            Part(Of TextBox)(main, "txtSource").Text = source
+            Dim shown As New List(Of Form)
+            ClickClosingDialogs(main, "btnDestination", AddressOf shown.Add)
+            Assert.NotEmpty(shown)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub PatternPreviewOpensAndClosingItUnticksTheMenu()
         Click(main, "MenuItem12")
         Dim preview As Form2 = Form2.GlobalForm
         Assert.True(preview.Visible)
         Assert.True(Part(Of MenuItem)(main, "MenuItem12").Checked)
         Assert.Equal({"File", "View", "Anode"}, preview.Menu.MenuItems.Cast(Of MenuItem)().Select(Function(m) m.Text).ToArray())
+
+        ' A file that fails to load draws nothing: source (the library's message), destination and list.
+        Dim missing As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "missing.xy")
+        Part(Of TextBox)(main, "txtSource").Text = missing
+        Part(Of TextBox)(main, "txtDestination").Text = missing
+        Dim shown As New List(Of Form)
+        ClosingDialogs(preview, Sub() Click(main, "btnLoadValuesSource"), AddressOf shown.Add)
+        Click(main, "btnLoadValuesDestination")
+        Dim list As ListBox = Part(Of ListBox)(main, "lstMultiSelect")
+        list.Items.Add(missing)
+        ClosingDialogs(preview, Sub() list.SetSelected(0, True), AddressOf shown.Add)
+        Assert.Single(shown)
+        Assert.True(preview.Visible)
         preview.Close()
         Application.DoEvents()
         Assert.False(Part(Of MenuItem)(main, "MenuItem12").Checked)
@@ -182,6 +236,9 @@ Public Class ProgramTests
         Part(Of CheckBox)(main, "CheckBox4").Checked = True
         Part(Of ComboBox)(main, "comboType").SelectedIndex = 1
         Assert.Equal({0.05, 1.0, 1.0}, {PowderFileTypes.DeltaX, CDbl(PowderFileTypes.itype), If(PowderFileTypes.Transform, 1.0, 0.0)})
+        ' Unticking one box keeps the transform while another is still ticked.
+        Part(Of CheckBox)(main, "CheckBox4").Checked = False
+        Assert.True(PowderFileTypes.Transform)
         Part(Of CheckBox)(main, "CheckBox5").Checked = True
         Part(Of ComboBox)(main, "comboAnodeTo").SelectedIndex = 2
         Assert.True(PowderFileTypes.DoChangeAnode)
@@ -196,6 +253,11 @@ Public Class ProgramTests
         Assert.Equal(4.0F, PowderFileTypes.TimePerStep)
         Assert.True(PowderFileTypes.COUNTS2CPS)
         Assert.False(PowderFileTypes.CPS2COUNTS)
+        ' A lone separator, which the key filter lets through, shows a message and keeps the time.
+        Dim shown As New List(Of Form)
+        ClosingDialogs(main, Sub() time.Text = ".", AddressOf shown.Add)
+        Assert.NotEmpty(shown)
+        Assert.Equal(4.0F, PowderFileTypes.TimePerStep)
         time.Text = ""
         Assert.Equal(1.0F, PowderFileTypes.TimePerStep)
         Assert.False(PowderFileTypes.COUNTS2CPS Or PowderFileTypes.CPS2COUNTS)
