@@ -8,8 +8,8 @@ Partial Public Class PowderFileTypes
 
         Function FromObjectToFile(ByVal Fname As String, Optional sh As ShowErrors = ShowErrors.DontShowErr) As Byte
 
+            Dim sw As StreamWriter = Nothing
             Try
-                Dim sw As StreamWriter
                 ' The file is created, and any existing file truncated, before any processing. A
                 ' later exception therefore leaves it empty or partial.
                 sw = File.CreateText(Fname)
@@ -243,15 +243,16 @@ Partial Public Class PowderFileTypes
                         End If
                     Next
                 End If
-                ' Each angle is written as LStart + j·LStep, not read from x. ToString uses the
-                ' current culture, so the decimal separator follows the machine's locale.
+                ' Each angle is written as LStart + j·LStep, not read from x. The numbers take a
+                ' point as decimal separator whatever the culture, as a comma separates the fields.
                 n = LStart
                 For j = 0 To UBound(YValues)
-                    sw.WriteLine(n.ToString("0.0000") & "," & YValues(j).ToString("0.0000"))
+                    sw.WriteLine(n.ToString("0.0000", Globalization.CultureInfo.InvariantCulture) & "," & YValues(j).ToString("0.0000", Globalization.CultureInfo.InvariantCulture))
                     n += LStep
                 Next
                 sw.Close()
             Catch ex As Exception
+                If sw IsNot Nothing Then sw.Close()
                 If sh = ShowErrors.ShowErr Then
                     Dim k As MsgBoxResult = MsgBox(ex.ToString, MsgBoxStyle.Critical)
                 End If

@@ -53,7 +53,7 @@ Partial Public Class PowderFileTypes
         End Function
         Public Function FromObjectToFile(ByVal Fname As String, _
                                          Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
-            Dim sOut As IO.StreamWriter
+            Dim sOut As IO.StreamWriter = Nothing
             Try
                 sOut = New StreamWriter(Fname)
                 Dim CurrentLam As Decimal = LStart
@@ -61,7 +61,7 @@ Partial Public Class PowderFileTypes
                     ' The scale value is turned back into a channel and rounded with Decimal
                     ' banker's rounding. A ChannelA of zero throws inside the Try and returns
                     ' ExceptionInGeneral.
-                    sOut.WriteLine(Math.Round((CurrentLam - ChannelB) / ChannelA).ToString() + ", " + Samples(i).ToString())
+                    sOut.WriteLine(Math.Round((CurrentLam - ChannelB) / ChannelA).ToString(Globalization.CultureInfo.InvariantCulture) + ", " + Samples(i).ToString(Globalization.CultureInfo.InvariantCulture))
                     ' Decimal accumulation keeps the x values exact, with no float drift across
                     ' many steps.
                     CurrentLam += LStep
@@ -69,6 +69,7 @@ Partial Public Class PowderFileTypes
                 'Clean up the file
                 sOut.Close()
             Catch ex As Exception
+                If sOut IsNot Nothing Then sOut.Close()
                 If sh = ShowErrors.ShowErr Then
                     MsgBox(ex.Message, MsgBoxStyle.Critical)
                 End If
@@ -116,19 +117,20 @@ Partial Public Class PowderFileTypes
         End Function
         Public Function FromObjectToFile(ByVal Fname As String, _
                                          Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
-            Dim sOut As IO.StreamWriter
+            Dim sOut As IO.StreamWriter = Nothing
             Try
                 sOut = New StreamWriter(Fname)
                 Dim CurrentLam As Decimal = LStart
                 For i As Integer = 0 To Samples.GetUpperBound(0)
                     ' This is the reverse of the CIN mapping: the value times ChannelA plus
                     ' ChannelB, written without rounding.
-                    sOut.WriteLine((CurrentLam * ChannelA + ChannelB).ToString() + ", " + Samples(i).ToString())
+                    sOut.WriteLine((CurrentLam * ChannelA + ChannelB).ToString(Globalization.CultureInfo.InvariantCulture) + ", " + Samples(i).ToString(Globalization.CultureInfo.InvariantCulture))
                     CurrentLam += LStep
                 Next
                 'Clean up the file
                 sOut.Close()
             Catch ex As Exception
+                If sOut IsNot Nothing Then sOut.Close()
                 If sh = ShowErrors.ShowErr Then
                     MsgBox(ex.Message, MsgBoxStyle.Critical)
                 End If

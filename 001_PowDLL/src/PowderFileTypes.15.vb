@@ -8,10 +8,11 @@ Partial Public Class PowderFileTypes
         ''' when sh is ShowErrors.ShowErr.
         ''' </summary>
         Function FromObjectToFile(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
+            Dim sb As IO.StreamWriter = Nothing
             Try
 
                 ' CreateText replaces any existing file of that name.
-                Dim sb As IO.StreamWriter = IO.File.CreateText(Fname)
+                sb = IO.File.CreateText(Fname)
                 Dim start, second As Decimal
                 start = LStart
                 Dim lastcount As Decimal = LStop
@@ -262,6 +263,7 @@ Partial Public Class PowderFileTypes
                 ' Closing flushes the buffered text, so the file is complete only after this call.
                 sb.Close()
             Catch ex As Exception
+                If sb IsNot Nothing Then sb.Close()
                 If sh = ShowErrors.ShowErr Then
                     MsgBox(ex.Message, MsgBoxStyle.Exclamation)
                 End If

@@ -12,7 +12,7 @@ Partial Public Class PowderFileTypes
         ''' is ShowErr.
         ''' </summary>
         Public Function FromObjectToFile(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
-            Dim lunit As StreamWriter
+            Dim lunit As StreamWriter = Nothing
             Dim I, j, IMAX As Integer
             Dim XX() As Double
             Dim lambda() As Double
@@ -267,6 +267,7 @@ Partial Public Class PowderFileTypes
                 Loop
                 lunit.Close()
             Catch ex As Exception
+                If lunit IsNot Nothing Then lunit.Close()
                 If sh = ShowErrors.ShowErr Then
                     MsgBox(ex.Message, MsgBoxStyle.Critical)
                 End If

@@ -8,9 +8,10 @@ Partial Public Class PowderFileTypes
         ''' and the intensities. Any exception returns ExitStates.Error.
         ''' </summary>
         Public Function FromObjectToFile(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As ExitStates
+            Dim f As StreamWriter = Nothing
             Try
                 ' The file is created or truncated here, before any data is checked.
-                Dim f As New StreamWriter(Fname)
+                f = New StreamWriter(Fname)
 
                 ' Saves the original range, because the Transform block overwrites LStart, LStop
                 ' and LStep and falls back to these values.
@@ -283,6 +284,7 @@ Partial Public Class PowderFileTypes
                 f.Close()
 
             Catch ex As Exception
+                If f IsNot Nothing Then f.Close()
                 If sh = ShowErrors.ShowErr Then MsgBox(ex.Message)
                 Return ExitStates.Error
             End Try

@@ -18,8 +18,9 @@ Partial Public Class PowderFileTypes
             Dim pol1() As Double, pol2() As Double
             Call PowderFileTypes.SetValues(Alpha1, Alpha2, Ratio, DefaultAlpha1, DefaultAlpha2, DefaultRatio)
             Dim saveStart As Decimal, saveStop As Decimal, saveStep As Decimal
+            Dim fs As StreamWriter = Nothing
             Try
-                Dim fs As New StreamWriter(Fname)
+                fs = New StreamWriter(Fname)
                 ' Keep the loaded axis so that any resampling limit left unset falls back to it.
                 saveStart = LStart : saveStop = LStop : saveStep = LStep
                 iDt = Y.GetUpperBound(0)
@@ -209,6 +210,7 @@ Partial Public Class PowderFileTypes
                 Loop
                 fs.Close()
             Catch ex As System.Exception
+                If fs IsNot Nothing Then fs.Close()
                 If sh = ShowErrors.ShowErr Then MsgBox(ex.Message)
                 Return 14
             End Try

@@ -23,8 +23,9 @@ Partial Public Class PowderFileTypes
 
             SetValues(Alpha1, Alpha2, Ratio, DefaultAlpha1, DefaultAlpha2, DefaultRatio)
 
+            Dim objWriter As System.IO.StreamWriter = Nothing
             Try
-                Dim objWriter As New System.IO.StreamWriter(Fname)
+                objWriter = New System.IO.StreamWriter(Fname)
                 Dim ltemp As Decimal
                 ' The original start, stop and step are kept so Transform can fall back to them
                 ' when xmin, xmax or DeltaX is not positive.
@@ -280,8 +281,8 @@ Partial Public Class PowderFileTypes
                 Else
                     CheckLine = CheckLine & mgr.getstring(24111)
                 End If
-                CheckLine = CheckLine & ";Start Theta    7" & Format(LStep, "") & _
-                    ";Stepsize       " & Format(LStart, "") & _
+                CheckLine = CheckLine & ";Start Theta    7" & Format(LStart, "") & _
+                    ";Stepsize       " & Format(LStep, "") & _
                     ";Start Angle    6" & Format(LStart / 2, "") & _
                     ";Start Angle 2Theta    " & Format(LStart, "") & ""
                 objWriter.WriteLine(CheckLine)
@@ -310,6 +311,7 @@ Partial Public Class PowderFileTypes
                 DefaultGoniometerRadius = 999 'always reset 
                 DefaultCommonStepTime = 999 'always reset
             Catch ex As Exception
+                If objWriter IsNot Nothing Then objWriter.Close()
                 Select Case sh
                     Case ShowErrors.ShowErr
                         Dim OK As MsgBoxResult = MsgBox(ex.Message, MsgBoxStyle.OkOnly)

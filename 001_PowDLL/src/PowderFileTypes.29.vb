@@ -7,8 +7,9 @@ Partial Public Class PowderFileTypes
         ''' message box only when sh is ShowErr.
         ''' </summary>
         Public Function FromObjectToFile(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
+            Dim sw As IO.StreamWriter = Nothing
             Try
-                Dim sw As IO.StreamWriter = IO.File.CreateText(Fname)
+                sw = IO.File.CreateText(Fname)
 
                 ' Decimal keeps repeated step additions exact, so 0.02 added a thousand times
                 ' lands on the decimal grid with no binary drift.
@@ -199,9 +200,10 @@ Partial Public Class PowderFileTypes
                 End If
 
                 Dim IN0 As Integer = Y.Length
-                ' Integer ceiling of IN0 / 80, so 161 points give 3.
-                Dim NumerLini As Integer = CInt(Int(IN0 / 80))
-                If IN0 > NumerLini * 80 Then
+                ' Integer ceiling of IN0 / 8, the number of data lines written below, so 161
+                ' points give 21.
+                Dim NumerLini As Integer = CInt(Int(IN0 / 8))
+                If IN0 > NumerLini * 8 Then
                     NumerLini = NumerLini + 1
                 End If
                 sw.WriteLine(Chr(12))
@@ -242,6 +244,7 @@ Partial Public Class PowderFileTypes
                 Loop
                 sw.Close()
             Catch ex As Exception
+                If sw IsNot Nothing Then sw.Close()
                 If sh = ShowErrors.ShowErr Then
                     MsgBox(ex.Message, vbOKOnly + vbCritical + vbDefaultButton2)
                 End If

@@ -12,8 +12,9 @@ Partial Public Class PowderFileTypes
         Public Function FromObjectToFile(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
             Dim X(), Y(), X0() As Double, CX As Integer
             Dim Y4(), Y5() As Double
+            Dim sd As IO.StreamWriter = Nothing
             Try
-                Dim sd As New IO.StreamWriter(Fname)
+                sd = New IO.StreamWriter(Fname)
                 Dim Lc As Decimal
                 Dim OldStart As Decimal = LStart
                 Dim OldStop As Decimal = LStop
@@ -266,6 +267,7 @@ Partial Public Class PowderFileTypes
                 tmpPIN_ESD_list.Clear()
 
             Catch ex As Exception
+                If sd IsNot Nothing Then sd.Close()
                 If sh = ShowErrors.ShowErr Then MsgBox(ex.Message)
                 Return ReadStates.NotEmpty
             End Try

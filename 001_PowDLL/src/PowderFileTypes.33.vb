@@ -19,8 +19,9 @@ Partial Public Class PowderFileTypes
             ' This runs before the Try, so an exception here reaches the caller instead of the
             ' error handler below.
             Call SetValues(Alpha1, Alpha2, Ratio, DefaultAlpha1, DefaultAlpha2, DefaultRatio)
+            Dim fs As StreamWriter = Nothing
             Try
-                Dim fs As StreamWriter = New StreamWriter(Fname)
+                fs = New StreamWriter(Fname)
                 '************************************************************************************
                 Dim xtmp As Decimal
                 Dim i As Integer, NumOfChar As Integer
@@ -297,6 +298,7 @@ Partial Public Class PowderFileTypes
                 fs.Close()
                 '************************************************************************************
             Catch ex As Exception
+                If fs IsNot Nothing Then fs.Close()
                 Dim ans As MsgBoxResult
                 ' Only ShowErr shows the message box. Otherwise the error is reported only
                 ' through the return value.

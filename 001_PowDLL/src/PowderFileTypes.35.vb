@@ -14,9 +14,10 @@ Partial Public Class PowderFileTypes
             SetValues(Alpha1, Alpha2, Ratio, PowderFileTypes.DefaultAlpha1, PowderFileTypes.DefaultAlpha2, PowderFileTypes.DefaultRatio)
             Dim ang(), chan(), cnts() As Double
             Dim cn As Integer
+            Dim n As StreamWriter = Nothing
             Try
                 ' The target file is overwritten if it already exists.
-                Dim n As New StreamWriter(Fname)
+                n = New StreamWriter(Fname)
                 Dim sb As Decimal
                 Dim sc As Decimal
                 Dim sd As Decimal
@@ -288,6 +289,7 @@ Partial Public Class PowderFileTypes
                 Loop
                 n.Close()
             Catch ex As Exception
+                If n IsNot Nothing Then n.Close()
                 If sh = ShowErrors.ShowErr Then MsgBox(ex.Message, MsgBoxStyle.Critical)
                 Return 2
             End Try

@@ -20,11 +20,12 @@ Partial Public Class PowderFileTypes
             ' This call sits outside the Try block, so an exception thrown here reaches the caller
             ' instead of returning 1.
             SetValues(Alpha1, Alpha2, Ratio, DefaultAlpha1, DefaultAlpha2, DefaultRatio)
+            Dim sw As StreamWriter = Nothing
             Try
 
                 ' The StreamWriter(path) constructor creates the file or overwrites an existing
                 ' one.
-                Dim sw As New StreamWriter(Fname)
+                sw = New StreamWriter(Fname)
                 Dim l As Decimal
 
                 Dim startOrig As Decimal = LStart
@@ -273,6 +274,7 @@ Partial Public Class PowderFileTypes
                 sw.Close()
 
             Catch ex As Exception
+                If sw IsNot Nothing Then sw.Close()
                 ' The message appears only with ShowErr. The return code is 1 either way.
                 If sh = ShowErrors.ShowErr Then
                     MsgBox(ex.Message, vbAbort)

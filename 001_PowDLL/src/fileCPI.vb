@@ -10,8 +10,8 @@ Partial Public Class PowderFileTypes
             'Setting defaults
             SetValues(Alpha1, Alpha2, Ratio, DefaultAlpha1, DefaultAlpha2, DefaultRatio)
 
+            Dim fCPI As IO.StreamWriter = Nothing
             Try
-                Dim fCPI As IO.StreamWriter
                 fCPI = New IO.StreamWriter(Fname)
 
                 Dim ii, lent As Integer
@@ -264,6 +264,7 @@ Partial Public Class PowderFileTypes
                 fCPI.Close()
 
             Catch ex As System.Exception
+                If fCPI IsNot Nothing Then fCPI.Close()
                 ' Any failure while building or writing returns ExitFunc; a message box appears
                 ' only when ShowErr is passed.
                 If sh = ShowErrors.ShowErr Then

@@ -10,8 +10,9 @@ Partial Public Class PowderFileTypes
         Public Function FromObjectToFile(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
 
             Call SetValues(Alpha1, Alpha2, Ratio, PowderFileTypes.DefaultAlpha1, PowderFileTypes.DefaultAlpha2, PowderFileTypes.DefaultRatio)
+            Dim sw As IO.StreamWriter = Nothing
             Try
-                Dim sw As IO.StreamWriter = IO.File.CreateText(Fname)
+                sw = IO.File.CreateText(Fname)
 
                 Dim l_vote As String, i As Integer, j As Integer, k As Integer
                 ' The original start, stop and step are kept because LStart, LStop and LStep are
@@ -269,18 +270,19 @@ Partial Public Class PowderFileTypes
                 l_vote = SaxsPLV & " " & PowderFileTypes.VersionID & vbCrLf & Fname & vbCrLf & "project = " & Chr(34) & "Prefereed Orientation Correction" & Chr(34) & vbCrLf & _
                          "PreferredOrientationCorrection = " & Chr(34) & Now.ToString("yyyy-MM-dd HH:mm:ss") & Chr(34) & vbCrLf & "FrV = " & Chr(34) & _
                          Now.ToString("yyyy-MM-dd HH:mm:ss") & Chr(34) & vbCrLf & _
-                         "start = " & Format(LStart, "0.00000") & " eV" & vbCrLf & "stop = " & Format(LStop, "0.00000") & " eV" & vbCrLf & "step = " & Format(LStep, "0.00000") & " eV" & vbCrLf & _
-                         "lambda = " & Alpha1 & vbCrLf & "alpha1 = " & Format(Alpha1, "0.000000") & " rad" & vbCrLf & "alpha2 = " & Format(Alpha2, "0.000000") & " rad" & vbCrLf & _
-                         "ratio = " & Ratio.ToString("0.00000") & vbCrLf & "fixed format for xystep"
+                         "start = " & LStart.ToString("0.00000", Globalization.CultureInfo.InvariantCulture) & " eV" & vbCrLf & "stop = " & LStop.ToString("0.00000", Globalization.CultureInfo.InvariantCulture) & " eV" & vbCrLf & "step = " & LStep.ToString("0.00000", Globalization.CultureInfo.InvariantCulture) & " eV" & vbCrLf & _
+                         "lambda = " & Alpha1.ToString(Globalization.CultureInfo.InvariantCulture) & vbCrLf & "alpha1 = " & Alpha1.ToString("0.000000", Globalization.CultureInfo.InvariantCulture) & " rad" & vbCrLf & "alpha2 = " & Alpha2.ToString("0.000000", Globalization.CultureInfo.InvariantCulture) & " rad" & vbCrLf & _
+                         "ratio = " & Ratio.ToString("0.00000", Globalization.CultureInfo.InvariantCulture) & vbCrLf & "fixed format for xystep"
 
                 sw.WriteLine(l_vote)
                 l_vote = ""
 
                 ' The written angles are rebuilt from LStart and LStep, not taken from the
-                ' converted arrays. ToString uses the current culture's decimal separator.
+                ' converted arrays. Like the header, they take a point as decimal separator
+                ' whatever the culture.
                 dtmp = LStart
                 For k = 0 To UBound(YValues)
-                    sw.WriteLine(dtmp.ToString() & " " & YValues(k).ToString())
+                    sw.WriteLine(dtmp.ToString(Globalization.CultureInfo.InvariantCulture) & " " & YValues(k).ToString(Globalization.CultureInfo.InvariantCulture))
                     dtmp = dtmp + LStep
                 Next
 
@@ -288,6 +290,7 @@ Partial Public Class PowderFileTypes
                 Return BMF_NoError
 
             Catch ex As Exception
+                If sw IsNot Nothing Then sw.Close()
                 ' Every exception, not only I/O failures, is returned as BMF_IOError. A message is
                 ' shown only with ShowErr.
                 If sh = PowderFileTypes.ShowErrors.ShowErr Then MsgBox(ex.Message, MsgBoxStyle.Critical)

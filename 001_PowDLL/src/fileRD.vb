@@ -8,8 +8,9 @@ Partial Public Class PowderFileTypes
         ''' bytes, then each intensity (after counts <-> cps) as an unsigned integer in thousandths.
         ''' </summary>
         Public Function FromObjectToFile(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
+            Dim fs As FileStream = Nothing
             Try
-                Dim fs As New FileStream(Fname, FileMode.Create)
+                fs = New FileStream(Fname, FileMode.Create)
                 Dim binW As New BinaryWriter(fs)
                 binW.Write(SignRD.ToCharArray)
                 binW.Write(New Byte(Len(SignRD)) {})
@@ -33,6 +34,7 @@ Partial Public Class PowderFileTypes
                 Next
                 binW.Close()
             Catch ex As Exception
+                If fs IsNot Nothing Then fs.Close()
                 If sh = ShowErrors.ShowErr Then
                     MsgBox(ex.Message)
                 End If

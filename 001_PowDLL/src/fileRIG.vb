@@ -14,7 +14,7 @@ Partial Public Class PowderFileTypes
             Dim dcalc As Double()
             Dim Ycor As Double()
             SetValues(Alpha1, Alpha2, Ratio, DefaultAlpha1, DefaultAlpha2, DefaultRatio)
-            Dim sw As StreamWriter
+            Dim sw As StreamWriter = Nothing
             Try
                 sw = New StreamWriter(Fname)
                 ' The original range is kept here because LStart, LStop, LStep and Y of this
@@ -299,17 +299,18 @@ Partial Public Class PowderFileTypes
                 sw.Close()
 
             Catch ex As Exception
+                If sw IsNot Nothing Then sw.Close()
                 ' The message box appears only with ShowErr. The error path returns before
                 ' RestroreFileDateTime is called, so FileDateTime is reset only after a successful write.
                 If sh = ShowErrors.ShowErr Then
                     MsgBox(ex.Message)
                 End If
-                FromObjectToFile = 0
+                FromObjectToFile = 1
                 Exit Function
             End Try
             Call RestroreFileDateTime()
 
-            ' The function returns 0 on success and on failure alike.
+            ' The function returns 0 on success and 1 on failure.
             FromObjectToFile = 0
 
         End Function

@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.IO
 Imports System.Xml
 Imports NPOI.HSSF.UserModel
@@ -52,6 +53,15 @@ Public Class OutputFormatTests
         Assert.Equal(ChrW(12), l(0))
         Assert.Equal({"BANK", "1", "6", "1", "TYPE", "NCHAN= 1000.00", "2.00", "STD"}, l(1).Split(ControlChars.Tab))
         Assert.Equal(Intensities, Numbers(l(2)))
+    End Sub
+
+    <Fact>
+    Public Sub GsasHeaderCountsTheLinesOfEightValues()
+        Dim rec As AsciiFileType = Pattern()
+        rec.XValues = Enumerable.Range(0, 9).Select(Function(i) 10D + 0.02D * i).ToArray()
+        rec.YValues = Enumerable.Repeat(100D, 9).ToArray()
+        Dim l As String() = Lines("gsas", rec)
+        Assert.Equal(l.Length - 2, CInt(l(1).Split(ControlChars.Tab)(3)))
     End Sub
 
     <Fact>
@@ -135,8 +145,9 @@ Public Class OutputFormatTests
     End Sub
 
     <Fact>
-    Public Sub UxdWritesOneIntensityPerLine()
+    Public Sub UxdWritesItsStepSizeAndOneIntensityPerLine()
         Dim l As String() = Lines("uxd")
+        Assert.Equal(0.02D, Numbers(l(0).Split({";Stepsize"}, StringSplitOptions.None)(1))(0))
         Assert.Equal(Intensities, l.Skip(1).Take(6).Select(Function(s) Decimal.Parse(s.Trim())).ToArray())
     End Sub
 
@@ -193,6 +204,41 @@ Public Class OutputFormatTests
                 Assert.Equal(CUInt(y * 1000), r.ReadUInt32())
             Next
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub CommaDecimalCultureStillWritesDecimalPoints()
+        Threading.Thread.CurrentThread.CurrentCulture = CultureInfo.GetCultureInfo("de-DE")
+        Try
+            PowderFileTypes.ChannelA = 0.01D
+            PowderFileTypes.ChannelB = 0.5D
+            Dim rec As AsciiFileType = Pattern()
+            rec.YValues(0) = 100.5D
+            Assert.Equal("10.0000,100.5000", Lines("xy", rec)(0))
+            Dim plv As String() = Lines("plv", rec)
+            Assert.Contains("step = 0.02000 eV", plv)
+            Assert.Equal("10.02 200", plv(Array.IndexOf(plv, "fixed format for xystep") + 2))
+            Assert.Equal("950, 100.5", Lines("cin", rec)(0))
+            Assert.Equal("0.60, 100.5", Lines("edx", rec)(0))
+        Finally
+            ResetSettings()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AFailedWriteReturnsFalseAndLeavesItsFileClosed()
+        ' The anode change stops in the grid routine (hidden values) after each writer has opened
+        ' its file; CIN stops on its unset ChannelA and RD on the negative intensity.
+        PowderFileTypes.DoChangeAnode = True
+        PowderFileTypes.iAnodeTypeFrom = 0
+        PowderFileTypes.iAnodeTypeTo = 1
+        Dim rec As AsciiFileType = Pattern()
+        rec.YValues(0) = -1D
+        For Each ext As String In {"xy", "cpi", "dbw", "xdd", "xda", "mdi", "uxd", "gsas", "gsa", "dat", "rig", "ard", "plv", "cin", "rd"}
+            Dim target As String = Path.Combine(dir, "p." & ext)
+            Assert.False(pft.WriteDataToFile(rec, target, PowderFileTypes.ShowErrors.DontShowErr), ext)
+            File.Open(target, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Close()
+        Next
     End Sub
 
     <Fact>
