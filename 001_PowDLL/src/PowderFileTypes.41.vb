@@ -52,22 +52,22 @@ Partial Public Class PowderFileTypes
                 'transform needed
                 Dim j As Integer
                 ' Each of xmin, xmax and DeltaX replaces the stored value only when it is above
-                ' 100. Otherwise the original start, stop or step stays in use.
+                ' 0. Otherwise the original start, stop or step stays in use.
                 If Transform Then
                     Select Case True
-                        Case xmin > 100
+                        Case xmin > 0
                             LStart = CDec(xmin)
                         Case Else
                             LStart = startOrig
                     End Select
                     Select Case True
-                        Case xmax > 100
+                        Case xmax > 0
                             LStop = CDec(xmax)
                         Case Else
                             LStop = stopOrig
                     End Select
                     Select Case True
-                        Case DeltaX > 100
+                        Case DeltaX > 0
                             LStep = CDec(DeltaX)
                         Case Else
                             LStep = stepOrig
