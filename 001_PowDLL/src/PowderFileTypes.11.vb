@@ -54,7 +54,7 @@ Partial Public Class PowderFileTypes
                     ReDim Preserve jIv(i)
                     ReDim Preserve jIvOK(i)
                     jIv(i) = CType(x, Double)
-                    ' jIvOK keeps the untouched original angles. The Lorentz-polarisation
+                    ' jIvOK keeps the angles from before the anode change. The Lorentz-polarisation
                     ' correction needs them after jIv has been moved to the new anode.
                     jIvOK(i) = CType(x, Double)
                     x += savedStep
@@ -108,6 +108,10 @@ Partial Public Class PowderFileTypes
                     For i As Integer = 0 To iB - 1 Step 1
                         YValues(i) = CType(tI(i), Decimal)
                     Next
+                    ' The anode change below starts from the resampled pattern.
+                    iLength = iB - 1
+                    jIv2Write = tI
+                    jIvOK = tt
                 End If
 
                 ' **********************************************************************
@@ -250,6 +254,8 @@ Partial Public Class PowderFileTypes
                     tt = dataLib.createX0data(CType(Me.LStart, Double), CType(Me.LStop, Double), CType(Me.LStep, Double), iB)
 
                     tI = dataLib.CSplineAFunc(jIv, jIv2Write, iLength + 1, tt, iB)
+                    ' From here on the pattern has the iB points of the new grid.
+                    iLength = iB - 1
 
                     ' ======= Lorentz Polarisation Correction ======
                     If LPCorrection Then

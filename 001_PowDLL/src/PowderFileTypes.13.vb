@@ -84,6 +84,10 @@ Partial Public Class PowderFileTypes
                     For i = 0 To np - 1
                         YValues(i) = CDec(yt(i))
                     Next
+                    ' The anode change below starts from the resampled pattern.
+                    k = np - 1
+                    yd = yt
+                    z = xt
                 End If
                 If iAnodeTypeFrom <> iAnodeTypeTo And DoChangeAnode = True Then
                     Select Case iAnodeTypeFrom
@@ -212,6 +216,8 @@ Partial Public Class PowderFileTypes
                     ' only a start and a step, not each angle.
                     xt = dataLib.createX0data(LStart, LStop, LStep, np)
                     yt = dataLib.CSplineAFunc(x, yd, k + 1, xt, np)
+                    ' From here on the pattern has the np points of the new grid.
+                    k = np - 1
                     If LPCorrection = True Then
                         Dim v() As Double
                         Dim w() As Double

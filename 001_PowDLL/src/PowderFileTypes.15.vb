@@ -83,6 +83,10 @@ Partial Public Class PowderFileTypes
                     For j = 0 To numelements - 1
                         Samples(j) = CDec(newx(j))
                     Next
+                    ' The anode change below starts from the resampled pattern.
+                    icount = numelements - 1
+                    yorig = newx
+                    xsfak = newy
                 End If
                 ' if any changes happened, then updated Y, LStart and .. .
                 If iAnodeTypeFrom <> iAnodeTypeTo And DoChangeAnode = True Then
@@ -203,6 +207,8 @@ Partial Public Class PowderFileTypes
                     ' resample the newy in the new regime
                     newy = dataLib.createX0data(LStart, LStop, LStep, numelements)
                     newx = dataLib.CSplineAFunc(ysfak, yorig, icount + 1, newy, numelements) ' resample y-values
+                    ' From here on the pattern has the numelements points of the new grid.
+                    icount = numelements - 1
                     ' if the LPCorrection is on, then remove this correction
                     If LPCorrection = True Then
                         Dim lpOld(), lpNew() As Double
@@ -214,7 +220,7 @@ Partial Public Class PowderFileTypes
                             newx(j) = newx(j) * (lpNew(j) / lpOld(j))
                         Next
                     End If
-                    ' Samples is rebuilt with icount + 1 entries, the same number it had on entry.
+                    ' Samples is rebuilt with icount + 1 entries, one per point of the new grid.
                     ReDim Samples(icount)
                     For j = 0 To icount
                         Samples(j) = CDec(newx(j))

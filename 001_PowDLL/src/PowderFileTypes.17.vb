@@ -94,6 +94,10 @@ Partial Public Class PowderFileTypes
                     For i = 0 To l - 1
                         Me.Y(i) = CDec(yy(i))
                     Next i
+                    ' The anode change below starts from the resampled pattern.
+                    li = l - 1
+                    w = yy
+                    y = xx
 
                 End If
                 ' A source/target pair with no case here leaves x unchanged, but the step and grid
@@ -224,9 +228,11 @@ Partial Public Class PowderFileTypes
                     ' so the new step is an average spacing.
                     LStep = CDec(lsum / CDec(CDec(lavir.Length)))
                     xx = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), l)
-                    ' Original intensities w are interpolated against the converted positions x
+                    ' The intensities w are interpolated against the converted positions x
                     ' onto the constant-step grid xx.
                     yy = dataLib.CSplineAFunc(x, w, li + 1, xx, l)
+                    ' From here on the pattern has the l points of the new grid.
+                    li = l - 1
                     If LPCorrection Then
                         For i = 0 To li
                             ReDim Preserve gPol(i), gSD(i)

@@ -76,6 +76,8 @@ Partial Public Class PowderFileTypes
                     For j = 0 To KK - 1
                         Y(j) = CDec(srt2(j))
                     Next
+                    ' The anode change below starts from the resampled pattern.
+                    IMAX = KK - 1 : Intens = srt2 : lambda = srt
                 End If
 
                 If (iAnodeTypeFrom = iAnodeTypeTo) = False And DoChangeAnode Then
@@ -201,6 +203,8 @@ Partial Public Class PowderFileTypes
                     ' described by start, step and stop alone.
                     srt = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), KK)
                     srt2 = dataLib.CSplineAFunc(XX, Intens, IMAX + 1, srt, KK)
+                    ' From here on the pattern has the KK points of the new grid.
+                    IMAX = KK - 1
 
                     If LPCorrection Then 'do Lorenz-polarization  correction
                         For j = 0 To IMAX

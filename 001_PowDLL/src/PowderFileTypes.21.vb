@@ -19,13 +19,13 @@ Partial Public Class PowderFileTypes
                 
                 dim k as integer, LS_double as decimal, xdouble() as double, xnew as integer, j as integer
                 
-                ' Max is the upper bound of Y on entry. The anode loops below use it as the point
-                ' count.
+                ' Max is the upper bound of Y. It follows each new grid, and the anode loops below
+                ' use it as their last index.
                 Dim Max As Integer = UBound(Y)
 
                 ' The axis is accumulated in Decimal so that repeated additions of LST do not
-                ' drift. xtheta2 keeps the original angles for the LP correction, and ystring
-                ' keeps the original intensities.
+                ' drift. xtheta2 keeps the angles from before the anode change for the LP
+                ' correction, and ystring keeps the intensities that the anode change reads.
                 LS_double = LS
                 For k = 0 To Max Step 1
                     ReDim Preserve xtheta(k), xtheta2(k)
@@ -73,6 +73,11 @@ Partial Public Class PowderFileTypes
                     For j = 0 To (xnew - 1)
                         Y(j) = CDec(yint(j))
                     Next j
+
+                    ' The anode change below starts from the resampled pattern.
+                    Max = xnew - 1
+                    ystring = yint
+                    xtheta2 = xdouble
 
                 End If
 
@@ -220,9 +225,11 @@ Partial Public Class PowderFileTypes
 
                     'interpolate :.
                     xdouble = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), xnew)
-                    ' Interpolates the original intensities at the converted angles onto an evenly
+                    ' Interpolates the intensities at the converted angles onto an evenly
                     ' spaced grid.
                     yint = dataLib.CSplineAFunc(xtheta, ystring, Max + 1, xdouble, xnew)
+                    ' From here on the pattern has the xnew points of the new grid.
+                    Max = xnew - 1
 
                     '.
                     If LPCorrection = True Then

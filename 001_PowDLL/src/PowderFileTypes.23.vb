@@ -64,6 +64,8 @@ Partial Public Class PowderFileTypes
                     For i = 0 To iNew - 1
                         Y(i) = CDec(Coun(i))
                     Next
+                    ' The anode change below starts from the resampled pattern.
+                    iDt = iNew - 1 : X = Coun : Tx = Eng
                 End If
                 'ChangeAnode
                 If (iAnodeTypeFrom = iAnodeTypeTo) = False And DoChangeAnode Then
@@ -164,6 +166,8 @@ Partial Public Class PowderFileTypes
                     LStep = CDec(sum / Arr.Length)
                     Dim Eng() As Double = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), iNew)
                     Dim Coun() As Double = dataLib.CSplineAFunc(Energy, X, iDt + 1, Eng, iNew)
+                    ' From here on the pattern has the iNew points of the new grid.
+                    iDt = iNew - 1
                     ' Each intensity is scaled by the correction factor at the new angle divided
                     ' by the factor at the original angle of the same index.
                     If LPCorrection Then

@@ -48,8 +48,9 @@ Partial Public Class PowderFileTypes
 
                 For i = 0 To Nmax
                     ReDim Preserve X(i)
-                    ' Xad keeps the measured angles untouched. The polarization correction later
-                    ' uses them as the source angles even after X has been converted.
+                    ' Xad keeps the angles from before the anode change. The polarization
+                    ' correction later uses them as the source angles even after X has been
+                    ' converted.
                     ReDim Preserve Xad(i)
                     X(i) = CDbl(ltemp)
                     Xad(i) = CDbl(ltemp)
@@ -100,6 +101,10 @@ Partial Public Class PowderFileTypes
                     For i = 0 To kk - 1
                         Me.Y(i) = CDec(xTemp(i))
                     Next
+                    ' The anode change below starts from the resampled pattern.
+                    Nmax = kk - 1
+                    y = xTemp
+                    Xad = xi
                 End If
                 ' If the pair of anodes has no branch below, X stays unchanged. The step is still
                 ' recomputed and the data still rebinned.
@@ -232,6 +237,8 @@ Partial Public Class PowderFileTypes
                     LStep = Decimal.Divide(sum, tempA.Length)
                     xi = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), kk)
                     xTemp = dataLib.CSplineAFunc(X, y, Nmax + 1, xi, kk)
+                    ' From here on the pattern has the kk points of the new grid.
+                    Nmax = kk - 1
                     ' Each intensity is scaled by the factor at its new angle over the factor at
                     ' its original angle Xad(i).
                     If LPCorrection = True Then

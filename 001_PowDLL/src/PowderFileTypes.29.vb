@@ -55,6 +55,8 @@ Partial Public Class PowderFileTypes
                     Next i
                     ReDim X(N2 - 1) : For i = 0 To N2 - 1 : X(i) = XN(i) : Next i
                     ReDim Y(N2 - 1) : For i = 0 To N2 - 1 : Y(i) = X01(i) : Next i
+                    ' The anode change below starts from the resampled pattern.
+                    N = N2 - 1 : X0 = X01 : XE = XN
                 End If
                 ' Pairs not listed below leave X unchanged, but the step is still recomputed and
                 ' the data still regridded.
@@ -162,6 +164,8 @@ Partial Public Class PowderFileTypes
                     LStep = E2 / St2.Length
                     XN = dataLib.createX0data(LStart, LStop, LStep, N2)
                     X01 = dataLib.CSplineAFunc(X, X0, N + 1, XN, N2)
+                    ' From here on the pattern has the N2 points of the new grid.
+                    N = N2 - 1
 
                     If LPCorrection Then
                         Dim CorrectionOriginal(), Correctiontemp() As Double
@@ -176,7 +180,7 @@ Partial Public Class PowderFileTypes
                             X01(i) = X01(i) * (Correctiontemp(i) / CorrectionOriginal(i))
                         Next i
                     End If
-                    ' Y goes back to the original point count N + 1.
+                    ' Y takes the N + 1 points of the new grid.
                     ReDim Y(N)
                     For i = 0 To N
                         Y(i) = X01(i)

@@ -65,6 +65,10 @@ Partial Public Class PowderFileTypes
                     For i = 0 To CX - 1
                         Me.Y(i) = CDec(Y3(i))
                     Next
+                    ' The anode change below starts from the resampled pattern.
+                    LastIndex = CX - 1
+                    Y = Y3
+                    X0 = X2
 
                 End If
                 ' Each branch maps 2θ to 2θ' = 2·asin(k·sin θ), with k the constant for that anode
@@ -191,6 +195,8 @@ Partial Public Class PowderFileTypes
                     ' header holds only a start and a step.
                     X2 = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), CX)
                     Y3 = dataLib.CSplineAFunc(X, Y, LastIndex + 1, X2, CX)
+                    ' From here on the pattern has the CX points of the new grid.
+                    LastIndex = CX - 1
                     If LPCorrection = True Then
                         For i = 0 To LastIndex
                             ReDim Preserve Y4(i)

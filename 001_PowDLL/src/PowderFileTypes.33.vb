@@ -38,13 +38,13 @@ Partial Public Class PowderFileTypes
                     ReDim Preserve xold(i)
                     ReDim Preserve yq(i)
                     xold(i) = CDbl(xtmp)
-                    ' yq keeps the original angles because xold is overwritten by the re-grid and
-                    ' the anode conversion. The intensity correction needs the old angles.
+                    ' yq keeps the angles from before the anode conversion, which overwrites xold.
+                    ' The intensity correction needs the old angles.
                     yq(i) = CDbl(xtmp)
                     xtmp = xtmp + LStepTmp
                     ReDim Preserve yold(i)
-                    ' yold keeps the original intensities, since YValues is rebuilt below and both
-                    ' interpolations read from yold.
+                    ' yold keeps the intensities that the anode re-grid reads, since YValues is
+                    ' rebuilt below.
                     yold(i) = CDbl(YValues(i))
                 Next
                 '******************************************************
@@ -80,6 +80,10 @@ Partial Public Class PowderFileTypes
                     For i = NumericBlobReader.ReadInt32(21112) To numel - NumericBlobReader.ReadInt32(21108) Step NumericBlobReader.ReadInt32(21116)
                         YValues(i) = CDec(ynew(i))
                     Next
+                    ' The anode change below starts from the resampled pattern.
+                    NumOfChar = UBound(YValues)
+                    yold = ynew
+                    yq = xnew2
                 End If
                 '******************************************************
                 If If(iAnodeTypeFrom = iAnodeTypeTo, 1, 0) = NumericBlobReader.ReadInt32(21120) And DoChangeAnode Then
@@ -210,6 +214,8 @@ Partial Public Class PowderFileTypes
                     ' This re-grids again on the converted limits. numel and xnew2 are replaced.
                     xnew2 = dataLib.createX0data(LStart, LStop, LStep, numel)
                     ynew = dataLib.CSplineAFunc(xold, yold, NumOfChar + 1, xnew2, numel)
+                    ' From here on the pattern has the points of the new grid.
+                    NumOfChar = UBound(xnew2)
                     '==========================================================================
                     If LPCorrection Then
                         Dim LPCorr() As Double, LPCorrnew() As Double

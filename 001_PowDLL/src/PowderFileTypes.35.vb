@@ -82,6 +82,10 @@ Partial Public Class PowderFileTypes
                     For i = 0 To cn - 1
                         Y(i) = CDec(neew(i))
                     Next
+                    ' The anode change below starts from the resampled pattern.
+                    Nstp = cn - 1
+                    cnts = neew
+                    chan = shiny
                 End If
                 ' Runs only when the source and target anodes differ and DoChangeAnode is set. A
                 ' pair with no case here leaves the angles unchanged but still goes through
@@ -213,6 +217,8 @@ Partial Public Class PowderFileTypes
                     LStep = avg / yyz.Length
                     shiny = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), cn)
                     neew = dataLib.CSplineAFunc(ang, cnts, Nstp + 1, shiny, cn)
+                    ' From here on the pattern has the cn points of the new grid.
+                    Nstp = cn - 1
                     ' Rescales each point by the factor at its new angle divided by the factor at
                     ' its original angle. chan still holds the angles from before conversion,
                     ' which is why it was kept separate from ang.

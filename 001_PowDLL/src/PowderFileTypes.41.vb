@@ -96,6 +96,10 @@ Partial Public Class PowderFileTypes
                     For i = 0 To n1 - 1
                         Points(i) = CDec(Y1a(i))
                     Next i
+                    ' The anode change below starts from the resampled pattern.
+                    n = n1 - 1
+                    lambda = Y1a
+                    Y2a = buf
                 End If
 
                 Select Case True
@@ -225,6 +229,8 @@ Partial Public Class PowderFileTypes
                         LStep = sum / step_ar.Length
                         buf = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), n1)
                         Y1a = dataLib.CSplineAFunc(x, lambda, n + 1, buf, n1)
+                        ' From here on the pattern has the n1 points of the new grid.
+                        n = n1 - 1
                         If LPCorrection Then
                             Dim yk() As Double
                             For i = 0 To n

@@ -40,8 +40,8 @@ Partial Public Class PowderFileTypes
                 For ii = 0 To lent
                     ReDim Preserve dp(ii), Bricks(ii)
                     dp(ii) = CDbl(dpx)
-                    ' Bricks keeps the original angles untouched, because the intensity correction
-                    ' below compares them with the new grid.
+                    ' Bricks keeps the angles from before the anode change, because the intensity
+                    ' correction below compares them with the new grid.
                     Bricks(ii) = CDbl(dpx)
                     dpx += dps
                     ReDim Preserve rp(ii)
@@ -88,6 +88,10 @@ Partial Public Class PowderFileTypes
                     For ii = 0 To (n2 - 1)
                         YValues(ii) = CDec(Data(ii))
                     Next
+                    ' The anode change below starts from the resampled pattern.
+                    lent = n2 - 1
+                    rp = Data
+                    Bricks = Windows
                 End If
                 ' The conversion runs only when DoChangeAnode is set and the two anode types
                 ' differ.
@@ -212,6 +216,8 @@ Partial Public Class PowderFileTypes
                     LStep = dsum / CDec(diffs.Length)
                     Windows = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), n2)
                     Data = dataLib.CSplineAFunc(dp, rp, lent + 1, Windows, n2)
+                    ' From here on the pattern has the n2 points of the new grid.
+                    lent = n2 - 1
                     ' Each point is scaled by the ratio of the same angle expression at the new
                     ' angle to its value at the original angle in Bricks.
                     If LPCorrection Then

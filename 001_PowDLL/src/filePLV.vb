@@ -24,8 +24,8 @@ Partial Public Class PowderFileTypes
                 Dim vtwotheta_ori(), vtwotheta(), vtwothetatmp() As Double
                 Dim vcounts(), vcountstmp(), vlorenz(), vlorenztmp() As Double
                 Dim numpunti As Integer
-                ' j is the last index of the original data. The anode and correction loops below
-                ' go on using it as their upper bound.
+                ' j is the last index of the data. It follows each new grid, and the anode and
+                ' correction loops below use it as their upper bound.
                 j = UBound(YValues)
 
                 Dim arrtmp() As Decimal
@@ -95,6 +95,10 @@ Partial Public Class PowderFileTypes
                         For i = 0 To numpunti - 1
                             YValues(i) = CDec(vcounts(i))
                         Next
+                        ' The anode change below starts from the resampled pattern.
+                        j = numpunti - 1
+                        vcountstmp = vcounts
+                        vtwotheta_ori = vtwotheta
                 End Select
 
 
@@ -228,6 +232,8 @@ Partial Public Class PowderFileTypes
                     vtwotheta = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), numpunti)
                     'Faccio la conversione dei vecchi conteggi ai nuovi 2theta con step costante
                     vcounts = dataLib.CSplineAFunc(vtwothetatmp, vcountstmp, j + 1, vtwotheta, numpunti)
+                    ' From here on the pattern has the numpunti points of the new grid.
+                    j = numpunti - 1
 
                     'Lorentz-polarization correction
                     If LPCorrection Then

@@ -31,8 +31,8 @@ Partial Public Class PowderFileTypes
                 Dim Ttmp As Decimal = tstart
                 For j = 0 To cnt Step 1
                     ReDim Preserve X(j)
-                    ' XX keeps the untouched original angles, because X is recalculated later and
-                    ' the intensity correction needs both.
+                    ' XX keeps the angles from before the anode change, because X is recalculated
+                    ' later and the intensity correction needs both.
                     ReDim Preserve XX(j)
                     X(j) = CDbl(Ttmp)
                     XX(j) = CDbl(Ttmp)
@@ -81,6 +81,10 @@ Partial Public Class PowderFileTypes
                     For j = 0 To IndXNew - 1
                         Me.Y(j) = CDec(ZZ(j))
                     Next
+                    ' The anode change below starts from the resampled pattern.
+                    cnt = IndXNew - 1
+                    XRaw = ZZ
+                    XX = YNew
                 End If
                 ' Nothing happens unless DoChangeAnode is set and the two anode types differ; a
                 ' pair not listed below leaves X unchanged, but the resampling that follows still
@@ -205,6 +209,8 @@ Partial Public Class PowderFileTypes
                     Me.LStep = te / difX.Length
                     YNew = dataLib.createX0data(CDbl(Me.LStart), CDbl(Me.LStop), CDbl(Me.LStep), IndXNew)
                     ZZ = dataLib.CSplineAFunc(X, XRaw, cnt + 1, YNew, IndXNew)
+                    ' From here on the pattern has the IndXNew points of the new grid.
+                    cnt = IndXNew - 1
                     If LPCorrection Then
                         For j = 0 To cnt Step 1
                             ReDim Preserve dcalc(j)
