@@ -53,22 +53,22 @@ Partial Public Class PowderFileTypes
                 'transform needed
                 Dim j As Integer
                 ' Each of xmin, xmax and DeltaX replaces the stored value only when it is above
-                ' 100. Otherwise the original start, stop or step stays in use.
+                ' 0. Otherwise the original start, stop or step stays in use.
                 If Transform Then
                     Select Case True
-                        Case xmin > 100
+                        Case xmin > 0
                             LStart = CDec(xmin)
                         Case Else
                             LStart = startOrig
                     End Select
                     Select Case True
-                        Case xmax > 100
+                        Case xmax > 0
                             LStop = CDec(xmax)
                         Case Else
                             LStop = stopOrig
                     End Select
                     Select Case True
-                        Case DeltaX > 100
+                        Case DeltaX > 0
                             LStep = CDec(DeltaX)
                         Case Else
                             LStep = stepOrig
@@ -97,6 +97,10 @@ Partial Public Class PowderFileTypes
                     For i = 0 To n1 - 1
                         Points(i) = CDec(Y1a(i))
                     Next i
+                    ' The anode change below starts from the resampled pattern.
+                    n = n1 - 1
+                    lambda = Y1a
+                    Y2a = buf
                 End If
 
                 Select Case True
@@ -226,6 +230,8 @@ Partial Public Class PowderFileTypes
                         LStep = sum / step_ar.Length
                         buf = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), n1)
                         Y1a = dataLib.CSplineAFunc(x, lambda, n + 1, buf, n1)
+                        ' From here on the pattern has the n1 points of the new grid.
+                        n = n1 - 1
                         If LPCorrection Then
                             Dim yk() As Double
                             For i = 0 To n
