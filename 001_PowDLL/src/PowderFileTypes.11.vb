@@ -265,9 +265,9 @@ Partial Public Class PowderFileTypes
                             ReDim Preserve LPNew(i)
                             ' Dividing by the factor at the original angle and multiplying by the
                             ' one at the grid angle rescales each intensity to its new position.
-                            LP(i) = (1.0 + 1.0 * Cos(jIvOK(i) * PI / 180.0) ^ 2) / Sin(jIvOK(i) * 0.5 * PI / 180.0) / Sin(jIvOK(i) * PI / 180.0)
+                            LP(i) = (1.0 + Cos(jIvOK(i) * PI / 180.0) ^ 2) / Sin(jIvOK(i) * 0.5 * PI / 180.0) / Sin(jIvOK(i) * PI / 180.0)
 
-                            LPNew(i) = (1.0 + 1.0 * Cos(tt(i) * PI / 180.0) ^ 2) / Sin(tt(i) * 0.5 * PI / 180.0) / Sin(tt(i) * PI / 180.0)
+                            LPNew(i) = (1.0 + Cos(tt(i) * PI / 180.0) ^ 2) / Sin(tt(i) * 0.5 * PI / 180.0) / Sin(tt(i) * PI / 180.0)
 
                             tI(i) = tI(i) * (LPNew(i) / LP(i))
 

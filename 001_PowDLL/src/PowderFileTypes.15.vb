@@ -216,8 +216,8 @@ Partial Public Class PowderFileTypes
                         For j = 0 To icount
                             ReDim Preserve lpOld(j)
                             ReDim Preserve lpNew(j)
-                            lpOld(j) = (1 + 1 * Cos(xsfak(j) * pi / 180) ^ 2) / Sin(xsfak(j) * 0.5 * pi / 180) / Sin(xsfak(j) * pi / 180)
-                            lpNew(j) = (1 + 1 * Cos(newy(j) * pi / 180) ^ 2) / Sin(newy(j) * 0.5 * pi / 180) / Sin(newy(j) * pi / 180)
+                            lpOld(j) = (1 + Cos(xsfak(j) * pi / 180) ^ 2) / Sin(xsfak(j) * 0.5 * pi / 180) / Sin(xsfak(j) * pi / 180)
+                            lpNew(j) = (1 + Cos(newy(j) * pi / 180) ^ 2) / Sin(newy(j) * 0.5 * pi / 180) / Sin(newy(j) * pi / 180)
                             newx(j) = newx(j) * (lpNew(j) / lpOld(j))
                         Next
                     End If

@@ -212,9 +212,9 @@ Partial Public Class PowderFileTypes
                             ' The correction is the ratio of the factor at the new grid angle to
                             ' the factor at the original angle, so intensities are rescaled rather
                             ' than replaced.
-                            el1(j) = (1 + 1 *
+                            el1(j) = (1 +
                                Cos(lambda(j) * Pi / 180) ^ 2) / Sin(lambda(j) * 0.5 * Pi / 180) / Sin(lambda(j) * Pi / 360)
-                            el2(j) = (1 + 1 *
+                            el2(j) = (1 +
                                Cos(srt(j) * Pi / 180) ^ 2) / Sin(srt(j) * 0.5 * Pi / 180) / Sin(srt(j) * Pi / 360)
                             srt2(j) = srt2(j) * (el2(j) / el1(j))
                         Next

@@ -240,8 +240,8 @@ Partial Public Class PowderFileTypes
                             ' The intensity is scaled by the factor at the new angle divided by
                             ' the factor at the original angle with the same index. Both terms
                             ' compute θ in radians.
-                            xtheta_cor(k) = (1 + 1 * Math.Cos(xtheta2(k) * Math.PI / 180.0) ^ 2) / Math.Sin(xtheta2(k) * 0.5 * Math.PI / 180.0) / Math.Sin(xtheta2(k) * Math.PI / 360.0)
-                            ycalc(k) = (1 + 1 * Math.Cos(xdouble(k) * Math.PI / 180.0) ^ 2) / Math.Sin(xdouble(k) * 0.5 * Math.PI / 180.0) / Math.Sin(xdouble(k) * Math.PI / 360.0)
+                            xtheta_cor(k) = (1 + Math.Cos(xtheta2(k) * Math.PI / 180.0) ^ 2) / Math.Sin(xtheta2(k) * 0.5 * Math.PI / 180.0) / Math.Sin(xtheta2(k) * Math.PI / 360.0)
+                            ycalc(k) = (1 + Math.Cos(xdouble(k) * Math.PI / 180.0) ^ 2) / Math.Sin(xdouble(k) * 0.5 * Math.PI / 180.0) / Math.Sin(xdouble(k) * Math.PI / 360.0)
                             yint(k) = yint(k) * (ycalc(k) / xtheta_cor(k))
                         Next k
                     End If

@@ -174,8 +174,8 @@ Partial Public Class PowderFileTypes
                     If LPCorrection Then
                         For i = 0 To iDt
                             ReDim Preserve pol1(i), pol2(i)
-                            pol1(i) = (1 + 1 * Math.Cos(Tx(i) * DTR / 1) ^ 2) / Math.Sin(Tx(i) * 2 * DTR / 2) / Math.Sin(Tx(i) * DTR / 2)
-                            pol2(i) = (1 + 1 * Math.Cos(Eng(i) * DTR / 1) ^ 2) / Math.Sin(Eng(i) * 2 * DTR / 2) / Math.Sin(Eng(i) * DTR / 2)
+                            pol1(i) = (1 + Math.Cos(Tx(i) * DTR / 1) ^ 2) / Math.Sin(Tx(i) * 2 * DTR / 2) / Math.Sin(Tx(i) * DTR / 2)
+                            pol2(i) = (1 + Math.Cos(Eng(i) * DTR / 1) ^ 2) / Math.Sin(Eng(i) * 2 * DTR / 2) / Math.Sin(Eng(i) * DTR / 2)
                             Coun(i) = Coun(i) * (pol2(i) / pol1(i))
                         Next
                     End If

@@ -244,8 +244,8 @@ Partial Public Class PowderFileTypes
                         For i = 0 To Nmax
                             ReDim Preserve g(i)
                             ReDim Preserve h(i)
-                            g(i) = (1.0 + 1.0 * Cos(Xad(i) * PI / 180) ^ 2) / Sin(Xad(i) * 2 * PI / 360) / Sin(Xad(i) * PI / 360)
-                            h(i) = (1.0 + 1.0 * Cos(xi(i) * PI / 180) ^ 2) / Sin(xi(i) * 2 * PI / 360) / Sin(xi(i) * PI / 360)
+                            g(i) = (1.0 + Cos(Xad(i) * PI / 180) ^ 2) / Sin(Xad(i) * 2 * PI / 360) / Sin(Xad(i) * PI / 360)
+                            h(i) = (1.0 + Cos(xi(i) * PI / 180) ^ 2) / Sin(xi(i) * 2 * PI / 360) / Sin(xi(i) * PI / 360)
                             xTemp(i) = xTemp(i) * (h(i) / g(i))
                         Next
                     End If

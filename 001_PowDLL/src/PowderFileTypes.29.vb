@@ -176,8 +176,8 @@ Partial Public Class PowderFileTypes
                             ' The factor is evaluated at the original angle XE(i) and at the new
                             ' grid angle XN(i), and each intensity is scaled by new over original.
                             ' At 0 or 180 degrees a sine in the denominator is zero.
-                            CorrectionOriginal(i) = (1 + 1 * Cos(XE(i) * Math.PI / 180) ^ 2) / Sin(XE(i) * 2 * Math.PI / 180) / Sin(XE(i) * Math.PI / 180)
-                            Correctiontemp(i) = (1 + 1 * Cos(XN(i) * Math.PI / 180) ^ 2) / Sin(XN(i) * 2 * Math.PI / 180) / Sin(XN(i) * Math.PI / 180)
+                            CorrectionOriginal(i) = (1 + Cos(XE(i) * Math.PI / 180) ^ 2) / Sin(XE(i) * 2 * Math.PI / 180) / Sin(XE(i) * Math.PI / 180)
+                            Correctiontemp(i) = (1 + Cos(XN(i) * Math.PI / 180) ^ 2) / Sin(XN(i) * 2 * Math.PI / 180) / Sin(XN(i) * Math.PI / 180)
                             X01(i) = X01(i) * (Correctiontemp(i) / CorrectionOriginal(i))
                         Next i
                     End If

@@ -204,8 +204,8 @@ Partial Public Class PowderFileTypes
                             ReDim Preserve Y5(i)
                             ' Each point is scaled by f(new angle)/f(old angle), where f is the
                             ' factor written here. X0 holds the old angles and X2 the new ones.
-                            Y4(i) = (1.0# + 1.0# * Math.Cos(X0(i) * Math.PI / 180.0#) ^ 2.0#) / Math.Sin(X0(i) * 0.5# * Math.PI / 180.0#) / Math.Sin(X0(i) * Math.PI / 360.0#)
-                            Y5(i) = (1.0# + 1.0# * Math.Cos(X2(i) * Math.PI / 180.0#) ^ 2.0#) / Math.Sin(X2(i) * 0.5# * Math.PI / 180.0#) / Math.Sin(X2(i) * Math.PI / 360.0#)
+                            Y4(i) = (1.0# + Math.Cos(X0(i) * Math.PI / 180.0#) ^ 2.0#) / Math.Sin(X0(i) * 0.5# * Math.PI / 180.0#) / Math.Sin(X0(i) * Math.PI / 360.0#)
+                            Y5(i) = (1.0# + Math.Cos(X2(i) * Math.PI / 180.0#) ^ 2.0#) / Math.Sin(X2(i) * 0.5# * Math.PI / 180.0#) / Math.Sin(X2(i) * Math.PI / 360.0#)
                             Y3(i) = Y3(i) * (Y5(i) / Y4(i))
                         Next
                     End If

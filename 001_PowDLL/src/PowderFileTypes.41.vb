@@ -238,8 +238,8 @@ Partial Public Class PowderFileTypes
                                 ReDim Preserve xx(i), yk(i)
                                 ' Each intensity is scaled by the correction factor at the new
                                 ' angle divided by the factor at the original angle from Y2a.
-                                xx(i) = (1 + 1 * Math.Pow(Math.Cos(Y2a(i) * Math.PI / 360), 2)) / Math.Sin(Y2a(i) * 2 * Math.PI / 360) / Math.Sin(Y2a(i) * Math.PI / 360)
-                                yk(i) = (1 + 1 * Math.Pow(Math.Cos(buf(i) * Math.PI / 360), 2)) / Math.Sin(buf(i) * 2 * Math.PI / 360) / Math.Sin(buf(i) * Math.PI / 360)
+                                xx(i) = (1 + Math.Pow(Math.Cos(Y2a(i) * Math.PI / 360), 2)) / Math.Sin(Y2a(i) * 2 * Math.PI / 360) / Math.Sin(Y2a(i) * Math.PI / 360)
+                                yk(i) = (1 + Math.Pow(Math.Cos(buf(i) * Math.PI / 360), 2)) / Math.Sin(buf(i) * 2 * Math.PI / 360) / Math.Sin(buf(i) * Math.PI / 360)
                                 Y1a(i) = Y1a(i) * (yk(i) / xx(i))
                             Next i
                         End If

@@ -225,8 +225,8 @@ Partial Public Class PowderFileTypes
                         Dim Numer() As Double
                         For ii = 0 To lent
                             ReDim Preserve Denom(ii), Numer(ii)
-                            Denom(ii) = (1.0# + 1.0# * Math.Cos(Bricks(ii) * Math.PI / 180.0#) ^ 2.0#) / Math.Tan(Bricks(ii) * Math.PI * 2.0# / 360.0#) / Math.Tan(Bricks(ii) * Math.PI / 360.0#)
-                            Numer(ii) = (1.0# + 1.0# * Math.Cos(Windows(ii) * Math.PI / 180.0#) ^ 2.0#) / Math.Tan(Windows(ii) * Math.PI * 2.0# / 360.0#) / Math.Tan(Windows(ii) * Math.PI / 360.0#)
+                            Denom(ii) = (1.0# + Math.Cos(Bricks(ii) * Math.PI / 180.0#) ^ 2.0#) / Math.Tan(Bricks(ii) * Math.PI * 2.0# / 360.0#) / Math.Tan(Bricks(ii) * Math.PI / 360.0#)
+                            Numer(ii) = (1.0# + Math.Cos(Windows(ii) * Math.PI / 180.0#) ^ 2.0#) / Math.Tan(Windows(ii) * Math.PI * 2.0# / 360.0#) / Math.Tan(Windows(ii) * Math.PI / 360.0#)
                             Data(ii) = Data(ii) * (Numer(ii) / Denom(ii))
                         Next ii
                     End If

@@ -218,8 +218,8 @@ Partial Public Class PowderFileTypes
                             ' The intensity is scaled by the factor at the new angle divided by
                             ' the factor at the original angle. An angle of 0 makes the factor
                             ' infinite, and the CDec below then throws.
-                            dcalc(j) = (1.0 + 1.0 * Cos(XX(j) * Math.PI / 180.0) ^ 2.0) / Sin(XX(j) * 2.0 * Math.PI / 360.0) / Sin(XX(j) * Math.PI / 360.0)
-                            Ycor(j) = (1.0 + 1.0 * Cos(YNew(j) * Math.PI / 180.0) ^ 2.0) / Sin(YNew(j) * 2.0 * Math.PI / 360.0) / Sin(YNew(j) * Math.PI / 360.0)
+                            dcalc(j) = (1.0 + Cos(XX(j) * Math.PI / 180.0) ^ 2.0) / Sin(XX(j) * 2.0 * Math.PI / 360.0) / Sin(XX(j) * Math.PI / 360.0)
+                            Ycor(j) = (1.0 + Cos(YNew(j) * Math.PI / 180.0) ^ 2.0) / Sin(YNew(j) * 2.0 * Math.PI / 360.0) / Sin(YNew(j) * Math.PI / 360.0)
                             ZZ(j) = ZZ(j) * (Ycor(j) / dcalc(j))
                         Next
                     End If
