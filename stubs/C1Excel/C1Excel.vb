@@ -1,5 +1,5 @@
 ' Replacement for the commercial C1.C1Excel component. It is a small working stand-in, written only
-' from the library's own calls (fileXLS.FromObjectToFile in PowderFileTypes.11.vb), and it holds only
+' from the library's own calls (fileXLS.FromObjectToFile in PowderFileTypes.XlsWriter.vb), and it holds only
 ' the members the library uses. The work is done through NPOI, which reads and writes .xls (BIFF8)
 ' workbooks. The wrappers resolve the NPOI objects each time, so they stay valid after Load. The library
 ' only sets names, values and styles, so those are write-only.
