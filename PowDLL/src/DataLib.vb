@@ -71,13 +71,13 @@ Public Class dataLib
     ''' </summary>
     Public Sub writeCsvData(ByVal X() As Double, Y() As Double, N As Integer, ByVal outfile As String)
         Dim index As Integer
-        Dim VCond, HCond, tmp As String
+        Dim xText, yText, tmp As String
         Dim sw As StreamWriter
         sw = File.CreateText(outfile)
         For index = NumericBlobReader.ReadInt32(3012) To N - NumericBlobReader.ReadInt32(3008) Step NumericBlobReader.ReadInt32(3016)
-            VCond = X(index).ToString(StringBlobReader.ReadString(1813))
-            HCond = Y(index).ToString(StringBlobReader.ReadString(1813))
-            tmp = VCond & StringBlobReader.ReadString(1799) & HCond
+            xText = X(index).ToString(StringBlobReader.ReadString(1813))
+            yText = Y(index).ToString(StringBlobReader.ReadString(1813))
+            tmp = xText & StringBlobReader.ReadString(1799) & yText
             sw.WriteLine(tmp)
         Next
         sw.Close()

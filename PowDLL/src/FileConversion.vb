@@ -28,7 +28,7 @@ Partial Public Class PowderFileTypes
     ''' Names the format of a file from its extension, as the label LoadDataFromFile's dispatch
     ''' uses for that format's reader. An unknown extension is answered with itself.
     ''' </summary>
-    Private Shared Function Getxyampphet(ByVal sFile As String) As String
+    Private Shared Function GetFormatLabel(ByVal sFile As String) As String
         Dim ext As String = Path.GetExtension(sFile).ToLower
         Select Case ext
             Case ".cpi" : Return PowDLLstrings(104)

@@ -84,8 +84,8 @@ Partial Public Class PowderFileTypes
     Private Shared Function ReturnFirstValueFromString(ByVal StToSearch As String, ByVal Value As String, ByVal ExtracharDel As Char) As Decimal
         Dim ret As Decimal
         Dim splitVals As String()
-        Dim charls() As Char = (StringBlobReader.ReadString(1686) & ExtracharDel).ToCharArray
-        splitVals = StToSearch.Split(charls)
+        Dim delimiters() As Char = (StringBlobReader.ReadString(1686) & ExtracharDel).ToCharArray
+        splitVals = StToSearch.Split(delimiters)
         Dim i As Integer
         For i = 0 To UBound(splitVals)
             If splitVals(i) = Value Then
@@ -100,8 +100,8 @@ Partial Public Class PowderFileTypes
     Private Shared Function ReturnFirstValueFromString_UXD(ByVal StToSearch As String, ByVal Value As String, ByVal ExtracharDel As Char) As Decimal
         Dim ret As Decimal
         Dim splitVals As String()
-        Dim charls() As Char = (StringBlobReader.ReadString(1686) & ExtracharDel).ToCharArray
-        splitVals = StToSearch.Split(charls)
+        Dim delimiters() As Char = (StringBlobReader.ReadString(1686) & ExtracharDel).ToCharArray
+        splitVals = StToSearch.Split(delimiters)
         Dim i As Integer
         For i = 0 To UBound(splitVals)
             If splitVals(i) = Value Then
@@ -117,24 +117,24 @@ Partial Public Class PowderFileTypes
 
     Private Shared Function ReturnFirstValueFromDoubleString(ByVal StToSearch As String, ByVal Value As String, ByVal ExtracharDel As Char) As Decimal
 
-        Dim charls() As Char = (StringBlobReader.ReadString(1686) & ExtracharDel).ToCharArray
-        Dim splitVals As String() : splitVals = StToSearch.Split(charls)
+        Dim delimiters() As Char = (StringBlobReader.ReadString(1686) & ExtracharDel).ToCharArray
+        Dim splitVals As String() : splitVals = StToSearch.Split(delimiters)
         ' Takes the token at a fixed position after splitting, with no search.
         Return CDec(splitVals(NumericBlobReader.ReadInt32(2392)))
 
     End Function
 
     Private Shared Function ReturnFirstValueFromTripleString(ByVal StToSearch As String, ByVal Value As String, ByVal ExtracharDel As Char) As Decimal
-        Dim charls() As Char = (StringBlobReader.ReadString(1686) & ExtracharDel).ToCharArray
-        Dim splitVals As String() : splitVals = StToSearch.Split(charls)
+        Dim delimiters() As Char = (StringBlobReader.ReadString(1686) & ExtracharDel).ToCharArray
+        Dim splitVals As String() : splitVals = StToSearch.Split(delimiters)
         Return CDec(splitVals(NumericBlobReader.ReadInt32(2396)))
 
     End Function
 
     Private Shared Function ReturnSecondValueFromString(ByVal StToSearch As String, ByVal Value As String, ByVal ExtracharDel As Char) As Decimal
         Dim ret As Decimal
-        Dim charls() As Char = (StringBlobReader.ReadString(1686) & ExtracharDel).ToCharArray
-        Dim splitVals As String() : splitVals = StToSearch.Split(charls)
+        Dim delimiters() As Char = (StringBlobReader.ReadString(1686) & ExtracharDel).ToCharArray
+        Dim splitVals As String() : splitVals = StToSearch.Split(delimiters)
         Dim i As Integer
         For i = 0 To UBound(splitVals)
             If splitVals(i) = Value Then
@@ -221,8 +221,8 @@ Partial Public Class PowderFileTypes
             Else
                 s = StringBlobReader.ReadString(1755)
             End If
-            Dim charls() As Char = s.ToCharArray
-            splitVals = StringToCut.Split(charls)
+            Dim delimiters() As Char = s.ToCharArray
+            splitVals = StringToCut.Split(delimiters)
             ' A supplied retArr caps the token count at its length. Extra tokens are dropped, and
             ' padding entries are non-numeric and get skipped.
             If retArr Is Nothing Then ReDim retArr(UBound(splitVals)) Else ReDim Preserve splitVals(UBound(retArr))

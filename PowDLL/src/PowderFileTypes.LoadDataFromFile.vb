@@ -15,106 +15,77 @@ Partial Public Class PowderFileTypes
             If sE = ShowErrors.ShowErr Then MsgBox(CStr(PowDLLstrings(60)), MsgBoxStyle.Critical)
             Return False
         End If
-        Dim fi As String
+        Dim fileType As String
         ' When the shared alwaysXY flag is set, format detection is skipped and every file goes to
         ' the XY reader, for all callers.
-        If Not alwaysXY Then fi = Getxyampphet(sFile) Else fi = PowDLLstrings(99)
+        If Not alwaysXY Then fileType = GetFormatLabel(sFile) Else fileType = PowDLLstrings(99)
         ' This shared timestamp is overwritten on every call that gets past the existence check,
         ' even when the format later turns out unknown.
         FileDateTime = File.GetLastWriteTime(sFile)
-        Select Case fi
+        Select Case fileType
             Case PowDLLstrings(104)
-                Dim r As New fileCPI
-                q = r
+                q = New fileCPI
             Case PowDLLstrings(99)
-                Dim r As New fileXY
-                q = r
+                q = New fileXY
             Case PowDLLstrings(111)
-                Dim r As New fileDBW
-                q = r
+                q = New fileDBW
             Case PowDLLstrings(118)
-                Dim r As New fileXDD
-                q = r
+                q = New fileXDD
             Case PowDLLstrings(125)
-                Dim r As New fileXDA
-                q = r
+                q = New fileXDA
             Case PowDLLstrings(132)
-                Dim r As New fileMDI
-                q = r
+                q = New fileMDI
             Case PowDLLstrings(139)
-                Dim r As New fileUXD
-                q = r
+                q = New fileUXD
             Case PowDLLstrings(146)
-                Dim r As New fileGSAS
-                q = r
+                q = New fileGSAS
             Case PowDLLstrings(155)
-                Dim r As New fileGSA
-                q = r
+                q = New fileGSA
             Case PowDLLstrings(162)
-                Dim r As New fileUDF
-                q = r
+                q = New fileUDF
             Case PowDLLstrings(169)
-                Dim r As New fileDAT
-                q = r
+                q = New fileDAT
             Case PowDLLstrings(176)
-                Dim r As New fileRIG
-                q = r
+                q = New fileRIG
             Case PowDLLstrings(183)
-                Dim r As New fileRAW
-                q = r
+                q = New fileRAW
             Case PowDLLstrings(190)
-                Dim r As New fileRD
-                q = r
+                q = New fileRD
             Case PowDLLstrings(195)
-                Dim r As New fileARD
-                q = r
+                q = New fileARD
             ' Two detected format names share the CIF reader.
             Case PowDLLstrings(202), PowDLLstrings(209)
-                Dim r As New fileCIF
-                q = r
+                q = New fileCIF
             Case PowDLLstrings(216)
-                Dim r As New fileInel
-                q = r
+                q = New fileInel
             Case PowDLLstrings(225)
-                Dim r As New file2CL
-                q = r
+                q = New file2CL
             Case PowDLLstrings(232)
-                Dim r As New fileXRDML
-                q = r
+                q = New fileXRDML
             Case PowDLLstrings(243)
-                Dim r As New fileCIN
-                q = r
+                q = New fileCIN
             Case PowDLLstrings(250)
-                Dim r As New fileEDX
-                q = r
+                q = New fileEDX
             Case PowDLLstrings(257)
-                Dim r As New fileXYE
-                q = r
+                q = New fileXYE
             Case PowDLLstrings(264)
-                Dim r As New fileSD
-                q = r
+                q = New fileSD
             Case PowDLLstrings(269)
-                Dim r As New filePLV
-                q = r
+                q = New filePLV
             Case PowDLLstrings(276)
-                Dim r As New fileNEX
-                q = r
+                q = New fileNEX
             Case PowDLLstrings(283)
-                Dim r As New fileXML
-                q = r
+                q = New fileXML
             Case PowDLLstrings(290)
-                Dim r As New fileBRML
-                q = r
+                q = New fileBRML
             Case PowDLLstrings(299)
-                Dim r As New fileRAS
-                q = r
+                q = New fileRAS
             Case PowDLLstrings(306)
-                Dim r As New fileRASX
-                q = r
+                q = New fileRASX
             ' q is left unchanged here.
             Case Else
                 'Then we have an unknown file type
-                If sE = ShowErrors.ShowErr Then MsgBox(PowDLLstrings(315) & fi & PowDLLstrings(320), MsgBoxStyle.Critical)
+                If sE = ShowErrors.ShowErr Then MsgBox(PowDLLstrings(315) & fileType & PowDLLstrings(320), MsgBoxStyle.Critical)
                 Return False
         End Select
 

@@ -37,10 +37,10 @@ Partial Public Class PowderFileTypes
                         'increment file name until no file of that name exists
                         TempIntegerCounter += 1
                         newName = baseName
-                        Dim [ENum] As String = ErrMsg(54, TempIntegerCounter)
-                        newName = newName & [ENum]
-                        Dim myfilepath As String = FileIO.FileSystem.GetParentPath(dFile)
-                        dFile = FileIO.FileSystem.CombinePath(myfilepath, newName & Path.GetExtension(dFile))
+                        Dim numberSuffix As String = ErrMsg(54, TempIntegerCounter)
+                        newName = newName & numberSuffix
+                        Dim parentFolder As String = FileIO.FileSystem.GetParentPath(dFile)
+                        dFile = FileIO.FileSystem.CombinePath(parentFolder, newName & Path.GetExtension(dFile))
                     Loop
                     ' TempIntegerCounter is not local, so it is reset to keep the next save
                     ' numbering from 1 again.
@@ -53,10 +53,10 @@ Partial Public Class PowderFileTypes
                     'increment file name until no file of that name exists
                     TempIntegerCounter += 1
                     newName = baseName
-                    Dim [ENum] As String = ErrMsg(54, TempIntegerCounter)
-                    newName = newName & [ENum]
-                    Dim myfilepath As String = FileIO.FileSystem.GetParentPath(dFile)
-                    dFile = FileIO.FileSystem.CombinePath(myfilepath, newName & Path.GetExtension(dFile))
+                    Dim numberSuffix As String = ErrMsg(54, TempIntegerCounter)
+                    newName = newName & numberSuffix
+                    Dim parentFolder As String = FileIO.FileSystem.GetParentPath(dFile)
+                    dFile = FileIO.FileSystem.CombinePath(parentFolder, newName & Path.GetExtension(dFile))
                 Loop
                 ' Reset so the next call starts numbering from 1 again.
                 TempIntegerCounter = 0

@@ -65,10 +65,10 @@ Partial Public Class PowderFileTypes
         ShowErr
     End Enum
     Public Function DoFileConversion(ByVal Source As String, ByVal Destination As String, Optional ByVal sE As ShowErrors = ShowErrors.DontShowErr) As Boolean
-        Dim isfromASCIIlist
+        Dim pattern
         ' AndAlso writes the destination only when reading the source returned True. The untyped
         ' local is Object, so CType converts it at run time.
-        Return ReadThisFileInfo(Source, isfromASCIIlist, sE) AndAlso WriteThisFileInfo(CType(isfromASCIIlist, AsciiFileType), Destination, sE)
+        Return ReadThisFileInfo(Source, pattern, sE) AndAlso WriteThisFileInfo(CType(pattern, AsciiFileType), Destination, sE)
     End Function
     ''' <summary>
     ''' Returns the length written, or the buffer size needed if shortBufferSize is too small, or 0
