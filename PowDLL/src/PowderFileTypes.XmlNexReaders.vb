@@ -159,12 +159,12 @@ Partial Public Class PowderFileTypes
         Public Function FromFileToObject(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
             Try
                 Dim sb As New StringBuilder(2000)
-                mClsCmm(Fname, sb, sb.Length)
+                ReadNexusEntryName(Fname, sb, sb.Length)
                 Dim sEntry As String = sb.ToString
                 Dim SX As String = "" & ("" & XHdfPath & "" & sEntry)
                 Dim SY As String = "" & ("" & YHdfPath & "" & sEntry)
                 Dim yValue() As Decimal
-                If Not mClsReadHDFtoSng(SX, yValue) Then Return BadDataInHDF
+                If Not ReadNexusDataset(SX, yValue) Then Return BadDataInHDF
 
                 ' Step comes from the first two X values only, so even spacing is assumed, e.g.
                 ' 5.00 and 5.02 give 0.02. Fewer than two values raise an index error, which is
@@ -174,7 +174,7 @@ Partial Public Class PowderFileTypes
                 LStop = yValue(UBound(yValue))
 
                 ' The range fields are already set if this read fails.
-                If Not mClsReadHDFtoSng(SY, y) Then Return BadDataInHDF
+                If Not ReadNexusDataset(SY, y) Then Return BadDataInHDF
 
             Catch ex As Exception
                 If CBool(sh = ShowErrors.ShowErr) Then
