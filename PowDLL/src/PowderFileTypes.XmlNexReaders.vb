@@ -19,7 +19,7 @@ Partial Public Class PowderFileTypes
         Dim Alpha1 As Single
         Dim Alpha2 As Single
         Dim Ratio As Single
-        Dim numAttr As Integer
+        Dim lastIndex As Integer
         Dim X() As Decimal
         Public Function FromFileToObject(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
             Try
@@ -117,22 +117,22 @@ Partial Public Class PowderFileTypes
                                 X(i) = Decimal.Parse(reader2.GetAttribute("X"), Globalization.NumberStyles.Any, Globalization.CultureInfo.InvariantCulture)
                                 Y(i) = Decimal.Parse(reader2.GetAttribute("Y"), Globalization.NumberStyles.Any, Globalization.CultureInfo.InvariantCulture)
                                 i = i + 1
-                                ' numAttr holds the last filled index, not the point count.
-                                numAttr = i - 1
+                                ' lastIndex holds the last filled index, not the point count.
+                                lastIndex = i - 1
                             End If
                             Exit Select
                     End Select
 
                 End While
                 ' Trims the buffers to the points actually read.
-                ReDim Preserve Y(numAttr)
-                ReDim Preserve X(numAttr)
+                ReDim Preserve Y(lastIndex)
+                ReDim Preserve X(lastIndex)
                 ' The range is rebuilt from the data and overrides the header. Step is the mean
                 ' spacing, e.g. X from 10 to 20 in 101 points gives 10/100 = 0.1. Zero or one
                 ' point divides by zero and returns False.
                 LStart = X(0)
-                LStop = X(numAttr)
-                LStep = (LStop - LStart) / numAttr
+                LStop = X(lastIndex)
+                LStep = (LStop - LStart) / lastIndex
             Catch ex As Exception
                 If CBool(sh = ShowErrors.ShowErr) Then
                     MsgBox(ex.Message)
@@ -161,17 +161,17 @@ Partial Public Class PowderFileTypes
                 Dim sb As New StringBuilder(2000)
                 ReadNexusEntryName(Fname, sb, sb.Length)
                 Dim sEntry As String = sb.ToString
-                Dim SX As String = "" & ("" & XHdfPath & "" & sEntry)
-                Dim SY As String = "" & ("" & YHdfPath & "" & sEntry)
-                Dim yValue() As Decimal
-                If Not ReadNexusDataset(SX, yValue) Then Return BadDataInHDF
+                Dim SX As String = XHdfPath & sEntry
+                Dim SY As String = YHdfPath & sEntry
+                Dim angles() As Decimal
+                If Not ReadNexusDataset(SX, angles) Then Return BadDataInHDF
 
                 ' Step comes from the first two X values only, so even spacing is assumed, e.g.
                 ' 5.00 and 5.02 give 0.02. Fewer than two values raise an index error, which is
                 ' caught and returns BadDataInHDF.
-                LStart = yValue(0)
-                LStep = yValue(1) - yValue(0)
-                LStop = yValue(UBound(yValue))
+                LStart = angles(0)
+                LStep = angles(1) - angles(0)
+                LStop = angles(UBound(angles))
 
                 ' The range fields are already set if this read fails.
                 If Not ReadNexusDataset(SY, y) Then Return BadDataInHDF
