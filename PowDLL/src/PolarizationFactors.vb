@@ -1,6 +1,6 @@
 ''' <summary>Lorentz-polarisation factor of the XY writer.</summary>
-Friend NotInheritable Class CalculateResolution
+Friend NotInheritable Class LorentzPolarization
     ''' <summary>The two coefficients a, b of the polarisation term a + b·cos²2θ (unpolarised beam, no monochromator: 1 + cos²2θ).</summary>
-    Public Const PolarizationFactor_1 As Double = 1.0
-    Public Const PolarizationFactor_2 As Double = 1.0
+    Public Const ConstantCoefficient As Double = 1.0
+    Public Const CosSquaredCoefficient As Double = 1.0
 End Class

@@ -226,8 +226,8 @@ Partial Public Class PowderFileTypes
                             ReDim Preserve w(i)
                             ' v is the factor at the original angle and w is the factor at the new
                             ' grid angle. Intensities are scaled by w / v.
-                            v(i) = (CalculateResolution.PolarizationFactor_1 + CalculateResolution.PolarizationFactor_2 * Math.Pow(Math.Cos(z(i) * Math.PI / 180), 2)) / Math.Sin(z(i) * 2 * Math.PI / 180) / Math.Sin(z(i) * Math.PI / 360)
-                            w(i) = (CalculateResolution.PolarizationFactor_1 + CalculateResolution.PolarizationFactor_2 * Math.Pow(Math.Cos(xt(i) * Math.PI / 180), 2)) / Math.Sin(xt(i) * 2 * Math.PI / 180) / Math.Sin(xt(i) * Math.PI / 360)
+                            v(i) = (LorentzPolarization.ConstantCoefficient + LorentzPolarization.CosSquaredCoefficient * Math.Pow(Math.Cos(z(i) * Math.PI / 180), 2)) / Math.Sin(z(i) * 2 * Math.PI / 180) / Math.Sin(z(i) * Math.PI / 360)
+                            w(i) = (LorentzPolarization.ConstantCoefficient + LorentzPolarization.CosSquaredCoefficient * Math.Pow(Math.Cos(xt(i) * Math.PI / 180), 2)) / Math.Sin(xt(i) * 2 * Math.PI / 180) / Math.Sin(xt(i) * Math.PI / 360)
                             yt(i) = yt(i) * (w(i) / v(i))
                         Next i
                     End If
