@@ -14,11 +14,11 @@ Partial Public Class PowderFileTypes
                 Dim tm As Timer
                 tm = New Timer
                 Dim str As String
-                str = Strings.Titles.SelectTypeOfXEStep
+                str = Strings.Titles.XyeWavelengthQuestion
                 Dim Buttons As MsgBoxStyle
                 Buttons = MsgBoxStyle.AbortRetryIgnore
                 Dim title As String
-                title = Strings.Titles.selectATTypeofData
+                title = Strings.Titles.XyeQuestionTitle
                 Dim x As MsgBoxResult
                 If XYZOrMercury = True Then
                     x = MsgBoxResult.Ignore
@@ -173,7 +173,7 @@ Partial Public Class PowderFileTypes
 
                 ' Option Compare Text makes this marker match case-insensitive. The marker line
                 ' itself is kept in LineAfter.
-                While t IsNot Nothing AndAlso (t <> Strings.Titles.EndDataBlock)
+                While t IsNot Nothing AndAlso (t <> Strings.Titles.ScanDataMarker)
 
 
                     t = d.ReadLine

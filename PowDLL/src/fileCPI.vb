@@ -263,7 +263,7 @@ Partial Public Class PowderFileTypes
                 fCPI.Write("FPMX" & vbCrLf)
                 fCPI.Write("1 1 1 0" & vbCrLf)
                 fCPI.Write("1 0 1 0 1 " & vbCrLf)
-                fCPI.Write(Strings.Titles.EndDataBlock & vbCrLf)
+                fCPI.Write(Strings.Titles.ScanDataMarker & vbCrLf)
                 For ii = 0 To UBound(YValues)
                     fCPI.Write(Format(YValues(ii), "0.00") & vbCrLf)
                 Next ii
