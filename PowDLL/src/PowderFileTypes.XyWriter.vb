@@ -100,13 +100,13 @@ Partial Public Class PowderFileTypes
                                     ' 0.3002, and 2θ' = 34.94°. When ratio·sin exceeds 1,
                                     ' Math.Asin returns NaN, CDec below throws, and the function
                                     ' returns ERROR_FINISHED.
-                                    x(i) = 2 * Math.Asin((CoKa1 / CuKa1) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
+                                    x(i) = 2 * Math.Asin((CoKa1 / CuKa1) * Math.Sin(x(i) / 2 * DTR)) * RTD
                                 Next
                                 Alpha1 = CSng(CoKa1)
                                 Alpha2 = CSng(CoKa2)
                             ElseIf iAnodeTypeTo = 2 Then
                                 For i = 0 To k
-                                    x(i) = 2 * Math.Asin((CrKa1 / CuKa1) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
+                                    x(i) = 2 * Math.Asin((CrKa1 / CuKa1) * Math.Sin(x(i) / 2 * DTR)) * RTD
                                 Next
                                 Alpha1 = CSng(CrKa1)
                                 Alpha2 = CSng(CrKa2)
@@ -114,16 +114,16 @@ Partial Public Class PowderFileTypes
                         Case 1
                             If iAnodeTypeTo = 0 Then
                                 For i = 0 To k
-                                    x(i) = 2 * Math.Asin((CuKa1 / CoKa1) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
+                                    x(i) = 2 * Math.Asin((CuKa1 / CoKa1) * Math.Sin(x(i) / 2 * DTR)) * RTD
                                 Next
                                 Alpha1 = CSng(CuKa1)
                                 Alpha2 = CSng(CuKa2)
                                 ' Ratio is set only when the target is Cu. Other targets keep the
                                 ' previous Ratio.
-                                Ratio = CSng(KaRatio)
+                                Ratio = KaRatio
                             ElseIf iAnodeTypeTo = 2 Then
                                 For i = 0 To k
-                                    x(i) = 2 * Math.Asin((CrKa1 / CoKa1) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
+                                    x(i) = 2 * Math.Asin((CrKa1 / CoKa1) * Math.Sin(x(i) / 2 * DTR)) * RTD
                                 Next
                                 Alpha1 = CSng(CrKa1)
                                 Alpha2 = CSng(CrKa2)
@@ -131,14 +131,14 @@ Partial Public Class PowderFileTypes
                         Case 2 'Cr
                             If iAnodeTypeTo = 0 Then
                                 For i = 0 To k
-                                    x(i) = 2 * Math.Asin((CuKa1 / CrKa1) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
+                                    x(i) = 2 * Math.Asin((CuKa1 / CrKa1) * Math.Sin(x(i) / 2 * DTR)) * RTD
                                 Next
                                 Alpha1 = CSng(CuKa1)
                                 Alpha2 = CSng(CuKa2)
-                                Ratio = CSng(KaRatio)
+                                Ratio = KaRatio
                             ElseIf iAnodeTypeTo = 1 Then
                                 For i = 0 To k
-                                    x(i) = 2 * Math.Asin((CoKa1 / CrKa1) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
+                                    x(i) = 2 * Math.Asin((CoKa1 / CrKa1) * Math.Sin(x(i) / 2 * DTR)) * RTD
                                 Next
                                 Alpha1 = CSng(CoKa1)
                                 Alpha2 = CSng(CoKa2)
@@ -146,20 +146,20 @@ Partial Public Class PowderFileTypes
                         Case 3 'FE
                             If iAnodeTypeTo = 0 Then
                                 For i = 0 To k
-                                    x(i) = 2 * Math.Asin((CuKa1 / FeKa1) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
+                                    x(i) = 2 * Math.Asin((CuKa1 / FeKa1) * Math.Sin(x(i) / 2 * DTR)) * RTD
                                 Next
                                 Alpha1 = CSng(CuKa1)
                                 Alpha2 = CSng(CuKa2)
-                                Ratio = CSng(KaRatio)
+                                Ratio = KaRatio
                             ElseIf iAnodeTypeTo = 1 Then
                                 For i = 0 To k
-                                    x(i) = 2 * Math.Asin((CoKa1 / FeKa1) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
+                                    x(i) = 2 * Math.Asin((CoKa1 / FeKa1) * Math.Sin(x(i) / 2 * DTR)) * RTD
                                 Next
                                 Alpha1 = CSng(CoKa1)
                                 Alpha2 = CSng(CoKa2)
                             ElseIf iAnodeTypeTo = 2 Then
                                 For i = 0 To k
-                                    x(i) = 2 * Math.Asin((CrKa1 / FeKa1) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
+                                    x(i) = 2 * Math.Asin((CrKa1 / FeKa1) * Math.Sin(x(i) / 2 * DTR)) * RTD
                                 Next
                                 Alpha1 = CSng(CrKa1)
                                 Alpha2 = CSng(CrKa2)
@@ -169,20 +169,20 @@ Partial Public Class PowderFileTypes
                                 For i = 0 To k
                                     ' Source type 5 takes its wavelength from lAnodeTypeFromOther
                                     ' instead of a default constant.
-                                    x(i) = 2 * Math.Asin(CuKa1 / CDbl(lAnodeTypeFromOther) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
+                                    x(i) = 2 * Math.Asin(CuKa1 / CDbl(lAnodeTypeFromOther) * Math.Sin(x(i) / 2 * DTR)) * RTD
                                 Next
                                 Alpha1 = CSng(CuKa1)
                                 Alpha2 = CSng(CuKa2)
-                                Ratio = CSng(KaRatio)
+                                Ratio = KaRatio
                             ElseIf iAnodeTypeTo = 1 Then
                                 For i = 0 To k
-                                    x(i) = 2 * Math.Asin(CoKa1 / CDbl(lAnodeTypeFromOther) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
+                                    x(i) = 2 * Math.Asin(CoKa1 / CDbl(lAnodeTypeFromOther) * Math.Sin(x(i) / 2 * DTR)) * RTD
                                 Next
                                 Alpha1 = CSng(CoKa1)
                                 Alpha2 = CSng(CoKa2)
                             ElseIf iAnodeTypeTo = 2 Then
                                 For i = 0 To k
-                                    x(i) = 2 * Math.Asin(CrKa1 / CDbl(lAnodeTypeFromOther) * Math.Sin(x(i) / 2 * (Math.PI / 180))) * (180 / Math.PI)
+                                    x(i) = 2 * Math.Asin(CrKa1 / CDbl(lAnodeTypeFromOther) * Math.Sin(x(i) / 2 * DTR)) * RTD
                                 Next
                                 Alpha1 = CSng(CrKa1)
                                 Alpha2 = CSng(CrKa2)
