@@ -43,25 +43,25 @@ Partial Public Class PowderFileTypes
                 Dim savedStop As Decimal = Me.LStop
                 Dim savedStep As Decimal = Me.LStep
 
-                ' iLength is the last index, not the count. All loops up to iLength are inclusive.
-                Dim iLength As Integer = YValues.GetUpperBound(0)
+                ' lastIndex is the last index, not the count. All loops up to lastIndex are inclusive.
+                Dim lastIndex As Integer = YValues.GetUpperBound(0)
 
                 Dim x As Decimal = savedStart
-                Dim jIv(), jIvOK(), jIv2Write() As Double
-                Dim tt(), tI() As Double
-                Dim iB As Integer
-                For i As Integer = 0 To iLength Step 1
-                    ReDim Preserve jIv(i)
-                    ReDim Preserve jIvOK(i)
-                    jIv(i) = CType(x, Double)
-                    ' jIvOK keeps the angles from before the anode change. The Lorentz-polarisation
-                    ' correction needs them after jIv has been moved to the new anode.
-                    jIvOK(i) = CType(x, Double)
+                Dim angles(), originalAngles(), yData() As Double
+                Dim gridAngles(), gridY() As Double
+                Dim gridCount As Integer
+                For i As Integer = 0 To lastIndex Step 1
+                    ReDim Preserve angles(i)
+                    ReDim Preserve originalAngles(i)
+                    angles(i) = CType(x, Double)
+                    ' originalAngles keeps the angles from before the anode change. The Lorentz-polarisation
+                    ' correction needs them after angles has been moved to the new anode.
+                    originalAngles(i) = CType(x, Double)
                     x += savedStep
 
 
-                    ReDim Preserve jIv2Write(i)
-                    jIv2Write(i) = CType(YValues(i), Double)
+                    ReDim Preserve yData(i)
+                    yData(i) = CType(YValues(i), Double)
                 Next
 
                 '============Transform=====
@@ -84,34 +84,34 @@ Partial Public Class PowderFileTypes
                     End If
 
 
-                    tt = dataLib.createX0data(CType(Me.LStart, Double), CType(Me.LStop, Double), CType(Me.LStep, Double), iB)
+                    gridAngles = dataLib.createX0data(CType(Me.LStart, Double), CType(Me.LStop, Double), CType(Me.LStep, Double), gridCount)
 
 
-                    tI = dataLib.CSplineAFunc(jIv, jIv2Write, iLength + 1, tt, iB)
-                    Dim iB1 As Integer = iB - 1
+                    gridY = dataLib.CSplineAFunc(angles, yData, lastIndex + 1, gridAngles, gridCount)
+                    Dim lastGridIndex As Integer = gridCount - 1
 
-                    For i As Integer = 0 To iB1 Step 1
+                    For i As Integer = 0 To lastGridIndex Step 1
                         If itype = 1 Then
-                            tI(i) = Sqrt(tI(i))
+                            gridY(i) = Sqrt(gridY(i))
                         ElseIf itype = 2 Then
-                            tI(i) = Log10(tI(i))
+                            gridY(i) = Log10(gridY(i))
                         Else
-                            tI(i) = tI(i)
+                            gridY(i) = gridY(i)
                         End If
 
                     Next
-                    ReDim jIv(iB - 1)
-                    For i As Integer = 0 To iB - 1 Step 1
-                        jIv(i) = tt(i)
+                    ReDim angles(gridCount - 1)
+                    For i As Integer = 0 To gridCount - 1 Step 1
+                        angles(i) = gridAngles(i)
                     Next
-                    ReDim YValues(iB - 1)
-                    For i As Integer = 0 To iB - 1 Step 1
-                        YValues(i) = CType(tI(i), Decimal)
+                    ReDim YValues(gridCount - 1)
+                    For i As Integer = 0 To gridCount - 1 Step 1
+                        YValues(i) = CType(gridY(i), Decimal)
                     Next
                     ' The anode change below starts from the resampled pattern.
-                    iLength = iB - 1
-                    jIv2Write = tI
-                    jIvOK = tt
+                    lastIndex = gridCount - 1
+                    yData = gridY
+                    originalAngles = gridAngles
                 End If
 
                 ' **********************************************************************
@@ -123,7 +123,7 @@ Partial Public Class PowderFileTypes
                         Case 0
                             If iAnodeTypeTo = 1 Then
 
-                                For i As Integer = 0 To iLength
+                                For i As Integer = 0 To lastIndex
                                     ' Bragg's law at fixed d spacing gives sin(theta new) =
                                     ' (lambda to / lambda from) * sin(theta). For example, 2theta
                                     ' 30 degrees with 1.54056 to 2.2896: sin 15 degrees = 0.2588,
@@ -131,16 +131,16 @@ Partial Public Class PowderFileTypes
                                     ' degrees. A product above 1 gives NaN. NaN cannot be
                                     ' converted to Decimal below, so the function returns
                                     ' ExitError.
-                                    jIv(i) = 2.0 * Asin((2.2896 / 1.54056) * Sin(jIv(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
+                                    angles(i) = 2.0 * Asin((2.2896 / 1.54056) * Sin(angles(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
                                 Next
                                 Alpha1 = 2.2897F
                                 Alpha2 = 2.29361F
 
                             ElseIf iAnodeTypeTo = 2 Then
-                                For i As Integer = 0 To iLength
+                                For i As Integer = 0 To lastIndex
                                     ' (360 / PI) * Asin is the same as 2 * Asin * (180 / PI) used
                                     ' in the other branches.
-                                    jIv(i) = (360.0 / PI) * Asin((0.7107 / 1.54056) * Sin(jIv(i) / 2.0 * (PI / 180.0)))
+                                    angles(i) = (360.0 / PI) * Asin((0.7107 / 1.54056) * Sin(angles(i) / 2.0 * (PI / 180.0)))
                                 Next
                                 Alpha1 = 0.7093F
                                 Alpha2 = 0.71359F
@@ -148,77 +148,77 @@ Partial Public Class PowderFileTypes
 
                         Case 1
                             If iAnodeTypeTo = 0 Then
-                                For i As Integer = 0 To iLength
-                                    jIv(i) = 2.0 * Asin((1.54056 / 2.2896) * Sin(jIv(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
+                                For i As Integer = 0 To lastIndex
+                                    angles(i) = 2.0 * Asin((1.54056 / 2.2896) * Sin(angles(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
                                 Next
                                 Alpha1 = 1.54056F
                                 Alpha2 = 1.54439F
                                 Ratio = 0.5F
                             ElseIf iAnodeTypeTo = 2 Then
-                                For i As Integer = 0 To iLength
-                                    jIv(i) = 2.0 * Asin((0.7107 / 2.2896) * Sin(jIv(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
+                                For i As Integer = 0 To lastIndex
+                                    angles(i) = 2.0 * Asin((0.7107 / 2.2896) * Sin(angles(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
                                 Next
                                 Alpha1 = 0.7093F
                                 Alpha2 = 0.71359F
                             End If
                         Case 2
                             If iAnodeTypeTo = 0 Then
-                                For i As Integer = 0 To iLength
-                                    jIv(i) = 2.0 * Asin((1.54056 / 0.7107) * Sin(jIv(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
+                                For i As Integer = 0 To lastIndex
+                                    angles(i) = 2.0 * Asin((1.54056 / 0.7107) * Sin(angles(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
                                 Next
                                 Alpha1 = 1.54056F
                                 Alpha2 = 1.54439F
                                 Ratio = 0.5F
 
                             ElseIf iAnodeTypeTo = 1 Then
-                                For i As Integer = 0 To iLength
-                                    jIv(i) = 2.0 * Asin((2.2896 / 0.7107) * Sin(jIv(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
+                                For i As Integer = 0 To lastIndex
+                                    angles(i) = 2.0 * Asin((2.2896 / 0.7107) * Sin(angles(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
                                 Next
                                 Alpha1 = 2.2897F
                                 Alpha2 = 2.29361F
                             End If
                         Case 3
                             If iAnodeTypeTo = 0 Then
-                                For i As Integer = 0 To iLength
-                                    jIv(i) = 2.0 * Asin((1.54056 / 1.79026) * Sin(jIv(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
+                                For i As Integer = 0 To lastIndex
+                                    angles(i) = 2.0 * Asin((1.54056 / 1.79026) * Sin(angles(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
                                 Next
                                 Alpha1 = 1.54056F
                                 Alpha2 = 1.54439F
                                 Ratio = 0.5F
 
                             ElseIf iAnodeTypeTo = 1 Then
-                                For i As Integer = 0 To iLength
-                                    jIv(i) = 2.0 * Asin((2.2896 / 1.79026) * Sin(jIv(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
+                                For i As Integer = 0 To lastIndex
+                                    angles(i) = 2.0 * Asin((2.2896 / 1.79026) * Sin(angles(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
                                 Next
                                 Alpha1 = 2.2897F
                                 Alpha2 = 2.29361F
                             ElseIf iAnodeTypeTo = 2 Then
-                                For i As Integer = 0 To iLength
-                                    jIv(i) = 2.0 * Asin((0.7107 / 1.79026) * Sin(jIv(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
+                                For i As Integer = 0 To lastIndex
+                                    angles(i) = 2.0 * Asin((0.7107 / 1.79026) * Sin(angles(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
                                 Next
                                 Alpha1 = 0.7093F
                                 Alpha2 = 0.71359F
                             End If
                         Case 5
                             If iAnodeTypeTo = 0 Then
-                                For i As Integer = 0 To iLength
+                                For i As Integer = 0 To lastIndex
                                     ' For source code 5 the source wavelength is
                                     ' lAnodeTypeFromOther instead of a fixed value.
-                                    jIv(i) = 2.0 * Asin(1.54056 / CDbl(lAnodeTypeFromOther) * Sin(jIv(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
+                                    angles(i) = 2.0 * Asin(1.54056 / CDbl(lAnodeTypeFromOther) * Sin(angles(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
                                 Next
                                 Alpha1 = 1.54056F
                                 Alpha2 = 1.54439F
                                 Ratio = 0.5F
 
                             ElseIf iAnodeTypeTo = 1 Then
-                                For i As Integer = 0 To iLength
-                                    jIv(i) = 2.0 * Asin(2.2896 / CDbl(lAnodeTypeFromOther) * Sin(jIv(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
+                                For i As Integer = 0 To lastIndex
+                                    angles(i) = 2.0 * Asin(2.2896 / CDbl(lAnodeTypeFromOther) * Sin(angles(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
                                 Next
                                 Alpha1 = 2.2897F
                                 Alpha2 = 2.29361F
                             ElseIf iAnodeTypeTo = 2 Then
-                                For i As Integer = 0 To iLength
-                                    jIv(i) = 2.0 * Asin(0.7107 / CDbl(lAnodeTypeFromOther) * Sin(jIv(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
+                                For i As Integer = 0 To lastIndex
+                                    angles(i) = 2.0 * Asin(0.7107 / CDbl(lAnodeTypeFromOther) * Sin(angles(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
                                 Next
                                 Alpha1 = 0.7093F
                                 Alpha2 = 0.71359F
@@ -227,14 +227,14 @@ Partial Public Class PowderFileTypes
                     End Select
 
                     ' The start and stop of the new grid are the converted first and last angles.
-                    Me.LStart = CType(jIv(0), Decimal)
-                    Me.LStop = CType(jIv((iLength)), Decimal)
+                    Me.LStart = CType(angles(0), Decimal)
+                    Me.LStop = CType(angles((lastIndex)), Decimal)
                     Dim xNew() As Decimal
-                    ReDim xNew((iLength))
+                    ReDim xNew((lastIndex))
                     ' xNew(i) is the gap to the previous point. The next loop shifts the gaps
-                    ' down, and the ReDim drops the duplicated last entry, leaving iLength gaps.
-                    For i As Integer = iLength To 1 Step -1
-                        xNew(i) = CType((jIv(i) - jIv(i - 1)), Decimal)
+                    ' down, and the ReDim drops the duplicated last entry, leaving lastIndex gaps.
+                    For i As Integer = lastIndex To 1 Step -1
+                        xNew(i) = CType((angles(i) - angles(i - 1)), Decimal)
                     Next
                     For i As Integer = 1 To xNew.Length - 1
                         xNew(i - 1) = xNew(i)
@@ -251,32 +251,32 @@ Partial Public Class PowderFileTypes
                     Next i
                     Me.LStep = CType((sum / CType(xNew.Length, Decimal)), Decimal)
 
-                    tt = dataLib.createX0data(CType(Me.LStart, Double), CType(Me.LStop, Double), CType(Me.LStep, Double), iB)
+                    gridAngles = dataLib.createX0data(CType(Me.LStart, Double), CType(Me.LStop, Double), CType(Me.LStep, Double), gridCount)
 
-                    tI = dataLib.CSplineAFunc(jIv, jIv2Write, iLength + 1, tt, iB)
-                    ' From here on the pattern has the iB points of the new grid.
-                    iLength = iB - 1
+                    gridY = dataLib.CSplineAFunc(angles, yData, lastIndex + 1, gridAngles, gridCount)
+                    ' From here on the pattern has the gridCount points of the new grid.
+                    lastIndex = gridCount - 1
 
                     ' ======= Lorentz Polarisation Correction ======
                     If LPCorrection Then
-                        For i As Integer = 0 To iLength
+                        For i As Integer = 0 To lastIndex
                             Dim LP(), LPNew() As Double
                             ReDim Preserve LP(i)
                             ReDim Preserve LPNew(i)
                             ' Dividing by the factor at the original angle and multiplying by the
                             ' one at the grid angle rescales each intensity to its new position.
-                            LP(i) = (1.0 + Cos(jIvOK(i) * PI / 180.0) ^ 2) / Sin(jIvOK(i) * 0.5 * PI / 180.0) / Sin(jIvOK(i) * PI / 180.0)
+                            LP(i) = (1.0 + Cos(originalAngles(i) * PI / 180.0) ^ 2) / Sin(originalAngles(i) * 0.5 * PI / 180.0) / Sin(originalAngles(i) * PI / 180.0)
 
-                            LPNew(i) = (1.0 + Cos(tt(i) * PI / 180.0) ^ 2) / Sin(tt(i) * 0.5 * PI / 180.0) / Sin(tt(i) * PI / 180.0)
+                            LPNew(i) = (1.0 + Cos(gridAngles(i) * PI / 180.0) ^ 2) / Sin(gridAngles(i) * 0.5 * PI / 180.0) / Sin(gridAngles(i) * PI / 180.0)
 
-                            tI(i) = tI(i) * (LPNew(i) / LP(i))
+                            gridY(i) = gridY(i) * (LPNew(i) / LP(i))
 
                         Next
                     End If
                     '=================================================
-                    ReDim YValues((iLength))
-                    For ii As Integer = 0 To iLength
-                        YValues(ii) = CType(tI(ii), Decimal)
+                    ReDim YValues((lastIndex))
+                    For ii As Integer = 0 To lastIndex
+                        YValues(ii) = CType(gridY(ii), Decimal)
                     Next
 
                 End If
@@ -302,7 +302,7 @@ Partial Public Class PowderFileTypes
                 fnameCell.Value = FnameOnly
                 fnameCell.Style = headerStyle
                 Sheet1(6, (HowManyExcelFiles * 2) + 1).Style = headerStyle
-                ' The angles written are LStart plus i * LStep, not the stored jIv values, so the
+                ' The angles written are LStart plus i * LStep, not the stored angles values, so the
                 ' column is always evenly spaced.
                 Dim x2 As Decimal = Me.LStart
                 For i As Integer = 0 To YValues.Length - 1
