@@ -131,7 +131,7 @@ Partial Public Class PowderFileTypes
                                     ' degrees. A product above 1 gives NaN. NaN cannot be
                                     ' converted to Decimal below, so the function returns
                                     ' ExitError.
-                                    angles(i) = 2.0 * Asin((2.2896 / 1.54056) * Sin(angles(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
+                                    angles(i) = 2.0 * Asin((2.2896 / CuKa1) * Sin(angles(i) / 2.0 * DTR)) * RTD
                                 Next
                                 Alpha1 = 2.2897F
                                 Alpha2 = 2.29361F
@@ -140,7 +140,7 @@ Partial Public Class PowderFileTypes
                                 For i As Integer = 0 To lastIndex
                                     ' (360 / PI) * Asin is the same as 2 * Asin * (180 / PI) used
                                     ' in the other branches.
-                                    angles(i) = (360.0 / PI) * Asin((0.7107 / 1.54056) * Sin(angles(i) / 2.0 * (PI / 180.0)))
+                                    angles(i) = (360.0 / PI) * Asin((0.7107 / CuKa1) * Sin(angles(i) / 2.0 * DTR))
                                 Next
                                 Alpha1 = 0.7093F
                                 Alpha2 = 0.71359F
@@ -149,14 +149,14 @@ Partial Public Class PowderFileTypes
                         Case 1
                             If iAnodeTypeTo = 0 Then
                                 For i As Integer = 0 To lastIndex
-                                    angles(i) = 2.0 * Asin((1.54056 / 2.2896) * Sin(angles(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
+                                    angles(i) = 2.0 * Asin((CuKa1 / 2.2896) * Sin(angles(i) / 2.0 * DTR)) * RTD
                                 Next
                                 Alpha1 = 1.54056F
                                 Alpha2 = 1.54439F
                                 Ratio = 0.5F
                             ElseIf iAnodeTypeTo = 2 Then
                                 For i As Integer = 0 To lastIndex
-                                    angles(i) = 2.0 * Asin((0.7107 / 2.2896) * Sin(angles(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
+                                    angles(i) = 2.0 * Asin((0.7107 / 2.2896) * Sin(angles(i) / 2.0 * DTR)) * RTD
                                 Next
                                 Alpha1 = 0.7093F
                                 Alpha2 = 0.71359F
@@ -164,7 +164,7 @@ Partial Public Class PowderFileTypes
                         Case 2
                             If iAnodeTypeTo = 0 Then
                                 For i As Integer = 0 To lastIndex
-                                    angles(i) = 2.0 * Asin((1.54056 / 0.7107) * Sin(angles(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
+                                    angles(i) = 2.0 * Asin((CuKa1 / 0.7107) * Sin(angles(i) / 2.0 * DTR)) * RTD
                                 Next
                                 Alpha1 = 1.54056F
                                 Alpha2 = 1.54439F
@@ -172,7 +172,7 @@ Partial Public Class PowderFileTypes
 
                             ElseIf iAnodeTypeTo = 1 Then
                                 For i As Integer = 0 To lastIndex
-                                    angles(i) = 2.0 * Asin((2.2896 / 0.7107) * Sin(angles(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
+                                    angles(i) = 2.0 * Asin((2.2896 / 0.7107) * Sin(angles(i) / 2.0 * DTR)) * RTD
                                 Next
                                 Alpha1 = 2.2897F
                                 Alpha2 = 2.29361F
@@ -180,7 +180,7 @@ Partial Public Class PowderFileTypes
                         Case 3
                             If iAnodeTypeTo = 0 Then
                                 For i As Integer = 0 To lastIndex
-                                    angles(i) = 2.0 * Asin((1.54056 / 1.79026) * Sin(angles(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
+                                    angles(i) = 2.0 * Asin((CuKa1 / 1.79026) * Sin(angles(i) / 2.0 * DTR)) * RTD
                                 Next
                                 Alpha1 = 1.54056F
                                 Alpha2 = 1.54439F
@@ -188,13 +188,13 @@ Partial Public Class PowderFileTypes
 
                             ElseIf iAnodeTypeTo = 1 Then
                                 For i As Integer = 0 To lastIndex
-                                    angles(i) = 2.0 * Asin((2.2896 / 1.79026) * Sin(angles(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
+                                    angles(i) = 2.0 * Asin((2.2896 / 1.79026) * Sin(angles(i) / 2.0 * DTR)) * RTD
                                 Next
                                 Alpha1 = 2.2897F
                                 Alpha2 = 2.29361F
                             ElseIf iAnodeTypeTo = 2 Then
                                 For i As Integer = 0 To lastIndex
-                                    angles(i) = 2.0 * Asin((0.7107 / 1.79026) * Sin(angles(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
+                                    angles(i) = 2.0 * Asin((0.7107 / 1.79026) * Sin(angles(i) / 2.0 * DTR)) * RTD
                                 Next
                                 Alpha1 = 0.7093F
                                 Alpha2 = 0.71359F
@@ -204,7 +204,7 @@ Partial Public Class PowderFileTypes
                                 For i As Integer = 0 To lastIndex
                                     ' For source code 5 the source wavelength is
                                     ' lAnodeTypeFromOther instead of a fixed value.
-                                    angles(i) = 2.0 * Asin(1.54056 / CDbl(lAnodeTypeFromOther) * Sin(angles(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
+                                    angles(i) = 2.0 * Asin(CuKa1 / CDbl(lAnodeTypeFromOther) * Sin(angles(i) / 2.0 * DTR)) * RTD
                                 Next
                                 Alpha1 = 1.54056F
                                 Alpha2 = 1.54439F
@@ -212,13 +212,13 @@ Partial Public Class PowderFileTypes
 
                             ElseIf iAnodeTypeTo = 1 Then
                                 For i As Integer = 0 To lastIndex
-                                    angles(i) = 2.0 * Asin(2.2896 / CDbl(lAnodeTypeFromOther) * Sin(angles(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
+                                    angles(i) = 2.0 * Asin(2.2896 / CDbl(lAnodeTypeFromOther) * Sin(angles(i) / 2.0 * DTR)) * RTD
                                 Next
                                 Alpha1 = 2.2897F
                                 Alpha2 = 2.29361F
                             ElseIf iAnodeTypeTo = 2 Then
                                 For i As Integer = 0 To lastIndex
-                                    angles(i) = 2.0 * Asin(0.7107 / CDbl(lAnodeTypeFromOther) * Sin(angles(i) / 2.0 * (PI / 180.0))) * (180.0 / PI)
+                                    angles(i) = 2.0 * Asin(0.7107 / CDbl(lAnodeTypeFromOther) * Sin(angles(i) / 2.0 * DTR)) * RTD
                                 Next
                                 Alpha1 = 0.7093F
                                 Alpha2 = 0.71359F
@@ -249,7 +249,7 @@ Partial Public Class PowderFileTypes
                     For i As Integer = 0 To (xNew.Length - 1)
                         sum = sum + xNew(i)
                     Next i
-                    Me.LStep = CType((sum / CType(xNew.Length, Decimal)), Decimal)
+                    Me.LStep = sum / CType(xNew.Length, Decimal)
 
                     gridAngles = dataLib.createX0data(CType(Me.LStart, Double), CType(Me.LStop, Double), CType(Me.LStep, Double), gridCount)
 
@@ -285,8 +285,8 @@ Partial Public Class PowderFileTypes
                 ' ************************************
                 If TimePerStep <> 1 Then
                     For j As Integer = 0 To YValues.Length - 1
-                        If COUNTS2CPS Then YValues(j) = CType(YValues(j), Decimal) / TimePerStep
-                        If CPS2COUNTS Then YValues(j) = CType(YValues(j), Decimal) * TimePerStep
+                        If COUNTS2CPS Then YValues(j) = YValues(j) / TimePerStep
+                        If CPS2COUNTS Then YValues(j) = YValues(j) * TimePerStep
                     Next
                 End If
                 ' ************************************
