@@ -25,9 +25,9 @@ Partial Public Class PowderFileTypes
                 ' Read sharing lets ZipFile.Read below open the file while this stream is open.
                 Dim fs As System.IO.FileStream = System.IO.File.Open(Fname, CType(NumericBlobReader.ReadInt32(4208), FileMode), FileAccess.Read, FileShare.Read)
                 Dim binrd As System.IO.BinaryReader = New System.IO.BinaryReader(fs)
-                Dim StB() As Char = binrd.ReadChars(NumericBlobReader.ReadInt32(4212))
-                Dim Stemp As String = New String(StB)
-                If New String(StB) = StringBlobReader.ReadString(2279) Then
+                Dim signatureChars() As Char = binrd.ReadChars(NumericBlobReader.ReadInt32(4212))
+                Dim Stemp As String = New String(signatureChars)
+                If New String(signatureChars) = StringBlobReader.ReadString(2279) Then
                     Dim zip As Ionic.Zip.ZipFile = Ionic.Zip.ZipFile.Read(Fname)
                     Try
                         ' The trailing separator stops a sibling folder that shares the prefix
@@ -48,16 +48,16 @@ Partial Public Class PowderFileTypes
                             CType(zip, System.IDisposable).Dispose()
                         End If
                     End Try
-                    Dim fileEnd As Integer = New DirectoryInfo(xmlTemp & StringBlobReader.ReadString(2962)).GetFiles(StringBlobReader.ReadString(2987)).Length
+                    Dim fileCount As Integer = New DirectoryInfo(xmlTemp & StringBlobReader.ReadString(2962)).GetFiles(StringBlobReader.ReadString(2987)).Length
                     Dim indx As Integer = NumericBlobReader.ReadInt32(4224)
-                    If fileEnd = NumericBlobReader.ReadInt32(4228) Then
-                        For indx = NumericBlobReader.ReadInt32(4232) To fileEnd Step NumericBlobReader.ReadInt32(4288)
-                            Dim newString As String = xmlTemp & StringBlobReader.ReadString(3012) & CStr(indx) & StringBlobReader.ReadString(2030)
-                            If Not My.Computer.FileSystem.FileExists(newString) Then
+                    If fileCount = NumericBlobReader.ReadInt32(4228) Then
+                        For indx = NumericBlobReader.ReadInt32(4232) To fileCount Step NumericBlobReader.ReadInt32(4288)
+                            Dim dataFile As String = xmlTemp & StringBlobReader.ReadString(3012) & CStr(indx) & StringBlobReader.ReadString(2030)
+                            If Not My.Computer.FileSystem.FileExists(dataFile) Then
                                 Exit For
                             End If
                             Dim tDoc As Xml.XmlDocument = New Xml.XmlDocument
-                            tDoc.Load(newString)
+                            tDoc.Load(dataFile)
                             Dim elements As Xml.XmlNodeList = tDoc.GetElementsByTagName(StringBlobReader.ReadString(3053))
                             For Each element As Xml.XmlNode In elements
                                 Dim level As Object = element.Attributes(StringBlobReader.ReadString(3187)).Value
@@ -87,7 +87,7 @@ Partial Public Class PowderFileTypes
                             Dim npts As Integer = CInt(nVals)
                             ReDim Intensities(npts + NumericBlobReader.ReadInt32(4260) - 1)
                             tDoc = New Xml.XmlDocument
-                            tDoc.Load(newString)
+                            tDoc.Load(dataFile)
                             Dim nodereader As Xml.XmlNodeReader = New Xml.XmlNodeReader(tDoc)
                             While nodereader.Read()
                                 While nodereader.Name = StringBlobReader.ReadString(3680)
@@ -110,10 +110,10 @@ Partial Public Class PowderFileTypes
                         Next
                         binrd.Close()
                         fs.Close()
-                    ElseIf fileEnd > NumericBlobReader.ReadInt32(4292) Then
+                    ElseIf fileCount > NumericBlobReader.ReadInt32(4292) Then
                         If Not suppressMsg Then
                             Dim tm As System.Windows.Forms.Timer = New System.Windows.Forms.Timer()
-                            Dim msg As String = Path.GetFileName(Fname) & StringBlobReader.ReadString(3691) & CStr(fileEnd) & StringBlobReader.ReadString(3712)
+                            Dim msg As String = Path.GetFileName(Fname) & StringBlobReader.ReadString(3691) & CStr(fileCount) & StringBlobReader.ReadString(3712)
                             Dim style As Microsoft.VisualBasic.MsgBoxStyle = CType(NumericBlobReader.ReadInt32(4296), MsgBoxStyle)
                             Dim title As String = StringBlobReader.ReadString(4142)
                             tm.Interval = NumericBlobReader.ReadInt32(4300)
@@ -123,13 +123,13 @@ Partial Public Class PowderFileTypes
                             tm.Stop()
                             tm.Dispose()
                         End If
-                        For indx = NumericBlobReader.ReadInt32(4304) To fileEnd Step NumericBlobReader.ReadInt32(4508)
-                            Dim newString As String = xmlTemp & StringBlobReader.ReadString(3012) & CStr(indx) & StringBlobReader.ReadString(2030)
-                            If Not My.Computer.FileSystem.FileExists(newString) Then
+                        For indx = NumericBlobReader.ReadInt32(4304) To fileCount Step NumericBlobReader.ReadInt32(4508)
+                            Dim dataFile As String = xmlTemp & StringBlobReader.ReadString(3012) & CStr(indx) & StringBlobReader.ReadString(2030)
+                            If Not My.Computer.FileSystem.FileExists(dataFile) Then
                                 Exit For
                             End If
                             Dim tDoc As Xml.XmlDocument = New Xml.XmlDocument
-                            tDoc.Load(newString)
+                            tDoc.Load(dataFile)
                             Dim elements As Xml.XmlNodeList
                             Dim LevelCheck As Int32 = NumericBlobReader.ReadInt32(4308)
                             LevelCheck = CInt(tDoc.SelectSingleNode(StringBlobReader.ReadString(4187)).InnerText)
@@ -155,13 +155,13 @@ Partial Public Class PowderFileTypes
                                     Alpha2 = CSng(element.SelectSingleNode(StringBlobReader.ReadString(3616)).Attributes.ItemOf(StringBlobReader.ReadString(3605)).InnerText)
                                     Ratio = CSng(element.SelectSingleNode(StringBlobReader.ReadString(3649)).Attributes.ItemOf(StringBlobReader.ReadString(3605)).InnerText)
                                 Next
-                                Dim Mincount As Integer = NumericBlobReader.ReadInt32(4344)
+                                Dim pointIndex As Integer = NumericBlobReader.ReadInt32(4344)
                                 Dim npts As Integer = NumericBlobReader.ReadInt32(4348)
                                 npts = CInt(CalcHowManyY(LStart, LStop, LStep))
                                 ReDim Intensities(npts + NumericBlobReader.ReadInt32(4352) - 1)
                                 tDoc = New Xml.XmlDocument
-                                tDoc.Load(newString)
-                                Dim Maxcount As Integer = NumericBlobReader.ReadInt32(4356)
+                                tDoc.Load(dataFile)
+                                Dim repeatCount As Integer = NumericBlobReader.ReadInt32(4356)
                                 Dim nodereader As Xml.XmlNodeReader = New Xml.XmlNodeReader(tDoc)
                                 While nodereader.Read
                                     While nodereader.Name = StringBlobReader.ReadString(3680)
@@ -173,36 +173,36 @@ Partial Public Class PowderFileTypes
                                         Else
                                             istart = t.IndexOf(StringBlobReader.ReadString(1743)) + NumericBlobReader.ReadInt32(4364)
                                         End If
-                                        Intensities(Mincount) = Convert.ToDecimal(t.Substring(istart))
-                                        Mincount = Mincount + NumericBlobReader.ReadInt32(4368)
-                                        If Mincount > NumericBlobReader.ReadInt32(4372) Then
-                                            If Intensities(Mincount - NumericBlobReader.ReadInt32(4376)) = Intensities(Mincount - NumericBlobReader.ReadInt32(4380)) And Intensities(Mincount - NumericBlobReader.ReadInt32(4388)) = Intensities(Mincount - NumericBlobReader.ReadInt32(4392)) And Intensities(Mincount - NumericBlobReader.ReadInt32(4400)) = Intensities(Mincount - NumericBlobReader.ReadInt32(4404)) Then
-                                                Maxcount = Maxcount + NumericBlobReader.ReadInt32(4412)
+                                        Intensities(pointIndex) = Convert.ToDecimal(t.Substring(istart))
+                                        pointIndex = pointIndex + NumericBlobReader.ReadInt32(4368)
+                                        If pointIndex > NumericBlobReader.ReadInt32(4372) Then
+                                            If Intensities(pointIndex - NumericBlobReader.ReadInt32(4376)) = Intensities(pointIndex - NumericBlobReader.ReadInt32(4380)) And Intensities(pointIndex - NumericBlobReader.ReadInt32(4388)) = Intensities(pointIndex - NumericBlobReader.ReadInt32(4392)) And Intensities(pointIndex - NumericBlobReader.ReadInt32(4400)) = Intensities(pointIndex - NumericBlobReader.ReadInt32(4404)) Then
+                                                repeatCount = repeatCount + NumericBlobReader.ReadInt32(4412)
                                             End If
                                         End If
                                     End While
                                 End While
-                                If Maxcount > NumericBlobReader.ReadInt32(4420) And Intensities(Mincount - NumericBlobReader.ReadInt32(4424)) <> CDec(NumericBlobReader.ReadInt32(4428)) Then
-                                    tDoc.Load(newString)
-                                    Mincount = NumericBlobReader.ReadInt32(4436)
-                                    Dim nned As Xml.XmlNodeReader = New Xml.XmlNodeReader(tDoc)
-                                    While nned.Read
-                                        While nned.Name = StringBlobReader.ReadString(3680)
-                                            Dim m As String = nned.ReadElementString(StringBlobReader.ReadString(3680))
-                                            Dim ts1 As Integer = m.IndexOf(ChrW(NumericBlobReader.ReadInt32(4440)), NumericBlobReader.ReadInt32(4444)) + NumericBlobReader.ReadInt32(4448)
-                                            Dim ts2 As Integer = m.IndexOf(ChrW(NumericBlobReader.ReadInt32(4452)), NumericBlobReader.ReadInt32(4456))
-                                            Intensities(Mincount) = Convert.ToDecimal(m.Substring(ts1, ts2 - ts1))
-                                            Mincount = Mincount + NumericBlobReader.ReadInt32(4460)
+                                If repeatCount > NumericBlobReader.ReadInt32(4420) And Intensities(pointIndex - NumericBlobReader.ReadInt32(4424)) <> CDec(NumericBlobReader.ReadInt32(4428)) Then
+                                    tDoc.Load(dataFile)
+                                    pointIndex = NumericBlobReader.ReadInt32(4436)
+                                    Dim secondReader As Xml.XmlNodeReader = New Xml.XmlNodeReader(tDoc)
+                                    While secondReader.Read
+                                        While secondReader.Name = StringBlobReader.ReadString(3680)
+                                            Dim m As String = secondReader.ReadElementString(StringBlobReader.ReadString(3680))
+                                            Dim valueStart As Integer = m.IndexOf(ChrW(NumericBlobReader.ReadInt32(4440)), NumericBlobReader.ReadInt32(4444)) + NumericBlobReader.ReadInt32(4448)
+                                            Dim valueEnd As Integer = m.IndexOf(ChrW(NumericBlobReader.ReadInt32(4452)), NumericBlobReader.ReadInt32(4456))
+                                            Intensities(pointIndex) = Convert.ToDecimal(m.Substring(valueStart, valueEnd - valueStart))
+                                            pointIndex = pointIndex + NumericBlobReader.ReadInt32(4460)
                                         End While
                                     End While
                                 End If
                                 Dim fWrt As System.IO.StreamWriter = System.IO.File.AppendText(Path.GetDirectoryName(Fname) & StringBlobReader.ReadString(888) & Path.GetFileNameWithoutExtension(Fname) & StringBlobReader.ReadString(4312) & indx.ToString & StringBlobReader.ReadString(4327))
                                 Try
-                                    Dim xAl As Decimal = LStart
-                                    Dim xtr As Integer
-                                    For xtr = NumericBlobReader.ReadInt32(4500) To Intensities.GetUpperBound(NumericBlobReader.ReadInt32(4496)) Step NumericBlobReader.ReadInt32(4504)
-                                        fWrt.WriteLine(xAl.ToString(StringBlobReader.ReadString(4334)) & StringBlobReader.ReadString(1802) & Intensities(xtr).ToString(StringBlobReader.ReadString(4349)))
-                                        xAl = xAl + LStep
+                                    Dim angle As Decimal = LStart
+                                    Dim i As Integer
+                                    For i = NumericBlobReader.ReadInt32(4500) To Intensities.GetUpperBound(NumericBlobReader.ReadInt32(4496)) Step NumericBlobReader.ReadInt32(4504)
+                                        fWrt.WriteLine(angle.ToString(StringBlobReader.ReadString(4334)) & StringBlobReader.ReadString(1802) & Intensities(i).ToString(StringBlobReader.ReadString(4349)))
+                                        angle = angle + LStep
                                     Next
                                 Finally
                                     If Not fWrt Is Nothing Then
@@ -214,12 +214,12 @@ Partial Public Class PowderFileTypes
                     End If
                     binrd.Close()
                     fs.Close()
-                ElseIf New String(StB) = StringBlobReader.ReadString(4360) Then
+                ElseIf New String(signatureChars) = StringBlobReader.ReadString(4360) Then
                     binrd.Close()
                     fs.Close()
-                    Dim ErrorBackupWorksheet As Integer = ERROROcTypes.ocSumationError(Fname, Fname, xmlTemp)
-                    Dim Errfname As String = DateString
-                    Dim docVerify As Xml.XmlDocument = New Xml.XmlDocument
+                    Dim partCount As Integer = ERROROcTypes.ocSumationError(Fname, Fname, xmlTemp)
+                    Dim dateText As String = DateString
+                    Dim partDoc As Xml.XmlDocument = New Xml.XmlDocument
                     Dim doc As Xml.XmlDocument = New Xml.XmlDocument
                     Dim xst As Xml.XmlWriterSettings = New Xml.XmlWriterSettings With {.CloseOutput = CBool(NumericBlobReader.ReadInt32(4516))}
                     Dim xmlWt As Xml.XmlWriter = Xml.XmlWriter.Create(xmlTemp & StringBlobReader.ReadString(4365), xst)
@@ -229,23 +229,23 @@ Partial Public Class PowderFileTypes
                     xmlWt.WriteEndElement()
                     xmlWt.WriteEndDocument()
                     xmlWt.Close()
-                    Dim SaveTheseCharts As Integer = NumericBlobReader.ReadInt32(4520)
-                    For cci As Integer = NumericBlobReader.ReadInt32(4524) To ErrorBackupWorksheet Step NumericBlobReader.ReadInt32(4560)
-                        Dim stringwtr As String = StringBlobReader.ReadString(4432) & CStr(SaveTheseCharts) & StringBlobReader.ReadString(4455) & Errfname & StringBlobReader.ReadString(4460)
-                        Dim stf As String = xmlTemp & StringBlobReader.ReadString(888) & CStr(SaveTheseCharts) & StringBlobReader.ReadString(2030)
-                        docVerify.Load(stf)
+                    Dim partIndex As Integer = NumericBlobReader.ReadInt32(4520)
+                    For cci As Integer = NumericBlobReader.ReadInt32(4524) To partCount Step NumericBlobReader.ReadInt32(4560)
+                        Dim fragmentXml As String = StringBlobReader.ReadString(4432) & CStr(partIndex) & StringBlobReader.ReadString(4455) & dateText & StringBlobReader.ReadString(4460)
+                        Dim partFile As String = xmlTemp & StringBlobReader.ReadString(888) & CStr(partIndex) & StringBlobReader.ReadString(2030)
+                        partDoc.Load(partFile)
                         doc.Load(xmlTemp & StringBlobReader.ReadString(4365))
                         Dim Element As Xml.XmlElement = doc.DocumentElement
                         Dim fragment As Xml.XmlDocumentFragment = doc.CreateDocumentFragment
-                        fragment.InnerXml = stringwtr
-                        Dim Wt As Xml.XmlNode = Element.AppendChild(fragment)
-                        Dim MRoot As Xml.XmlElement
-                        For Each MRoot In docVerify.DocumentElement
-                            Dim ErrRoot As Xml.XmlElement = CType(doc.ImportNode(MRoot, True), Xml.XmlElement)
-                            Dim tempxlm As Xml.XmlNode = doc.DocumentElement.LastChild.AppendChild(ErrRoot)
+                        fragment.InnerXml = fragmentXml
+                        Dim appendedFragment As Xml.XmlNode = Element.AppendChild(fragment)
+                        Dim partElement As Xml.XmlElement
+                        For Each partElement In partDoc.DocumentElement
+                            Dim importedElement As Xml.XmlElement = CType(doc.ImportNode(partElement, True), Xml.XmlElement)
+                            Dim appendedElement As Xml.XmlNode = doc.DocumentElement.LastChild.AppendChild(importedElement)
                         Next
                         doc.Save(xmlTemp & StringBlobReader.ReadString(4365))
-                        SaveTheseCharts = SaveTheseCharts + NumericBlobReader.ReadInt32(4556)
+                        partIndex = partIndex + NumericBlobReader.ReadInt32(4556)
                     Next
                     Dim d As Xml.XmlDocument = New Xml.XmlDocument
                     d.Load(xmlTemp & StringBlobReader.ReadString(4365))
@@ -270,7 +270,7 @@ Partial Public Class PowderFileTypes
                         Ratio = CSng(qu)
                     Next
 
-                    Dim Mincount As Integer = NumericBlobReader.ReadInt32(4568)
+                    Dim pointIndex As Integer = NumericBlobReader.ReadInt32(4568)
                     Dim Maxcount As Integer = NumericBlobReader.ReadInt32(4572)
                     Maxcount = CInt(CalcHowManyY(LStart, LStop, LStep))
                     ReDim Intensities(Maxcount + NumericBlobReader.ReadInt32(4576) - 1)
@@ -279,8 +279,8 @@ Partial Public Class PowderFileTypes
                         While nodereader.Name = StringBlobReader.ReadString(3680)
                             Dim s As String = nodereader.ReadElementString(StringBlobReader.ReadString(3680))
                             istart = s.IndexOf(StringBlobReader.ReadString(1743)) + NumericBlobReader.ReadInt32(4580)
-                            Intensities(Mincount) = Convert.ToDecimal(s.Substring(istart))
-                            Mincount = Mincount + NumericBlobReader.ReadInt32(4584)
+                            Intensities(pointIndex) = Convert.ToDecimal(s.Substring(istart))
+                            pointIndex = pointIndex + NumericBlobReader.ReadInt32(4584)
                         End While
                     End While
                     nodereader.Close()
