@@ -62,8 +62,7 @@ Partial Public Class PowderFileTypes
                             For Each element As Xml.XmlNode In elements
                                 Dim level As Object = element.Attributes(StringBlobReader.ReadString(3187)).Value
                                 If (level.ToString = StringBlobReader.ReadString(3204)) Or (level.ToString = StringBlobReader.ReadString(3221)) Then
-                                    Dim nd As Xml.XmlNode = element.SelectSingleNode(StringBlobReader.ReadString(2427))
-                                    LStart = CDec(nd.InnerText)
+                                    LStart = CDec(element.SelectSingleNode(StringBlobReader.ReadString(2427)).InnerText)
                                     LStop = CDec(element.SelectSingleNode(StringBlobReader.ReadString(2438)).InnerText)
                                     LStep = CDec(element.SelectSingleNode(StringBlobReader.ReadString(3228)).InnerText)
                                 End If
@@ -76,12 +75,9 @@ Partial Public Class PowderFileTypes
                             Next
                             elements = tDoc.GetElementsByTagName(StringBlobReader.ReadString(3388))
                             For Each element As Xml.XmlNode In elements
-                                Dim v As String = element.SelectSingleNode(StringBlobReader.ReadString(3572)).Attributes.ItemOf(StringBlobReader.ReadString(3605)).InnerText
-                                Alpha1 = CSng(v)
-                                Dim al2 As Single = CSng(element.SelectSingleNode(StringBlobReader.ReadString(3616)).Attributes.ItemOf(StringBlobReader.ReadString(3605)).InnerText)
-                                Alpha2 = al2
-                                Dim sR As Single = CSng(element.SelectSingleNode(StringBlobReader.ReadString(3649)).Attributes.ItemOf(StringBlobReader.ReadString(3605)).InnerText)
-                                Ratio = sR
+                                Alpha1 = CSng(element.SelectSingleNode(StringBlobReader.ReadString(3572)).Attributes.ItemOf(StringBlobReader.ReadString(3605)).InnerText)
+                                Alpha2 = CSng(element.SelectSingleNode(StringBlobReader.ReadString(3616)).Attributes.ItemOf(StringBlobReader.ReadString(3605)).InnerText)
+                                Ratio = CSng(element.SelectSingleNode(StringBlobReader.ReadString(3649)).Attributes.ItemOf(StringBlobReader.ReadString(3605)).InnerText)
                             Next
                             Dim nVals As Decimal = CDec(CalcHowManyY(LStart, LStop, LStep))
                             Dim npts As Integer = CInt(nVals)
@@ -253,21 +249,15 @@ Partial Public Class PowderFileTypes
                     For Each item As Xml.XmlNode In d.GetElementsByTagName(StringBlobReader.ReadString(4477))
                         sl.Add(item.Attributes.ItemOf(StringBlobReader.ReadString(4498)).Value)
                         If item.Attributes.ItemOf(StringBlobReader.ReadString(4498)).Value = StringBlobReader.ReadString(4521) Then
-                            Dim nt As Decimal = CDec(d.SelectSingleNode(StringBlobReader.ReadString(4534)).Attributes.ItemOf(StringBlobReader.ReadString(3605)).Value)
-                            LStart = nt
-                            Dim ps As String = d.SelectSingleNode(StringBlobReader.ReadString(4627)).Attributes.ItemOf(StringBlobReader.ReadString(3605)).Value
-                            LStep = CDec(ps)
-                            Dim pz As Decimal = CDec(d.SelectSingleNode(StringBlobReader.ReadString(4728)).Attributes.ItemOf(StringBlobReader.ReadString(3605)).Value)
-                            LStop = pz
+                            LStart = CDec(d.SelectSingleNode(StringBlobReader.ReadString(4534)).Attributes.ItemOf(StringBlobReader.ReadString(3605)).Value)
+                            LStep = CDec(d.SelectSingleNode(StringBlobReader.ReadString(4627)).Attributes.ItemOf(StringBlobReader.ReadString(3605)).Value)
+                            LStop = CDec(d.SelectSingleNode(StringBlobReader.ReadString(4728)).Attributes.ItemOf(StringBlobReader.ReadString(3605)).Value)
                         End If
                     Next
                     For Each item As Xml.XmlNode In d.GetElementsByTagName(StringBlobReader.ReadString(4819))
-                        Dim qi As Single = CSng(d.SelectSingleNode(StringBlobReader.ReadString(4846)).Attributes.ItemOf(StringBlobReader.ReadString(3605)).Value)
-                        Alpha1 = qi
-                        Dim qo As Single = CSng(d.SelectSingleNode(StringBlobReader.ReadString(4883)).Attributes.ItemOf(StringBlobReader.ReadString(3605)).Value)
-                        Alpha2 = qo
-                        Dim qu As String = d.SelectSingleNode(StringBlobReader.ReadString(4920)).Attributes.ItemOf(StringBlobReader.ReadString(3605)).Value
-                        Ratio = CSng(qu)
+                        Alpha1 = CSng(d.SelectSingleNode(StringBlobReader.ReadString(4846)).Attributes.ItemOf(StringBlobReader.ReadString(3605)).Value)
+                        Alpha2 = CSng(d.SelectSingleNode(StringBlobReader.ReadString(4883)).Attributes.ItemOf(StringBlobReader.ReadString(3605)).Value)
+                        Ratio = CSng(d.SelectSingleNode(StringBlobReader.ReadString(4920)).Attributes.ItemOf(StringBlobReader.ReadString(3605)).Value)
                     Next
 
                     Dim pointIndex As Integer = NumericBlobReader.ReadInt32(4568)
