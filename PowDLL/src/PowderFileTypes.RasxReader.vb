@@ -17,13 +17,13 @@ Partial Public Class PowderFileTypes
         Function FromFileToObject(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
             Try
                 Dim tmp As Integer
-                Dim FILE_NAME_TEMP As String = My.Computer.FileSystem.CombinePath(My.Computer.FileSystem.SpecialDirectories.Temp, StringBlobReader.ReadString(2256))
-                If Not Directory.Exists(FILE_NAME_TEMP) Then
-                    Dim tempDirectory As DirectoryInfo = Directory.CreateDirectory(FILE_NAME_TEMP)
+                Dim tempFolder As String = My.Computer.FileSystem.CombinePath(My.Computer.FileSystem.SpecialDirectories.Temp, StringBlobReader.ReadString(2256))
+                If Not Directory.Exists(tempFolder) Then
+                    Dim tempDirectory As DirectoryInfo = Directory.CreateDirectory(tempFolder)
                 End If
                 ' This makes the temp folder the current directory of the whole process, not
                 ' only of this call.
-                ChDir(FILE_NAME_TEMP)
+                ChDir(tempFolder)
 
                 ' Read sharing lets ZipFile.Read below open the file while this stream is open.
                 Dim fs As System.IO.FileStream = System.IO.File.Open(Fname, FileMode.Open, FileAccess.Read, FileShare.Read)
@@ -41,7 +41,7 @@ Partial Public Class PowderFileTypes
                         ' The trailing separator stops a sibling folder that shares the prefix
                         ' from passing the check. For example, "...\X2\a" does not start with
                         ' "...\X\".
-                        Dim baseFull As String = Path.GetFullPath(FILE_NAME_TEMP)
+                        Dim baseFull As String = Path.GetFullPath(tempFolder)
                         If Not baseFull.EndsWith(Path.DirectorySeparatorChar.ToString()) Then
                             baseFull &= Path.DirectorySeparatorChar
                         End If
@@ -51,18 +51,18 @@ Partial Public Class PowderFileTypes
                             ' Entries whose combined full path falls outside the temp folder
                             ' are skipped rather than extracted.
                             If entryTarget.StartsWith(baseFull, StringComparison.OrdinalIgnoreCase) Then
-                                e.Extract(FILE_NAME_TEMP, ExtractExistingFileAction.OverwriteSilently)
+                                e.Extract(tempFolder, ExtractExistingFileAction.OverwriteSilently)
                             End If
                         Next
                     End Using
 
-                    Dim CurrNewFolder As New DirectoryInfo(FILE_NAME_TEMP & StringBlobReader.ReadString(2284))
+                    Dim CurrNewFolder As New DirectoryInfo(tempFolder & StringBlobReader.ReadString(2284))
 
                     If NumFiles = 1 Then
                         'старый Rasx формат
                         For i = NumericBlobReader.ReadInt32(4044) To NumFiles
                             Dim FileName2 As String
-                            FileName2 = Path.Combine(FILE_NAME_TEMP, StringBlobReader.ReadString(2297), CStr(i), StringBlobReader.ReadString(2030))
+                            FileName2 = Path.Combine(tempFolder, StringBlobReader.ReadString(2297), CStr(i), StringBlobReader.ReadString(2030))
 
                             If My.Computer.FileSystem.FileExists(FileName2) Then
                                 Dim doc2 As New Xml.XmlDocument
@@ -73,15 +73,13 @@ Partial Public Class PowderFileTypes
                                 For Each Node1 As XmlNode In nodes3
                                     LStart = CDec(Node1.Item(StringBlobReader.ReadString(2427)).InnerText)
                                     LStop = CDec(Node1.Item(StringBlobReader.ReadString(2438)).InnerText)
-                                    Dim LStepNode_ As XmlNode = Node1.Item(StringBlobReader.ReadString(2447))
-                                    LStep = CDec(LStepNode_.InnerText)
+                                    LStep = CDec(Node1.Item(StringBlobReader.ReadString(2447)).InnerText)
                                 Next
 
                                 nodes3 = doc2.GetElementsByTagName(StringBlobReader.ReadString(2456))
                                 For Each Node1 As XmlNode In nodes3
                                     Alpha1 = CSng(Node1.Item(StringBlobReader.ReadString(2561)).InnerText)
-                                    Dim Alpha2_ As String = Node1.Item(StringBlobReader.ReadString(2596)).InnerText
-                                    Alpha2 = CSng(Alpha2_)
+                                    Alpha2 = CSng(Node1.Item(StringBlobReader.ReadString(2596)).InnerText)
                                 Next
 
 
@@ -105,7 +103,7 @@ Partial Public Class PowderFileTypes
                 If NumFiles = 1 Then 'у нас может быть 5 файлов (Profile1, Data1, Script1, ScriptCache1, Settings), нас интересует только файл Profile
                     For i = NumericBlobReader.ReadInt32(4064) To NumFiles
                         Dim FileName3 As String
-                        FileName3 = Path.Combine(FILE_NAME_TEMP, StringBlobReader.ReadString(2811), CStr(i), StringBlobReader.ReadString(2840))
+                        FileName3 = Path.Combine(tempFolder, StringBlobReader.ReadString(2811), CStr(i), StringBlobReader.ReadString(2840))
 
                         If My.Computer.FileSystem.FileExists(FileName3) Then
 
@@ -145,21 +143,21 @@ Partial Public Class PowderFileTypes
                             ' Integer division sizes the array. 10 values give indices 0 to 4,
                             ' and 11 values also give five slots.
                             ReDim Intensities(Xvalues.Count \ 2 - 1)
-                            Dim ii_ As Integer = 0
+                            Dim pointIndex As Integer = 0
                             Dim jj As Integer
                             For jj = NumericBlobReader.ReadInt32(4144) To Xvalues.Count Step NumericBlobReader.ReadInt32(4180)
                                 ' With the flag on, any value below 1 is stored as 1, so 0 and
                                 ' 0.4 both become 1.
                                 If PowderFileTypes.Correct0to1counts Then 'можно менять считывание интенсивности в файле, иногда интенсивности = 0 и ошибки возникают при перерисовке
                                     If Xvalues(jj) < 1 Then
-                                        Intensities(ii_) = 1
+                                        Intensities(pointIndex) = 1
                                     Else
-                                        Intensities(ii_) = Xvalues(jj)
+                                        Intensities(pointIndex) = Xvalues(jj)
                                     End If
                                 Else
-                                    Intensities(ii_) = Xvalues(jj)
+                                    Intensities(pointIndex) = Xvalues(jj)
                                 End If
-                                ii_ += 1
+                                pointIndex += 1
                             Next
                             tr.Close()
                         End If
