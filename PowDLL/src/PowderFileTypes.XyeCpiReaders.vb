@@ -73,37 +73,37 @@ Partial Public Class PowderFileTypes
                     Return False
                 End If
 
-                Dim d1 As ArrayList
-                d1 = New ArrayList
+                Dim angles As ArrayList
+                angles = New ArrayList
 
                 Dim b As Long = UBound(s)
 
                 ' ColumnsToIgnoreXY is the row width. With 3 (X Y E), k is 1, 4, 7…: s(0), s(3)…
-                ' (X) go to d1 and s(2), s(5)… (E) go to tmpPIN_ESD_list; Values takes s(1), s(4)…
+                ' (X) go to angles and s(2), s(5)… (E) go to tmpPIN_ESD_list; Values takes s(1), s(4)…
                 ' (Y) below.
                 For k As Long = 1 To b Step ColumnsToIgnoreXY
 
-                    Dim tSPsPIN As Integer
-                    tSPsPIN = tmpPIN_ESD_list.Add(s(k + 1))
+                    Dim esdIndex As Integer
+                    esdIndex = tmpPIN_ESD_list.Add(s(k + 1))
                     Dim f As Long
                     For f = k - 1 To k - 1
-                        Dim tttt As Integer
-                        tttt = d1.Add(s(f))
+                        Dim angleIndex As Integer
+                        angleIndex = angles.Add(s(f))
                     Next
 
                 Next
                 ' The step comes from the first two rows only, e.g. 10.00 and 10.02 give 0.02.
                 ' With fewer than two rows, Item(1) throws and the method returns False.
-                LStep = d1.Item(1) - d1.Item(0)
-                LStart = d1.Item(0)
-                LStop = d1.Item(d1.Count - 1)
+                LStep = angles.Item(1) - angles.Item(0)
+                LStart = angles.Item(0)
+                LStop = angles.Item(angles.Count - 1)
 
 
-                ReDim Values(d1.Count \ 1 - 1)
+                ReDim Values(angles.Count \ 1 - 1)
                 Dim j As Integer
                 j = 0
                 Dim i As Integer
-                For i = 0 To d1.Count - 1 Step 1
+                For i = 0 To angles.Count - 1 Step 1
 
                     ' When Correct0to1counts is set, a zero is stored as 1.
                     If Correct0to1counts Then
@@ -111,10 +111,10 @@ Partial Public Class PowderFileTypes
                             Values(j) = CDec(1)
 
                         Else
-                            Values(j) = CDec(s(i * ColumnsToIgnoreXY + 1))
+                            Values(j) = s(i * ColumnsToIgnoreXY + 1)
                         End If
                     Else
-                        Values(j) = CDec(s(i * ColumnsToIgnoreXY + 1))
+                        Values(j) = s(i * ColumnsToIgnoreXY + 1)
                     End If
                     j = j + 1
                 Next
@@ -160,14 +160,14 @@ Partial Public Class PowderFileTypes
                 LStop = d.ReadLine
                 LStep = d.ReadLine
 
-                Dim l, Line2 As String
+                Dim l, wavelengthLine As String
 
 
                 l = d.ReadLine
-                Line2 = d.ReadLine
+                wavelengthLine = d.ReadLine
 
 
-                Alpha1 = Val(Line2)
+                Alpha1 = Val(wavelengthLine)
                 Alpha2 = 0
                 Ratio = 0
 
