@@ -24,7 +24,7 @@ Partial Public Class PowderFileTypes
         Function FromFileToObject(ByVal Fname As String, _
         Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
             Dim t() As Decimal
-            Dim ah() As Decimal
+            Dim flippedValues() As Decimal
             Try
 
                 ' process an xy file.
@@ -32,11 +32,11 @@ Partial Public Class PowderFileTypes
                 Dim sr As StreamReader = File.OpenText(Fname)
 
 
-                Dim Str As String = ""
+                Dim header As String = ""
                 ' Reads and discards the header lines so the rest of the file is the data rows.
                 If LinesToIgnoreXY Then
                     For i As Integer = 1 To LinesToIgnoreXY
-                        Str += sr.ReadLine
+                        header += sr.ReadLine
                     Next
                 End If
 
@@ -52,7 +52,7 @@ Partial Public Class PowderFileTypes
                     Ratio = DefaultRatio
                     ' Values alternate X, Y, so YValues has one slot per pair. With 5 pairs there
                     ' are 5 slots and LStep = (LStop - LStart) / 4.
-                    ReDim YValues(CInt(t.Length - 1) \ 2)
+                    ReDim YValues((t.Length - 1) \ 2)
                     LStep = ((LStop - LStart) / CDec(YValues.Length - 1))
                     Dim j As Integer = 0
                     For i As Integer = 1 To t.Length - 1 Step 2
@@ -63,20 +63,20 @@ Partial Public Class PowderFileTypes
 
                     'Reads X coordinates in columns
 
-                    If CutStringIntoIntegers(sr.ReadToEnd, ah) = False Then
+                    If CutStringIntoIntegers(sr.ReadToEnd, flippedValues) = False Then
                         sr.Close()
                         Return 4
                     End If
-                    LStart = ah(1)
-                    LStop = ah(ah.Length - 1)
+                    LStart = flippedValues(1)
+                    LStop = flippedValues(flippedValues.Length - 1)
                     Alpha1 = DefaultAlpha1
                     Alpha2 = DefaultAlpha2
                     Ratio = DefaultRatio
-                    ReDim YValues(CInt(ah.Length - 1) \ 2)
+                    ReDim YValues((flippedValues.Length - 1) \ 2)
                     LStep = ((LStop - LStart) / CDec(YValues.Length - 1))
                     Dim j As Integer = 0
-                    For i As Integer = 0 To ah.Length - 1 Step 2
-                        YValues(j) = ah(i)
+                    For i As Integer = 0 To flippedValues.Length - 1 Step 2
+                        YValues(j) = flippedValues(i)
                         j += 1
                     Next
 
