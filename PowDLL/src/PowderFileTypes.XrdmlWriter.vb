@@ -20,13 +20,13 @@ Partial Public Class PowderFileTypes
         ''' </summary>
         Public Function FromObjectToFile(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
             Dim x() As Double
-            Dim y() As Double
+            Dim originalAngles() As Double
             Dim w() As Double
             Dim yy() As Double
             Dim l As Integer
             Dim xx() As Double
-            Dim gPol() As Double
-            Dim gSD() As Double
+            Dim lpOld() As Double
+            Dim lpNew() As Double
             ' This call sits outside the Try, so an exception here reaches the caller instead of
             ' returning ShowErr.
             SetValues(Alpha1, Alpha2, Ratio, DefaultAlpha1, DefaultAlpha2, DefaultRatio)
@@ -40,16 +40,16 @@ Partial Public Class PowderFileTypes
                 Dim li As Integer = UBound(Me.Y)
                 ' Accumulating in Decimal keeps the grid exact. Start 10 with step 0.02 gives
                 ' 10.02, 10.04, … with no binary rounding drift.
-                Dim ll As Decimal = lstartT
+                Dim currentAngle As Decimal = lstartT
                 Dim i As Integer
                 For i = 0 To li Step 1
-                    ReDim Preserve x(i), y(i)
-                    x(i) = ll
-                    ' y keeps the unconverted angles, because the anode conversion overwrites x.
+                    ReDim Preserve x(i), originalAngles(i)
+                    x(i) = currentAngle
+                    ' originalAngles keeps the unconverted angles, because the anode conversion overwrites x.
                     ' The Lorentz–polarisation correction needs both the old angle and the new
                     ' one.
-                    y(i) = ll
-                    ll = ll + LStepT
+                    originalAngles(i) = currentAngle
+                    currentAngle = currentAngle + LStepT
                     ReDim Preserve w(i)
                     w(i) = CDbl(Me.Y(i))
                 Next
@@ -97,7 +97,7 @@ Partial Public Class PowderFileTypes
                     ' The anode change below starts from the resampled pattern.
                     li = l - 1
                     w = yy
-                    y = xx
+                    originalAngles = xx
 
                 End If
                 ' A source/target pair with no case here leaves x unchanged, but the step and grid
@@ -212,21 +212,21 @@ Partial Public Class PowderFileTypes
                     End Select
                     Me.LStart = CDec(x(0))
                     Me.LStop = CDec(x(li))
-                    Dim lavir(li) As Decimal
+                    Dim spacings(li) As Decimal
                     For i = li To 1 Step -1
-                        lavir(i) = CDec(x(i) - x(i - 1))
+                        spacings(i) = CDec(x(i) - x(i - 1))
                     Next
-                    For i = 1 To UBound(lavir)
-                        lavir(i - 1) = lavir(i)
+                    For i = 1 To UBound(spacings)
+                        spacings(i - 1) = spacings(i)
                     Next
-                    ReDim Preserve lavir(UBound(lavir) - 1)
+                    ReDim Preserve spacings(UBound(spacings) - 1)
                     Dim lsum As Decimal = 0
-                    For i = 0 To lavir.Length - 1
-                        lsum = lsum + lavir(i)
+                    For i = 0 To spacings.Length - 1
+                        lsum = lsum + spacings(i)
                     Next
                     ' The converted angles are no longer evenly spaced because Asin is not linear,
                     ' so the new step is an average spacing.
-                    LStep = CDec(lsum / CDec(CDec(lavir.Length)))
+                    LStep = lsum / CDec(spacings.Length)
                     xx = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), l)
                     ' The intensities w are interpolated against the converted positions x
                     ' onto the constant-step grid xx.
@@ -235,10 +235,10 @@ Partial Public Class PowderFileTypes
                     li = l - 1
                     If LPCorrection Then
                         For i = 0 To li
-                            ReDim Preserve gPol(i), gSD(i)
-                            gPol(i) = (1.0 + cosRad2ThetaM * Math.Cos(y(i) * DTR) ^ 2) / Math.Sin(y(i) * 2.0 * DTR) / Math.Sin(y(i) * DTR)
-                            gSD(i) = (1.0 + cosRad2ThetaM * Math.Cos(xx(i) * DTR) ^ 2) / Math.Sin(xx(i) * 2.0 * DTR) / Math.Sin(xx(i) * DTR)
-                            yy(i) = yy(i) * (gSD(i) / gPol(i))
+                            ReDim Preserve lpOld(i), lpNew(i)
+                            lpOld(i) = (1.0 + cosRad2ThetaM * Math.Cos(originalAngles(i) * DTR) ^ 2) / Math.Sin(originalAngles(i) * 2.0 * DTR) / Math.Sin(originalAngles(i) * DTR)
+                            lpNew(i) = (1.0 + cosRad2ThetaM * Math.Cos(xx(i) * DTR) ^ 2) / Math.Sin(xx(i) * 2.0 * DTR) / Math.Sin(xx(i) * DTR)
+                            yy(i) = yy(i) * (lpNew(i) / lpOld(i))
                         Next i
                     End If
                     ReDim Me.Y(li)
