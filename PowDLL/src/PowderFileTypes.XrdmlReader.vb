@@ -20,7 +20,7 @@ Partial Public Class PowderFileTypes
         ''' DontShowErr on success.
         ''' </summary>
         Public Function FromFileToObject(Fname As String, Optional ByVal sh As PowderFileTypes.ShowErrors = PowderFileTypes.ShowErrors.DontShowErr) As Byte
-            Dim RewriteOrg As Boolean = True
+            Dim readRadius As Boolean = True
 
             Try
                 Dim FH As IO.StreamReader = IO.File.OpenText(Fname)
@@ -32,7 +32,7 @@ Partial Public Class PowderFileTypes
                     line = FH.ReadLine()
                     ' If an infoMeas line is present, the goniometer radius is not read.
                     If line.StartsWith("<infoMeas ") Then
-                        RewriteOrg = False
+                        readRadius = False
                     End If
                     If line.StartsWith("</experiment>") Then
                         Exit Do
@@ -67,7 +67,7 @@ Partial Public Class PowderFileTypes
                 Dim XRS As XmlTextReader
                 Dim cp As Integer
                 ' The file is opened again and parsed as XML from the start. The line scan
-                ' above only sets the date and RewriteOrg.
+                ' above only sets the date and readRadius.
                 XRS = New XmlTextReader(Fname)
                 XRS.XmlResolver = Nothing
                 ' cp records which element's text node comes next. Each text handler resets it
@@ -103,30 +103,25 @@ Partial Public Class PowderFileTypes
                             If XRS.Name = "intensities" Or XRS.Name = "counts" Then
                                 cp = 11
                             End If
-                            If RewriteOrg AndAlso XRS.Name = "goniometer" Then
+                            If readRadius AndAlso XRS.Name = "goniometer" Then
                                 cp = 1
                             End If
                         Case XmlNodeType.Text
                             If cp = 10 Then
-                                Dim tx As String = XRS.ReadString
-                                Alpha1 = Single.Parse(tx, Globalization.CultureInfo.InvariantCulture)
+                                Alpha1 = Single.Parse(XRS.ReadString, Globalization.CultureInfo.InvariantCulture)
                                 cp = 0
                             ElseIf cp = 20 Then
-                                Dim tx As Single = Single.Parse(XRS.ReadString, Globalization.CultureInfo.InvariantCulture)
-                                Alpha2 = tx
+                                Alpha2 = Single.Parse(XRS.ReadString, Globalization.CultureInfo.InvariantCulture)
                                 cp = 0
                             ElseIf cp = 30 Then
-                                Dim tx As Single = Single.Parse(XRS.ReadString, Globalization.CultureInfo.InvariantCulture)
-                                Ratio = tx
+                                Ratio = Single.Parse(XRS.ReadString, Globalization.CultureInfo.InvariantCulture)
                                 cp = 0
                             ElseIf cp = 40 Then
-                                Dim tx As String = XRS.ReadString
-                                LStart = Decimal.Parse(tx, Globalization.CultureInfo.InvariantCulture)
+                                LStart = Decimal.Parse(XRS.ReadString, Globalization.CultureInfo.InvariantCulture)
                                 cp = 0
 
                             ElseIf cp = 50 Then
-                                Dim tx As Decimal = Decimal.Parse(XRS.ReadString, Globalization.CultureInfo.InvariantCulture)
-                                LStop = tx
+                                LStop = Decimal.Parse(XRS.ReadString, Globalization.CultureInfo.InvariantCulture)
                                 cp = 0
 
                             ElseIf cp = 1 Then
@@ -148,16 +143,16 @@ Partial Public Class PowderFileTypes
                                 LStep = Decimal.Round(Decimal.Divide(Decimal.Subtract(LStop, LStart), New Decimal(UBound(Y))), 8)
 
                             ElseIf cp = 12 Then
-                                ' This local Y hides the field, so the positions do not
+                                ' The positions go into this local array, not the field Y, so they do not
                                 ' overwrite the intensities. At least two values are needed.
-                                Dim Y As Decimal()
-                                If CutStringIntoIntegers(XRS.ReadString, Y) = False Then
+                                Dim positions As Decimal()
+                                If CutStringIntoIntegers(XRS.ReadString, positions) = False Then
                                     FromFileToObject = CByte(ShowErrors.ShowErr)
                                     Exit Function
                                 End If
-                                LStart = Y(0)
-                                LStop = Y(UBound(Y))
-                                LStep = Decimal.Subtract(Y(1), Y(0))
+                                LStart = positions(0)
+                                LStop = positions(UBound(positions))
+                                LStep = Decimal.Subtract(positions(1), positions(0))
                                 cp = 0
                             End If
                     End Select
