@@ -8,35 +8,35 @@ Partial Public Class PowderFileTypes
         ''' when sh is ShowErrors.ShowErr.
         ''' </summary>
         Function FromObjectToFile(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
-            Dim sb As IO.StreamWriter = Nothing
+            Dim sw As IO.StreamWriter = Nothing
             Try
 
                 ' CreateText replaces any existing file of that name.
-                sb = IO.File.CreateText(Fname)
-                Dim start, second As Decimal
+                sw = IO.File.CreateText(Fname)
+                Dim start, currentAngle As Decimal
                 start = LStart
-                Dim lastcount As Decimal = LStop
+                Dim originalStop As Decimal = LStop
                 Dim stepx As Decimal = LStep
                 ' The loops below run 0 To icount, so icount is used as the last index of Samples,
                 ' not as its count.
                 Dim icount = UBound(Samples)
-                ' second is Decimal, so repeated adding of the step keeps decimal steps exact. For
-                ' example, start 5 and step 0.02 give xsfak(3) = 5.06 with no binary drift.
-                second = start
-                Dim ysfak(), yorig(), xsfak() As Double
-                Dim newy(), newx() As Double
+                ' currentAngle is Decimal, so repeated adding of the step keeps decimal steps exact. For
+                ' example, start 5 and step 0.02 give originalAngles(3) = 5.06 with no binary drift.
+                currentAngle = start
+                Dim angles(), intensities(), originalAngles() As Double
+                Dim newAngles(), newIntensities() As Double
                 Dim numelements As Integer
                 Dim j As Integer
                 For j = 0 To icount
-                    ReDim Preserve ysfak(j)
-                    ReDim Preserve xsfak(j)
-                    ysfak(j) = CDbl(second)
-                    ' xsfak keeps the original angle grid for the LP correction below, while ysfak
+                    ReDim Preserve angles(j)
+                    ReDim Preserve originalAngles(j)
+                    angles(j) = CDbl(currentAngle)
+                    ' originalAngles keeps the original angle grid for the LP correction below, while angles
                     ' may be replaced.
-                    xsfak(j) = CDbl(second)
-                    second += stepx
-                    ReDim Preserve yorig(j)
-                    yorig(j) = CDbl(Samples(j))
+                    originalAngles(j) = CDbl(currentAngle)
+                    currentAngle += stepx
+                    ReDim Preserve intensities(j)
+                    intensities(j) = CDbl(Samples(j))
                 Next
                 If [Transform] Then
                     'First do the resampling
@@ -48,7 +48,7 @@ Partial Public Class PowderFileTypes
                     If xmax > 0 Then
                         LStop = CDec(xmax)
                     Else
-                        LStop = lastcount
+                        LStop = originalStop
                     End If
                     If DeltaX > 0 Then
                         LStep = CDec(DeltaX)
@@ -56,38 +56,38 @@ Partial Public Class PowderFileTypes
                         LStep = stepx
                     End If
                     '
-                    newy = dataLib.createX0data(LStart, LStop, LStep, numelements)
-                    ' Here newy holds the new angle grid and newx the intensities resampled onto
+                    newAngles = dataLib.createX0data(LStart, LStop, LStep, numelements)
+                    ' Here newAngles holds the new angle grid and newIntensities the intensities resampled onto
                     ' it.
-                    newx = dataLib.CSplineAFunc(ysfak, yorig, icount + 1, newy, numelements) ' resample y-values
+                    newIntensities = dataLib.CSplineAFunc(angles, intensities, icount + 1, newAngles, numelements) ' resample y-values
 
                     ' any transform?
                     For j = 0 To numelements - 1
                         Select Case itype
                             Case PowderFileTypes.TransformType.aaXRD
-                                newx(j) = Sqrt(newx(j))
+                                newIntensities(j) = Sqrt(newIntensities(j))
                             Case PowderFileTypes.TransformType.d
-                                newx(j) = Log10(newx(j))
+                                newIntensities(j) = Log10(newIntensities(j))
                             ' Any other itype leaves the resampled intensities unchanged.
                             Case Else
-                                newx(j) = newx(j)
+                                newIntensities(j) = newIntensities(j)
                         End Select
                     Next
-                    ' ysfak now holds the resampled grid, so an anode change below starts from
+                    ' angles now holds the resampled grid, so an anode change below starts from
                     ' these angles.
-                    ReDim ysfak(numelements - 1)
+                    ReDim angles(numelements - 1)
                     For j = 0 To numelements - 1
-                        ysfak(j) = newy(j)
+                        angles(j) = newAngles(j)
                     Next
                     'Now we can reset the values in Y
                     ReDim Samples(numelements - 1)
                     For j = 0 To numelements - 1
-                        Samples(j) = CDec(newx(j))
+                        Samples(j) = CDec(newIntensities(j))
                     Next
                     ' The anode change below starts from the resampled pattern.
                     icount = numelements - 1
-                    yorig = newx
-                    xsfak = newy
+                    intensities = newIntensities
+                    originalAngles = newAngles
                 End If
                 ' if any changes happened, then updated Y, LStart and .. .
                 If iAnodeTypeFrom <> iAnodeTypeTo And DoChangeAnode = True Then
@@ -95,13 +95,13 @@ Partial Public Class PowderFileTypes
                         Case 0
                             If iAnodeTypeTo = 1 Then
                                 For j = 0 To icount
-                                    ysfak(j) = convCu2Mo * Cos(convCu2Mo * Asin(CDbl(ysfak(j) / convCu2Mo * convCu2Mo))) * convCu2Mo
+                                    angles(j) = convCu2Mo * Cos(convCu2Mo * Asin(angles(j) / convCu2Mo * convCu2Mo)) * convCu2Mo
                                 Next
                                 Alpha1 = CSng(CDec(CrKa1))
                                 Alpha2 = CSng(CDec(CrKa2))
                             ElseIf iAnodeTypeTo = 2 Then
                                 For j = 0 To icount
-                                    ysfak(j) = convCu2Mo * Cos(convCu2Mo * Asin(CDbl(ysfak(j) / convCu2Mo * convCu2Mo))) * convCu2Mo
+                                    angles(j) = convCu2Mo * Cos(convCu2Mo * Asin(angles(j) / convCu2Mo * convCu2Mo)) * convCu2Mo
                                 Next
                                 Alpha1 = CSng(CDec(MoKa1))
                                 Alpha2 = CSng(CDec(MoKa2))
@@ -109,16 +109,16 @@ Partial Public Class PowderFileTypes
                         Case 1
                             If iAnodeTypeTo = 0 Then
                                 For j = 0 To icount
-                                    ysfak(j) = convCu2Mo * Cos(convCu2Mo * Asin(CDbl(ysfak(j) / convCu2Mo * convCu2Mo))) * convCu2Mo
+                                    angles(j) = convCu2Mo * Cos(convCu2Mo * Asin(angles(j) / convCu2Mo * convCu2Mo)) * convCu2Mo
                                 Next
                                 Alpha1 = CSng(CDec(CuKa1))
                                 Alpha2 = CSng(CDec(CuKa2))
                                 ' Ratio is assigned only in some branches; the other branches
                                 ' leave its previous value in place.
-                                Ratio = .5
+                                Ratio = KaRatio
                             ElseIf iAnodeTypeTo = 2 Then
                                 For j = 0 To icount
-                                    ysfak(j) = convCu2Mo * Cos(convCu2Mo * Asin(CDbl(ysfak(j) / convCu2Mo * convCu2Mo))) * convCu2Mo
+                                    angles(j) = convCu2Mo * Cos(convCu2Mo * Asin(angles(j) / convCu2Mo * convCu2Mo)) * convCu2Mo
                                 Next
                                 Alpha1 = CSng(CDec(CrKa1))
                                 Alpha2 = CSng(CDec(CrKa2))
@@ -127,14 +127,14 @@ Partial Public Class PowderFileTypes
                         Case 2
                             If iAnodeTypeTo = 0 Then
                                 For j = 0 To icount
-                                    ysfak(j) = convCu2Mo * Cos(convCu2Mo * Asin(CDbl(ysfak(j) / convCu2Mo * convCu2Mo))) * convCu2Mo
+                                    angles(j) = convCu2Mo * Cos(convCu2Mo * Asin(angles(j) / convCu2Mo * convCu2Mo)) * convCu2Mo
                                 Next
                                 Alpha1 = CSng(CDec(CuKa1))
                                 Alpha2 = CSng(CDec(CuKa2))
                                 Ratio = .51
                             ElseIf iAnodeTypeTo = 1 Then
                                 For j = 0 To icount
-                                    ysfak(j) = convCu2Mo * Cos(convCu2Mo * Asin(CDbl(ysfak(j) / convCu2Mo * convCu2Mo))) * convCu2Mo
+                                    angles(j) = convCu2Mo * Cos(convCu2Mo * Asin(angles(j) / convCu2Mo * convCu2Mo)) * convCu2Mo
                                 Next
                                 Alpha1 = CSng(CDec(MoKa1))
                                 Alpha2 = CSng(CDec(MoKa2))
@@ -142,20 +142,20 @@ Partial Public Class PowderFileTypes
                         Case 3
                             If iAnodeTypeTo = 0 Then
                                 For j = 0 To icount
-                                    ysfak(j) = convCu2Mo * Cos(convCu2Mo * Asin(CDbl(ysfak(j) / convCu2Mo * convCu2Mo))) * convCu2Mo
+                                    angles(j) = convCu2Mo * Cos(convCu2Mo * Asin(angles(j) / convCu2Mo * convCu2Mo)) * convCu2Mo
                                 Next
                                 Alpha1 = CSng(CDec(CuKa1))
                                 Alpha2 = CSng(CDec(CuKa2))
                                 Ratio = .55
                             ElseIf iAnodeTypeTo = 1 Then
                                 For j = 0 To icount
-                                    ysfak(j) = convCu2Mo * Cos(convCu2Mo * Asin(CDbl(ysfak(j) / convCu2Mo * convCu2Mo))) * convCu2Mo
+                                    angles(j) = convCu2Mo * Cos(convCu2Mo * Asin(angles(j) / convCu2Mo * convCu2Mo)) * convCu2Mo
                                 Next
                                 Alpha1 = CSng(CDec(CrKa1))
                                 Alpha2 = CSng(CDec(CrKa2))
                             ElseIf iAnodeTypeTo = 2 Then
                                 For j = 0 To icount
-                                    ysfak(j) = convCu2Mo * Cos(convCu2Mo * Asin(CDbl(ysfak(j) / convCu2Mo * convCu2Mo))) * convCu2Mo
+                                    angles(j) = convCu2Mo * Cos(convCu2Mo * Asin(angles(j) / convCu2Mo * convCu2Mo)) * convCu2Mo
                                 Next
                                 Alpha1 = CSng(CDec(MoKa1))
                                 Alpha2 = CSng(CDec(MoKa2))
@@ -166,48 +166,47 @@ Partial Public Class PowderFileTypes
                                 For j = 0 To icount
                                     ' The 'Other' source anode divides by lAnodeTypeFromOther, so
                                     ' that value must be nonzero.
-                                    ysfak(j) = convCu2Mo * Cos(convCu2Mo / CDbl(lAnodeTypeFromOther) * Asin(CDbl(ysfak(j) / convCu2Mo * convCu2Mo))) * convCu2Mo
+                                    angles(j) = convCu2Mo * Cos(convCu2Mo / CDbl(lAnodeTypeFromOther) * Asin(angles(j) / convCu2Mo * convCu2Mo)) * convCu2Mo
                                 Next
                                 Alpha1 = CSng(CDec(CuKa1))
                                 Alpha2 = CSng(CDec(CuKa2))
-                                Ratio = .5
+                                Ratio = KaRatio
                             ElseIf iAnodeTypeTo = 1 Then
                                 For j = 0 To icount
-                                    ysfak(j) = convCu2Mo * Cos(convCu2Mo / CDbl(lAnodeTypeFromOther) * Asin(CDbl(ysfak(j) / convCu2Mo * convCu2Mo))) * convCu2Mo
+                                    angles(j) = convCu2Mo * Cos(convCu2Mo / CDbl(lAnodeTypeFromOther) * Asin(angles(j) / convCu2Mo * convCu2Mo)) * convCu2Mo
                                 Next
                                 Alpha1 = CSng(CDec(CrKa1))
                                 Alpha2 = CSng(CDec(CrKa2))
                             ElseIf iAnodeTypeTo = 2 Then
                                 For j = 0 To icount
-                                    ysfak(j) = convCu2Mo * Cos(convCu2Mo / CDbl(lAnodeTypeFromOther) * Asin(CDbl(ysfak(j) / convCu2Mo * convCu2Mo))) * convCu2Mo
+                                    angles(j) = convCu2Mo * Cos(convCu2Mo / CDbl(lAnodeTypeFromOther) * Asin(angles(j) / convCu2Mo * convCu2Mo)) * convCu2Mo
                                 Next
                                 Alpha1 = CSng(CDec(MoKa1))
                                 Alpha2 = CSng(CDec(MoKa2))
                             End If
                     End Select
                     ' find new LStart, Last and step
-                    LStart = CDec(ysfak(0))
-                    LStop = CDec(ysfak(icount))
-                    ' step2 collects differences between neighbouring converted angles. These are
+                    LStart = CDec(angles(0))
+                    LStop = CDec(angles(icount))
+                    ' spacings collects differences between neighbouring converted angles. These are
                     ' shifted down one place and trimmed to the icount differences, and the new step
                     ' is their mean. For example, differences 0.5 and 0.6 give LStep 0.55.
-                    Dim step2(icount + 1) As Decimal
+                    Dim spacings(icount + 1) As Decimal
                     For j = icount To 1 Step -1
-                        step2(j) = CDec(ysfak(j) - ysfak(j - 1))
+                        spacings(j) = CDec(angles(j) - angles(j - 1))
                     Next
-                    Dim nnn = step2.GetLength(0)
-                    For j = 1 To nnn - 1
-                        step2(j - 1) = step2(j)
+                    For j = 1 To spacings.GetLength(0) - 1
+                        spacings(j - 1) = spacings(j)
                     Next
-                    ReDim Preserve step2(icount - 1)
+                    ReDim Preserve spacings(icount - 1)
                     Dim asum As Decimal = 0
-                    For j = 0 To step2.Length - 1
-                        asum += step2(j)
+                    For j = 0 To spacings.Length - 1
+                        asum += spacings(j)
                     Next
-                    LStep = asum / step2.Length
-                    ' resample the newy in the new regime
-                    newy = dataLib.createX0data(LStart, LStop, LStep, numelements)
-                    newx = dataLib.CSplineAFunc(ysfak, yorig, icount + 1, newy, numelements) ' resample y-values
+                    LStep = asum / spacings.Length
+                    ' resample the newAngles in the new regime
+                    newAngles = dataLib.createX0data(LStart, LStop, LStep, numelements)
+                    newIntensities = dataLib.CSplineAFunc(angles, intensities, icount + 1, newAngles, numelements) ' resample y-values
                     ' From here on the pattern has the numelements points of the new grid.
                     icount = numelements - 1
                     ' if the LPCorrection is on, then remove this correction
@@ -216,15 +215,15 @@ Partial Public Class PowderFileTypes
                         For j = 0 To icount
                             ReDim Preserve lpOld(j)
                             ReDim Preserve lpNew(j)
-                            lpOld(j) = (1 + Cos(xsfak(j) * pi / 180) ^ 2) / Sin(xsfak(j) * 0.5 * pi / 180) / Sin(xsfak(j) * pi / 180)
-                            lpNew(j) = (1 + Cos(newy(j) * pi / 180) ^ 2) / Sin(newy(j) * 0.5 * pi / 180) / Sin(newy(j) * pi / 180)
-                            newx(j) = newx(j) * (lpNew(j) / lpOld(j))
+                            lpOld(j) = (1 + Cos(originalAngles(j) * pi / 180) ^ 2) / Sin(originalAngles(j) * 0.5 * pi / 180) / Sin(originalAngles(j) * pi / 180)
+                            lpNew(j) = (1 + Cos(newAngles(j) * pi / 180) ^ 2) / Sin(newAngles(j) * 0.5 * pi / 180) / Sin(newAngles(j) * pi / 180)
+                            newIntensities(j) = newIntensities(j) * (lpNew(j) / lpOld(j))
                         Next
                     End If
                     ' Samples is rebuilt with icount + 1 entries, one per point of the new grid.
                     ReDim Samples(icount)
                     For j = 0 To icount
-                        Samples(j) = CDec(newx(j))
+                        Samples(j) = CDec(newIntensities(j))
                     Next
                 End If
                 ' A TimePerStep of zero skips the conversion and avoids dividing by zero. If both
@@ -244,32 +243,32 @@ Partial Public Class PowderFileTypes
                 xx(0) = LStart
                 xx(1) = LStep
                 xx(2) = LStop
-                sb.Write(FrmDec(xx(0), CByte(2)) & " " & FrmDec(xx(1), CByte(2)) & " " & FrmDec(xx(2), CByte(2)) & vbCrLf)
-                Dim nn As Boolean = False
+                sw.Write(FrmDec(xx(0), CByte(2)) & " " & FrmDec(xx(1), CByte(2)) & " " & FrmDec(xx(2), CByte(2)) & vbCrLf)
+                Dim done As Boolean = False
                 Dim i, ipos, j2 As Integer
                 Dim strout As String = String.Empty
                 i = UBound(Samples)
                 ipos = 0
                 ' Values go eight to a row, each followed by a space. When the value count is a
                 ' multiple of eight, the last pass writes an empty line.
-                While nn = False
+                While done = False
                     j2 = 0
                     Do
                         If ipos > i Then
-                            nn = True
+                            done = True
                             Exit Do
                         End If
                         strout = strout & FrmDec(Samples(ipos), CByte(0)) & " "
                         ipos += 1
                         j2 += 1
                     Loop While j2 <= 7
-                    sb.Write(strout & vbCrLf)
+                    sw.Write(strout & vbCrLf)
                     strout = ""
                 End While
                 ' Closing flushes the buffered text, so the file is complete only after this call.
-                sb.Close()
+                sw.Close()
             Catch ex As Exception
-                If sb IsNot Nothing Then sb.Close()
+                If sw IsNot Nothing Then sw.Close()
                 If sh = ShowErrors.ShowErr Then
                     MsgBox(ex.Message, MsgBoxStyle.Exclamation)
                 End If
