@@ -15,13 +15,13 @@ Partial Public Class PowderFileTypes
             Dim lunit As StreamWriter = Nothing
             Dim I, j, IMAX As Integer
             Dim XX() As Double
-            Dim lambda() As Double
+            Dim originalAngles() As Double
             Dim Intens() As Double
-            Dim el1() As Double, el2() As Double, srt() As Double
-            Dim KK As Integer
-            Dim srt2() As Double
+            Dim lpOld() As Double, lpNew() As Double, newAngles() As Double
+            Dim newCount As Integer
+            Dim newIntensities() As Double
             Dim S2 As String
-            Dim bb As Boolean, ii As Integer, k As Integer, iLast As Integer
+            Dim done As Boolean, ii As Integer, k As Integer, iLast As Integer
 
             ' These are set before any conversion. The anode branches overwrite them only when a
             ' conversion happens.
@@ -40,11 +40,11 @@ Partial Public Class PowderFileTypes
                 ' points.
                 xj = La
                 For I = 0 To IMAX 'CALCULATE OBS_2th, h, Intens POINTS
-                    ReDim Preserve XX(I), lambda(I)
+                    ReDim Preserve XX(I), originalAngles(I)
                     XX(I) = xj
                     ' Keeps a copy of the original 2-theta, because XX is overwritten by the anode
                     ' conversion and the correction below needs both angles.
-                    lambda(I) = xj
+                    originalAngles(I) = xj
                     xj += de
                     ReDim Preserve Intens(I)
                     Intens(I) = Y(I)
@@ -54,34 +54,34 @@ Partial Public Class PowderFileTypes
                     If xmin > 0 Then LStart = xmin Else LStart = La
                     If xmax > 0 Then LStop = xmax Else LStop = Lb
                     If DeltaX > 0 Then LStep = DeltaX Else LStep = de
-                    srt = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), KK)
-                    srt2 = dataLib.CSplineAFunc(XX, Intens, IMAX + 1, srt, KK)
-                    For j = 0 To KK - 1
+                    newAngles = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), newCount)
+                    newIntensities = dataLib.CSplineAFunc(XX, Intens, IMAX + 1, newAngles, newCount)
+                    For j = 0 To newCount - 1
                         Select Case itype
                             Case 1 'sqrt
-                                srt2(j) = Sqrt(srt2(j))
+                                newIntensities(j) = Sqrt(newIntensities(j))
                             Case 2 'ln
                                 ' Zero or negative intensities give -Infinity or NaN, which CDec
                                 ' cannot hold. The write then ends in the Catch and returns 1.
-                                srt2(j) = Log(srt2(j))
+                                newIntensities(j) = Log(newIntensities(j))
                             Case Else
-                                srt2(j) = srt2(j)
+                                newIntensities(j) = newIntensities(j)
                         End Select
                     Next
-                    ReDim XX(KK - 1)
-                    For j = 0 To KK - 1
-                        XX(j) = srt(j)
+                    ReDim XX(newCount - 1)
+                    For j = 0 To newCount - 1
+                        XX(j) = newAngles(j)
                     Next
-                    ReDim Y(KK - 1)
-                    For j = 0 To KK - 1
-                        Y(j) = CDec(srt2(j))
+                    ReDim Y(newCount - 1)
+                    For j = 0 To newCount - 1
+                        Y(j) = CDec(newIntensities(j))
                     Next
                     ' The anode change below starts from the resampled pattern.
-                    IMAX = KK - 1 : Intens = srt2 : lambda = srt
+                    IMAX = newCount - 1 : Intens = newIntensities : originalAngles = newAngles
                 End If
 
                 If (iAnodeTypeFrom = iAnodeTypeTo) = False And DoChangeAnode Then
-                    Dim Wavelengths() As Decimal
+                    Dim spacings() As Decimal
                     Dim av As Decimal
                     Select Case iAnodeTypeFrom
                         Case AnodeSource.CuKA
@@ -112,7 +112,7 @@ Partial Public Class PowderFileTypes
                                 Alpha2 = CuKa2
                                 ' Ratio is reset only when the target is Cu. Other targets keep
                                 ' the current Ratio.
-                                Ratio = 0.5
+                                Ratio = KaRatio
                             ElseIf iAnodeTypeTo = AnodeSource.CoKA Then
                                 For j = 0 To IMAX
                                     XX(j) = 2 * ASin(CoKa1 / CrKa1 * Sin(XX(j) / 2 * DTR)) * RTD
@@ -127,7 +127,7 @@ Partial Public Class PowderFileTypes
                                 Next
                                 Alpha1 = CuKa1
                                 Alpha2 = CuKa2
-                                Ratio = 0.5
+                                Ratio = KaRatio
                             ElseIf iAnodeTypeTo = AnodeSource.CrKA Then
                                 For j = 0 To IMAX
                                     XX(j) = 2 * ASin(CrKa1 / CoKa1 * Sin(XX(j) / 2 * DTR)) * RTD
@@ -142,7 +142,7 @@ Partial Public Class PowderFileTypes
                                 Next
                                 Alpha1 = CuKa1
                                 Alpha2 = CuKa2
-                                Ratio = 0.5
+                                Ratio = KaRatio
                             ElseIf iAnodeTypeTo = AnodeSource.CrKA Then
                                 For j = 0 To IMAX
                                     XX(j) = 2 * ASin(CrKa1 / FeKa1 * Sin(XX(j) / 2 * DTR)) * RTD
@@ -163,7 +163,7 @@ Partial Public Class PowderFileTypes
                                 Next
                                 Alpha1 = CuKa1
                                 Alpha2 = CuKa2
-                                Ratio = 0.5
+                                Ratio = KaRatio
                             ElseIf iAnodeTypeTo = AnodeSource.CrKA Then
                                 For j = 0 To IMAX
                                     XX(j) = 2 * ASin(CrKa1 / CDbl(lAnodeTypeFromOther) * Sin(XX(j) / 2 * DTR)) * RTD
@@ -180,48 +180,48 @@ Partial Public Class PowderFileTypes
                     End Select
                     'change step size if needed
                     LStart = XX(0) : LStop = XX(IMAX)
-                    ReDim Wavelengths(IMAX)
-                    ' These are the gaps between neighbouring converted 2-theta values, not
-                    ' wavelengths. Converting the angles makes the spacing uneven, so the new step
+                    ReDim spacings(IMAX)
+                    ' These are the gaps between neighbouring converted 2-theta values.
+                    ' Converting the angles makes the spacing uneven, so the new step
                     ' is the mean gap.
                     For j = IMAX To 1 Step -1
-                        Wavelengths(j) = XX(j) - XX(j - 1)
+                        spacings(j) = XX(j) - XX(j - 1)
                     Next
-                    For j = 1 To UBound(Wavelengths)
-                        Wavelengths(j - 1) = Wavelengths(j)
+                    For j = 1 To UBound(spacings)
+                        spacings(j - 1) = spacings(j)
                     Next
                     ' After the shift down, the last slot is a copy, so it is dropped. That leaves
                     ' IMAX gaps. For example, 10, 10.5, 11.2 gives gaps 0.5 and 0.7, and a mean
                     ' step of 0.6, which equals (LStop - LStart) / IMAX.
-                    ReDim Preserve Wavelengths(UBound(Wavelengths) - 1)
+                    ReDim Preserve spacings(UBound(spacings) - 1)
                     av = 0
-                    For j = 0 To Wavelengths.Length - 1
-                        av = av + Wavelengths(j)
+                    For j = 0 To spacings.Length - 1
+                        av = av + spacings(j)
                     Next
-                    LStep = av / Wavelengths.Length
+                    LStep = av / spacings.Length
                     ' Regrids onto evenly spaced points at the mean step, so the file can be
                     ' described by start, step and stop alone.
-                    srt = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), KK)
-                    srt2 = dataLib.CSplineAFunc(XX, Intens, IMAX + 1, srt, KK)
-                    ' From here on the pattern has the KK points of the new grid.
-                    IMAX = KK - 1
+                    newAngles = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), newCount)
+                    newIntensities = dataLib.CSplineAFunc(XX, Intens, IMAX + 1, newAngles, newCount)
+                    ' From here on the pattern has the newCount points of the new grid.
+                    IMAX = newCount - 1
 
                     If LPCorrection Then 'do Lorenz-polarization  correction
                         For j = 0 To IMAX
-                            ReDim Preserve el1(j), el2(j)
+                            ReDim Preserve lpOld(j), lpNew(j)
                             ' The correction is the ratio of the factor at the new grid angle to
                             ' the factor at the original angle, so intensities are rescaled rather
                             ' than replaced.
-                            el1(j) = (1 +
-                               Cos(lambda(j) * Pi / 180) ^ 2) / Sin(lambda(j) * 0.5 * Pi / 180) / Sin(lambda(j) * Pi / 360)
-                            el2(j) = (1 +
-                               Cos(srt(j) * Pi / 180) ^ 2) / Sin(srt(j) * 0.5 * Pi / 180) / Sin(srt(j) * Pi / 360)
-                            srt2(j) = srt2(j) * (el2(j) / el1(j))
+                            lpOld(j) = (1 +
+                               Cos(originalAngles(j) * Pi / 180) ^ 2) / Sin(originalAngles(j) * 0.5 * Pi / 180) / Sin(originalAngles(j) * Pi / 360)
+                            lpNew(j) = (1 +
+                               Cos(newAngles(j) * Pi / 180) ^ 2) / Sin(newAngles(j) * 0.5 * Pi / 180) / Sin(newAngles(j) * Pi / 360)
+                            newIntensities(j) = newIntensities(j) * (lpNew(j) / lpOld(j))
                         Next
                     End If
                     ReDim Y(IMAX)
                     For I = 0 To IMAX
-                        Y(I) = CDec(srt2(I))
+                        Y(I) = CDec(newIntensities(I))
                     Next
                 End If
 
@@ -251,16 +251,16 @@ Partial Public Class PowderFileTypes
                 sq(12) = ""
                 S2 = String.Join(" ", sq)
                 lunit.WriteLine(S2)
-                lunit.WriteLine(FormHeader(5, 1, LStart, LStep, LStop) + "")
+                lunit.WriteLine(FormHeader(5, 1, LStart, LStep, LStop))
                 S2 = ""
-                bb = 0 : iLast = UBound(Y) : ii = 0
-                Do Until bb
+                done = 0 : iLast = UBound(Y) : ii = 0
+                Do Until done
                     ' iMaxEntriesPerLine must be at least 1, otherwise ii never advances and the
                     ' loop does not end. When the count is an exact multiple, one empty line is
                     ' written last.
                     For k = 0 To iMaxEntriesPerLine - 1
                         If ii > iLast Then
-                            bb = True
+                            done = True
                             Exit For
                         End If
                         S2 = S2 + FormHeader(5, 1, Y(ii))
