@@ -16,25 +16,25 @@ Partial Public Class PowderFileTypes
                 ' Saves the original range, because the Transform block overwrites LStart, LStop
                 ' and LStep and falls back to these values.
                 dim LS as decimal = LStart, LE as decimal = LStop, LST as decimal = LStep
-                dim xtheta(), xtheta2(), yint(), ystring(), ycalc() as double, xtheta_cor() as double
+                dim xtheta(), originalAngles(), yint(), intensities(), lpNew() as double, lpOld() as double
                 
-                dim k as integer, LS_double as decimal, xdouble() as double, xnew as integer, j as integer
+                dim k as integer, currentAngle as decimal, newAngles() as double, newCount as integer, j as integer
                 
-                ' Max is the upper bound of Y. It follows each new grid, and the anode loops below
+                ' lastIndex is the upper bound of Y. It follows each new grid, and the anode loops below
                 ' use it as their last index.
-                Dim Max As Integer = UBound(Y)
+                Dim lastIndex As Integer = UBound(Y)
 
                 ' The axis is accumulated in Decimal so that repeated additions of LST do not
-                ' drift. xtheta2 keeps the angles from before the anode change for the LP
-                ' correction, and ystring keeps the intensities that the anode change reads.
-                LS_double = LS
-                For k = 0 To Max Step 1
-                    ReDim Preserve xtheta(k), xtheta2(k)
-                    xtheta(k) = CDbl(LS_double)
-                    xtheta2(k) = CDbl(LS_double)
-                    LS_double = LS_double + LST
-                    ReDim Preserve ystring(k)
-                    ystring(k) = Y(k)
+                ' drift. originalAngles keeps the angles from before the anode change for the LP
+                ' correction, and intensities keeps the intensities that the anode change reads.
+                currentAngle = LS
+                For k = 0 To lastIndex Step 1
+                    ReDim Preserve xtheta(k), originalAngles(k)
+                    xtheta(k) = CDbl(currentAngle)
+                    originalAngles(k) = CDbl(currentAngle)
+                    currentAngle = currentAngle + LST
+                    ReDim Preserve intensities(k)
+                    intensities(k) = Y(k)
                 Next k
 
                 ' Transform data
@@ -47,11 +47,11 @@ Partial Public Class PowderFileTypes
                     If (DeltaX > 0) Then LStep = CDec(DeltaX) Else LStep = LST
 
                     'new data - number xdat and ydat
-                    xdouble = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), xnew)
-                    yint = dataLib.CSplineAFunc(xtheta, ystring, Max + 1, xdouble, xnew)
+                    newAngles = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), newCount)
+                    yint = dataLib.CSplineAFunc(xtheta, intensities, lastIndex + 1, newAngles, newCount)
 
                     ' intensity recalc:    
-                    For k = 0 To (xnew - 1)
+                    For k = 0 To (newCount - 1)
                         ' An itype of 2 takes log10, 1 takes the square root, and any other value
                         ' leaves the intensity unchanged.
                         If (itype = 2) Then
@@ -64,21 +64,21 @@ Partial Public Class PowderFileTypes
                     Next k
 
                     'define new counts and x-scale
-                    ReDim xtheta(xnew - 1)
-                    For j = 0 To (xnew - 1)
-                        xtheta(j) = xdouble(j)
+                    ReDim xtheta(newCount - 1)
+                    For j = 0 To (newCount - 1)
+                        xtheta(j) = newAngles(j)
                     Next j
 
 
-                    ReDim Y(xnew - 1)
-                    For j = 0 To (xnew - 1)
+                    ReDim Y(newCount - 1)
+                    For j = 0 To (newCount - 1)
                         Y(j) = CDec(yint(j))
                     Next j
 
                     ' The anode change below starts from the resampled pattern.
-                    Max = xnew - 1
-                    ystring = yint
-                    xtheta2 = xdouble
+                    lastIndex = newCount - 1
+                    intensities = yint
+                    originalAngles = newAngles
 
                 End If
 
@@ -86,110 +86,110 @@ Partial Public Class PowderFileTypes
                 ' the two anode types differ.
                 If iAnodeTypeFrom = iAnodeTypeTo = False And DoChangeAnode = True Then
                     'DoChangeAnode
-                    Dim dsp() As Decimal, d As Decimal
+                    Dim spacings() As Decimal, d As Decimal
 
                     ' Unlisted source or target types leave the angles and Alpha values unchanged,
                     ' but the step is still recalculated below.
                     Select Case iAnodeTypeFrom
                         Case 0 'From Cr
                             If iAnodeTypeTo = 1 Then 'to Cu
-                                For k = 0 To Max
+                                For k = 0 To lastIndex
                                     ' Uses Bragg's law, sin(theta_new) =
                                     ' (lambda_new/lambda_old)·sin(theta_old). xtheta holds 2θ in
                                     ' degrees, so (xtheta/180)·(π/2) is θ in radians. For example,
                                     ' Cr 60° gives sin 30° = 0.5, which becomes 0.6736·0.5 =
                                     ' 0.3368, so the new 2θ is about 39.4°.
-                                    xtheta(k) = 2 * Math.Asin((1.541862 / 2.28909657) * Math.Sin((xtheta(k) / 180.0) * (Math.PI / 2.0))) * (180.0 / Math.PI)
+                                    xtheta(k) = 2 * Math.Asin((1.541862 / 2.28909657) * Math.Sin((xtheta(k) / 180.0) * (Math.PI / 2.0))) * RTD
                                 Next k
                                 Alpha1 = 1.541862
                                 Alpha2 = 1.544426
                             ElseIf iAnodeTypeTo = 2 Then 'to Co
-                                For k = 0 To Max
+                                For k = 0 To lastIndex
                                     ' (360/π)·Asin is the same as 2·Asin·(180/π).
                                     xtheta(k) = (360.0 / Math.PI) * Math.Asin((1.78901 / 2.28909657) * Math.Sin((xtheta(k) / 180.0) * (Math.PI / 2.0)))
                                 Next k
                                 Alpha1 = 1.788965
-                                Alpha2 = 1.792850
+                                Alpha2 = CoKa2
                             End If
 
                         Case 1 'From Cu
                             If iAnodeTypeTo = 0 Then 'to Cr
-                                For k = 0 To Max
+                                For k = 0 To lastIndex
                                     ' When the target wavelength is longer, high angles can push
                                     ' the argument above 1. Math.Asin then returns NaN, which CDec
                                     ' below cannot convert, so the method ends with
                                     ' ExitStates.Error.
-                                    xtheta(k) = 2 * Math.Asin((2.28909657 / 1.541862) * Math.Sin((xtheta(k) / 180.0) * (Math.PI / 2.0))) * (180.0 / Math.PI)
+                                    xtheta(k) = 2 * Math.Asin((2.28909657 / 1.541862) * Math.Sin((xtheta(k) / 180.0) * (Math.PI / 2.0))) * RTD
                                 Next k
-                                Alpha1 = 2.28970
+                                Alpha1 = CrKa1
                                 Alpha2 = 2.293606
                                 Ratio = 0.497
                             ElseIf iAnodeTypeTo = 2 Then 'to Co
-                                For k = 0 To Max
-                                    xtheta(k) = 2 * Math.Asin((1.78901 / 1.541862) * Math.Sin((xtheta(k) / 180.0) * (Math.PI / 2.0))) * (180.0 / Math.PI)
+                                For k = 0 To lastIndex
+                                    xtheta(k) = 2 * Math.Asin((1.78901 / 1.541862) * Math.Sin((xtheta(k) / 180.0) * (Math.PI / 2.0))) * RTD
                                 Next k
                                 Alpha1 = 1.788965
-                                Alpha2 = 1.792850
+                                Alpha2 = CoKa2
                             End If
 
                         Case 2 'From Co
                             If iAnodeTypeTo = 0 Then 'to Cr
-                                For k = 0 To Max
-                                    xtheta(k) = 2 * Math.Asin((2.28909657 / 1.788965) * Math.Sin((xtheta(k) / 180.0) * (Math.PI / 2.0))) * (180.0 / Math.PI)
+                                For k = 0 To lastIndex
+                                    xtheta(k) = 2 * Math.Asin((2.28909657 / 1.788965) * Math.Sin((xtheta(k) / 180.0) * (Math.PI / 2.0))) * RTD
                                 Next k
-                                Alpha1 = 2.28970
+                                Alpha1 = CrKa1
                                 Alpha2 = 2.293606
                                 Ratio = 0.497
                             ElseIf iAnodeTypeTo = 1 Then 'to Cu
-                                For k = 0 To Max
-                                    xtheta(k) = 2 * Math.Asin((1.541862 / 1.788965) * Math.Sin((xtheta(k) / 180.0) * (Math.PI / 2.0))) * (180.0 / Math.PI)
+                                For k = 0 To lastIndex
+                                    xtheta(k) = 2 * Math.Asin((1.541862 / 1.788965) * Math.Sin((xtheta(k) / 180.0) * (Math.PI / 2.0))) * RTD
                                 Next k
                                 Alpha1 = 1.541862
                                 Alpha2 = 1.544426
                             End If
                         Case 3 'From Fe
                             If iAnodeTypeTo = 0 Then 'to Cr
-                                For k = 0 To Max
-                                    xtheta(k) = 2 * Math.Asin((2.28909657 / 1.936041) * Math.Sin((xtheta(k) / 180.0) * (Math.PI / 2.0))) * (180.0 / Math.PI)
+                                For k = 0 To lastIndex
+                                    xtheta(k) = 2 * Math.Asin((2.28909657 / 1.936041) * Math.Sin((xtheta(k) / 180.0) * (Math.PI / 2.0))) * RTD
                                 Next k
-                                Alpha1 = 2.28970
+                                Alpha1 = CrKa1
                                 Alpha2 = 2.293606
                                 Ratio = 0.497
                             ElseIf iAnodeTypeTo = 1 Then 'to Cu
-                                For k = 0 To Max
-                                    xtheta(k) = 2 * Math.Asin((1.541862 / 1.936041) * Math.Sin((xtheta(k) / 180.0) * (Math.PI / 2.0))) * (180.0 / Math.PI)
+                                For k = 0 To lastIndex
+                                    xtheta(k) = 2 * Math.Asin((1.541862 / 1.936041) * Math.Sin((xtheta(k) / 180.0) * (Math.PI / 2.0))) * RTD
                                 Next k
                                 Alpha1 = 1.541862
                                 Alpha2 = 1.544426
                             ElseIf iAnodeTypeTo = 2 Then 'to Co
-                                For k = 0 To Max
-                                    xtheta(k) = 2 * Math.Asin((1.788965 / 1.936041) * Math.Sin((xtheta(k) / 180.0) * (Math.PI / 2.0))) * (180.0 / Math.PI)
+                                For k = 0 To lastIndex
+                                    xtheta(k) = 2 * Math.Asin((1.788965 / 1.936041) * Math.Sin((xtheta(k) / 180.0) * (Math.PI / 2.0))) * RTD
                                 Next k
                                 Alpha1 = 1.788965
-                                Alpha2 = 1.792850
+                                Alpha2 = CoKa2
                             End If
                         Case 5 'From other
                             If iAnodeTypeTo = 0 Then 'to Cr
-                                For k = 0 To Max
+                                For k = 0 To lastIndex
                                     ' lAnodeTypeFromOther is used as the source wavelength, in the
                                     ' same units as the constants.
-                                    xtheta(k) = 2 * Math.Asin(2.28909657 / CDbl(lAnodeTypeFromOther) * Math.Sin((xtheta(k) / 180.0) * (Math.PI / 2.0))) * (180.0 / Math.PI)
+                                    xtheta(k) = 2 * Math.Asin(2.28909657 / CDbl(lAnodeTypeFromOther) * Math.Sin((xtheta(k) / 180.0) * (Math.PI / 2.0))) * RTD
                                 Next k
-                                Alpha1 = 2.2897
+                                Alpha1 = CrKa1
                                 Alpha2 = 2.293606
                                 Ratio = 0.497
                             ElseIf iAnodeTypeTo = 1 Then 'to Cu
-                                For k = 0 To Max
-                                    xtheta(k) = 2 * Math.Asin(1.541862 / CDbl(lAnodeTypeFromOther) * Math.Sin((xtheta(k) / 180.0) * (Math.PI / 2.0))) * (180.0 / Math.PI)
+                                For k = 0 To lastIndex
+                                    xtheta(k) = 2 * Math.Asin(1.541862 / CDbl(lAnodeTypeFromOther) * Math.Sin((xtheta(k) / 180.0) * (Math.PI / 2.0))) * RTD
                                 Next k
                                 Alpha1 = 1.541862
                                 Alpha2 = 1.544426
                             ElseIf iAnodeTypeTo = 2 Then 'to Co
-                                For k = 0 To Max
-                                    xtheta(k) = 2 * Math.Asin(1.788965 / CDbl(lAnodeTypeFromOther) * Math.Sin((xtheta(k) / 180.0) * (Math.PI / 2.0))) * (180.0 / Math.PI)
+                                For k = 0 To lastIndex
+                                    xtheta(k) = 2 * Math.Asin(1.788965 / CDbl(lAnodeTypeFromOther) * Math.Sin((xtheta(k) / 180.0) * (Math.PI / 2.0))) * RTD
                                 Next k
                                 Alpha1 = 1.788965
-                                Alpha2 = 1.792850
+                                Alpha2 = CoKa2
                             End If
                     End Select
 
@@ -198,56 +198,55 @@ Partial Public Class PowderFileTypes
                     ' The conversion is non-linear, so the new grid takes the converted end points
                     ' and the mean spacing. For example, angles 20, 20.5 and 21.1 give differences
                     ' of 0.5 and 0.6, so LStep is 0.55.
-                    LStop = CDec(xtheta(Max))
+                    LStop = CDec(xtheta(lastIndex))
 
-                    ReDim dsp(Max)
-                    ' dsp(k) holds the gap below point k, and dsp(0) stays unused.
-                    For k = Max To 1 Step -1
-                        dsp(k) = CDec(xtheta(k) - xtheta(k - 1))
+                    ReDim spacings(lastIndex)
+                    ' spacings(k) holds the gap below point k, and spacings(0) stays unused.
+                    For k = lastIndex To 1 Step -1
+                        spacings(k) = CDec(xtheta(k) - xtheta(k - 1))
                     Next
 
-                    Dim mm As Integer = UBound(dsp)
-                    For k = 1 To mm Step 1
-                        dsp(k - 1) = dsp(k)
+                    For k = 1 To UBound(spacings) Step 1
+                        spacings(k - 1) = spacings(k)
                     Next
 
-                    ' After the shift, dsp holds exactly Max gaps. With a single point it becomes
+                    ' After the shift, spacings holds exactly lastIndex gaps. With a single point it becomes
                     ' empty, and the Decimal division below throws.
-                    ReDim Preserve dsp(UBound(dsp) - 1)
+                    ReDim Preserve spacings(UBound(spacings) - 1)
 
                     d = 0
-                    For k = 0 To (dsp.Length - 1)
-                        d = d + dsp(k)
+                    For k = 0 To (spacings.Length - 1)
+                        d = d + spacings(k)
                     Next k
 
-                    LStep = d / CDec(dsp.Length)
+                    LStep = d / CDec(spacings.Length)
 
                     'end recalc the step:
 
                     'interpolate :.
-                    xdouble = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), xnew)
+                    newAngles = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), newCount)
                     ' Interpolates the intensities at the converted angles onto an evenly
                     ' spaced grid.
-                    yint = dataLib.CSplineAFunc(xtheta, ystring, Max + 1, xdouble, xnew)
-                    ' From here on the pattern has the xnew points of the new grid.
-                    Max = xnew - 1
+                    yint = dataLib.CSplineAFunc(xtheta, intensities, lastIndex + 1, newAngles, newCount)
+                    ' From here on the pattern has the newCount points of the new grid.
+                    lastIndex = newCount - 1
 
                     '.
                     If LPCorrection = True Then
                         'do the LPCorrection:
-                        For k = 0 To Max
-                            ReDim Preserve xtheta_cor(k), ycalc(k)
+                        For k = 0 To lastIndex
+                            ReDim Preserve lpOld(k), lpNew(k)
                             ' The intensity is scaled by the factor at the new angle divided by
                             ' the factor at the original angle with the same index. Both terms
                             ' compute θ in radians.
-                            xtheta_cor(k) = (1 + Math.Cos(xtheta2(k) * Math.PI / 180.0) ^ 2) / Math.Sin(xtheta2(k) * 0.5 * Math.PI / 180.0) / Math.Sin(xtheta2(k) * Math.PI / 360.0)
-                            ycalc(k) = (1 + Math.Cos(xdouble(k) * Math.PI / 180.0) ^ 2) / Math.Sin(xdouble(k) * 0.5 * Math.PI / 180.0) / Math.Sin(xdouble(k) * Math.PI / 360.0)
-                            yint(k) = yint(k) * (ycalc(k) / xtheta_cor(k))
+                            lpOld(k) = (1 + Math.Cos(originalAngles(k) * Math.PI / 180.0) ^ 2) / Math.Sin(originalAngles(k) * 0.5 * Math.PI / 180.0) / Math.Sin(originalAngles(k) * Math.PI / 360.0)
+                            lpNew(k) = (1 + Math.Cos(newAngles(k) * Math.PI / 180.0) ^ 2) / Math.Sin(newAngles(k) * 0.5 * Math.PI / 180.0) / Math.Sin(newAngles(k) * Math.PI / 360.0)
+                            yint(k) = yint(k) * (lpNew(k) / lpOld(k))
                         Next k
                     End If
 
-                    ReDim Y(Max)
-                    For j = 0 To Max
+                    ReDim Y(lastIndex)
+                    For j = 0 To lastIndex
                         Y(j) = CDec(yint(j))
                     Next j
 
@@ -258,8 +257,8 @@ Partial Public Class PowderFileTypes
                 ' unchanged.
                 If Not TimePerStep = 0 Then
                     For i As Integer = 0 To UBound(Y)
-                        If COUNTS2CPS Then Y(i) = CDec(Y(i)) / TimePerStep
-                        If CPS2COUNTS Then Y(i) = CDec(Y(i)) * TimePerStep
+                        If COUNTS2CPS Then Y(i) = Y(i) / TimePerStep
+                        If CPS2COUNTS Then Y(i) = Y(i) * TimePerStep
                     Next i
                 End If
 
