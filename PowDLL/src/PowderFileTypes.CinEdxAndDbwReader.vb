@@ -15,30 +15,29 @@ Partial Public Class PowderFileTypes
         Public Function FromFileToObject(ByVal Fname As String, _
                                          Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
             Dim sIn As IO.StreamReader
-            Dim yTempHolderForMultChannels() As Decimal
+            Dim xyValues() As Decimal
             Try
                 sIn = New StreamReader(Fname)
                 ' The whole file is read as one flat list of alternating x, y values. Fewer than
                 ' three values makes the index below throw, which is reported as
                 ' ExceptionInGeneral.
-                If Not CutStringIntoIntegers(sIn.ReadToEnd(), yTempHolderForMultChannels) Then
+                If Not CutStringIntoIntegers(sIn.ReadToEnd(), xyValues) Then
                     sIn.Close()
                     Return PowderError.SinCouldNotReadNextLineAsSingle
                 End If
                 ' The step is the second x minus the first x. For example, with 10, 5, 10.5, 7,
                 ' 11, 3 the step is 0.5, the start is 10 and the stop is 11.
-                Dim LS As Decimal = yTempHolderForMultChannels(2) - yTempHolderForMultChannels(0)
-                LStep = LS
-                LStart = yTempHolderForMultChannels(0)
-                LStop = yTempHolderForMultChannels(yTempHolderForMultChannels.GetUpperBound(0) - 1)
+                LStep = xyValues(2) - xyValues(0)
+                LStart = xyValues(0)
+                LStop = xyValues(xyValues.GetUpperBound(0) - 1)
                 ' The upper bound halved gives one slot per pair. Six values give an upper bound
                 ' of 5, and 5 \ 2 = 2, so there are three samples.
-                ReDim Samples(yTempHolderForMultChannels.GetUpperBound(0) \ 2)
+                ReDim Samples(xyValues.GetUpperBound(0) \ 2)
                 Dim ToIdx As Integer = 0
                 ' Only the odd positions, the y values, are kept. The x values are rebuilt later
                 ' from LStart and LStep.
-                For i As Integer = 1 To yTempHolderForMultChannels.GetUpperBound(0) Step 2
-                    Samples(ToIdx) = yTempHolderForMultChannels(i)
+                For i As Integer = 1 To xyValues.GetUpperBound(0) Step 2
+                    Samples(ToIdx) = xyValues(i)
                     ToIdx += 1
                 Next
                 'Clean up the file
@@ -56,15 +55,15 @@ Partial Public Class PowderFileTypes
             Dim sOut As IO.StreamWriter = Nothing
             Try
                 sOut = New StreamWriter(Fname)
-                Dim CurrentLam As Decimal = LStart
+                Dim currentX As Decimal = LStart
                 For i As Integer = 0 To Samples.GetUpperBound(0)
                     ' The scale value is turned back into a channel and rounded with Decimal
                     ' banker's rounding. A ChannelA of zero throws inside the Try and returns
                     ' ExceptionInGeneral.
-                    sOut.WriteLine(Math.Round((CurrentLam - ChannelB) / ChannelA).ToString(Globalization.CultureInfo.InvariantCulture) + ", " + Samples(i).ToString(Globalization.CultureInfo.InvariantCulture))
+                    sOut.WriteLine(Math.Round((currentX - ChannelB) / ChannelA).ToString(Globalization.CultureInfo.InvariantCulture) + ", " + Samples(i).ToString(Globalization.CultureInfo.InvariantCulture))
                     ' Decimal accumulation keeps the x values exact, with no float drift across
                     ' many steps.
-                    CurrentLam += LStep
+                    currentX += LStep
                 Next
                 'Clean up the file
                 sOut.Close()
@@ -87,22 +86,20 @@ Partial Public Class PowderFileTypes
         Public Function FromFileToObject(ByVal Fname As String, _
                                          Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
             Dim sIn As IO.StreamReader
-            Dim yTempHolderForMultChannels() As Decimal
+            Dim xyValues() As Decimal
             Try
                 sIn = New StreamReader(Fname)
-                If Not CutStringIntoIntegers(sIn.ReadToEnd(), yTempHolderForMultChannels) Then
+                If Not CutStringIntoIntegers(sIn.ReadToEnd(), xyValues) Then
                     sIn.Close()
                     Return PowderError.SinCouldNotReadNextLineAsSingle
                 End If
-                Dim LS As Decimal = yTempHolderForMultChannels(2) - yTempHolderForMultChannels(0)
-                LStep = LS
-                LStart = yTempHolderForMultChannels(0)
-                LStop = yTempHolderForMultChannels(yTempHolderForMultChannels.GetUpperBound(0) - 1)
-                Dim cpd As Integer = yTempHolderForMultChannels.GetUpperBound(0)
-                ReDim Samples(cpd \ 2)
+                LStep = xyValues(2) - xyValues(0)
+                LStart = xyValues(0)
+                LStop = xyValues(xyValues.GetUpperBound(0) - 1)
+                ReDim Samples(xyValues.GetUpperBound(0) \ 2)
                 Dim ToIdx As Integer = 0
-                For i As Integer = 1 To yTempHolderForMultChannels.GetUpperBound(0) Step 2
-                    Samples(ToIdx) = yTempHolderForMultChannels(i)
+                For i As Integer = 1 To xyValues.GetUpperBound(0) Step 2
+                    Samples(ToIdx) = xyValues(i)
                     ToIdx += 1
                 Next
                 'Clean up the file
@@ -120,12 +117,12 @@ Partial Public Class PowderFileTypes
             Dim sOut As IO.StreamWriter = Nothing
             Try
                 sOut = New StreamWriter(Fname)
-                Dim CurrentLam As Decimal = LStart
+                Dim currentX As Decimal = LStart
                 For i As Integer = 0 To Samples.GetUpperBound(0)
                     ' This is the reverse of the CIN mapping: the value times ChannelA plus
                     ' ChannelB, written without rounding.
-                    sOut.WriteLine((CurrentLam * ChannelA + ChannelB).ToString(Globalization.CultureInfo.InvariantCulture) + ", " + Samples(i).ToString(Globalization.CultureInfo.InvariantCulture))
-                    CurrentLam += LStep
+                    sOut.WriteLine((currentX * ChannelA + ChannelB).ToString(Globalization.CultureInfo.InvariantCulture) + ", " + Samples(i).ToString(Globalization.CultureInfo.InvariantCulture))
+                    currentX += LStep
                 Next
                 'Clean up the file
                 sOut.Close()
@@ -155,14 +152,14 @@ Partial Public Class PowderFileTypes
                 sIn = New StreamReader(Fname)
                 ' The first line must hold start, step and stop in that order. Unlike CIN and EDX,
                 ' the step is read here, not derived.
-                Dim HoldInArray(2) As Decimal
-                If Not CutStringIntoIntegers(sIn.ReadLine(), HoldInArray) Then
+                Dim headerValues(2) As Decimal
+                If Not CutStringIntoIntegers(sIn.ReadLine(), headerValues) Then
                     sIn.Close()
                     Return PowderError.SinCouldNotReadNextLineAsSingle
                 End If
-                LStart = HoldInArray(0)
-                LStep = HoldInArray(1)
-                LStop = HoldInArray(2)
+                LStart = headerValues(0)
+                LStep = headerValues(1)
+                LStop = headerValues(2)
                 ' The file carries no wavelength data, so fixed defaults are set.
                 Alpha1 = 0.001F
                 Alpha2 = 0.0F
