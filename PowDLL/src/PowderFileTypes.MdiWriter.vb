@@ -32,7 +32,7 @@ Partial Public Class PowderFileTypes
                 For i = 0 To lastIndex
                     ReDim Preserve angles(i), originalAngles(i)
                     angles(i) = CDbl(angle) : originalAngles(i) = CDbl(angle)
-                    angle += CDec(saveStep)
+                    angle += saveStep
                     ReDim Preserve counts(i)
                     counts(i) = CDbl(Y(i))
                 Next
@@ -92,7 +92,7 @@ Partial Public Class PowderFileTypes
                                 For i = 0 To lastIndex
                                     angles(i) = 8.0478 * Math.Asin(1.2444 * Math.Sin(angles(i) / 8.0478 * DTR)) * RTD
                                 Next
-                                Alpha1 = 1.54051 : Alpha2 = 1.54433 : Ratio = 0.5
+                                Alpha1 = 1.54051 : Alpha2 = 1.54433 : Ratio = KaRatio
                             ElseIf iAnodeTypeTo = AnodeTypes.Cu1Ka Then
                                 For i = 0 To lastIndex
                                     angles(i) = 5.47657 * Math.Asin(1.2571 * Math.Sin(angles(i) / 5.47657 * DTR)) * RTD
@@ -104,7 +104,7 @@ Partial Public Class PowderFileTypes
                                 For i = 0 To lastIndex
                                     angles(i) = 8.0478 * Math.Asin(1.0702 * Math.Sin(angles(i) / 8.0478 * DTR)) * RTD
                                 Next
-                                Alpha1 = 1.54051 : Alpha2 = 1.54433 : Ratio = 0.5
+                                Alpha1 = 1.54051 : Alpha2 = 1.54433 : Ratio = KaRatio
                             ElseIf iAnodeTypeTo = AnodeTypes.Cu1Ka Then
                                 For i = 0 To lastIndex
                                     angles(i) = 5.47657 * Math.Asin(1.0802 * Math.Sin(angles(i) / 5.47657 * DTR)) * RTD
@@ -116,7 +116,7 @@ Partial Public Class PowderFileTypes
                                 For i = 0 To lastIndex
                                     angles(i) = 8.0478 * Math.Asin(0.4245 * Math.Sin(angles(i) / 8.0478 * DTR)) * RTD
                                 Next
-                                Alpha1 = 1.54051 : Alpha2 = 1.54433 : Ratio = 0.5
+                                Alpha1 = 1.54051 : Alpha2 = 1.54433 : Ratio = KaRatio
                             ElseIf iAnodeTypeTo = AnodeTypes.Cu1Ka Then
                                 For i = 0 To lastIndex
                                     angles(i) = 5.47657 * Math.Asin(0.4287 * Math.Sin(angles(i) / 5.47657 * DTR)) * RTD
@@ -133,7 +133,7 @@ Partial Public Class PowderFileTypes
                                 For i = 0 To lastIndex
                                     angles(i) = 8.0478 * Math.Asin((1 / CDbl(lAnodeTypeFromOther)) * Math.Sin(angles(i) / 8.0478 * DTR)) * RTD
                                 Next
-                                Alpha1 = 1.54051 : Alpha2 = 1.54433 : Ratio = 0.5
+                                Alpha1 = 1.54051 : Alpha2 = 1.54433 : Ratio = KaRatio
                             ElseIf iAnodeTypeTo = AnodeTypes.Cu1Ka Then
                                 For i = 0 To lastIndex
                                     angles(i) = 5.47657 * Math.Asin((1 / CDbl(lAnodeTypeFromOther)) * Math.Sin(angles(i) / 5.47657 * DTR)) * RTD
@@ -164,7 +164,7 @@ Partial Public Class PowderFileTypes
                     For i = 0 To gaps.Length - 1
                         sum += gaps(i)
                     Next
-                    LStep = CDec(sum / gaps.Length)
+                    LStep = sum / gaps.Length
                     Dim gridAngles() As Double = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), iNew)
                     Dim gridCounts() As Double = dataLib.CSplineAFunc(angles, counts, lastIndex + 1, gridAngles, iNew)
                     ' From here on the pattern has the iNew points of the new grid.
@@ -192,12 +192,12 @@ Partial Public Class PowderFileTypes
                         If CPS2COUNTS Then Y(i) = CDec(CDbl(Y(i)) * TimePerStep)
                     Next
                 End If
-                fs.WriteLine("" & Format(FileDateTime, "") & "")
+                fs.WriteLine(Format(FileDateTime, ""))
                 Dim pointCount As Integer = Y.Length
                 ' The header uses LStart, LStep, LStop and Alpha1 after any resampling or anode
                 ' change, followed by the point count.
                 fs.WriteLine(FormHeader(120, 1, LStart) & FormHeader(121, 1, LStep) & _
-                "<1037%" & ControlChars.CrLf & CStr(Alpha1) & "" & Format(Alpha1, "") & "%" & FormHeader(120, 1, LStop) & _
+                "<1037%" & ControlChars.CrLf & CStr(Alpha1) & Format(Alpha1, "") & "%" & FormHeader(120, 1, LStop) & _
                 FormHeader(135, 1, CDec(pointCount)))
                 ' Each data line holds up to 13 values. For example, 30 points give lines of 13,
                 ' 13 and 4. When the count is a multiple of 13, a final empty line is written.
@@ -206,7 +206,7 @@ Partial Public Class PowderFileTypes
                 Do Until done
                     For i1 = 0 To 12
                         If j > imax Then done = CBool(1) : Exit For
-                        dataLine += FormHeader(61, 1, CDec(Y(j)))
+                        dataLine += FormHeader(61, 1, Y(j))
                         j += 1
                     Next
                     fs.WriteLine(dataLine)
