@@ -16,17 +16,17 @@ Partial Public Class PowderFileTypes
         Public Function FromObjectToFile(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
             Dim X() As Double
             Dim y() As Double
-            Dim Xad() As Double
-            Dim kk As Integer
-            Dim g() As Double
-            Dim h() As Double
+            Dim originalAngles() As Double
+            Dim gridCount As Integer
+            Dim oldFactor() As Double
+            Dim newFactor() As Double
 
             SetValues(Alpha1, Alpha2, Ratio, DefaultAlpha1, DefaultAlpha2, DefaultRatio)
 
             Dim objWriter As System.IO.StreamWriter = Nothing
             Try
                 objWriter = New System.IO.StreamWriter(Fname)
-                Dim ltemp As Decimal
+                Dim angle As Decimal
                 ' The original start, stop and step are kept so Transform can fall back to them
                 ' when xmin, xmax or DeltaX is not positive.
                 Dim lstartT = LStart
@@ -37,25 +37,25 @@ Partial Public Class PowderFileTypes
                 Dim Nmax As Integer = UBound(Me.Y)
                 ' The angle is built up as a Decimal, so repeated steps do not drift. For example,
                 ' start 10 and step 0.02 give exactly 10, 10.02 and 10.04.
-                ltemp = lstartT
+                angle = lstartT
 
-                Dim xi() As Double
-                Dim xTemp() As Double
-                Dim CheckLine As String
-                Dim aborted As Boolean
+                Dim gridAngles() As Double
+                Dim gridCounts() As Double
+                Dim outputLine As String
+                Dim done As Boolean
                 Dim Nmaxt As Integer
                 Dim j As Integer
                 Dim k As Integer
 
                 For i = 0 To Nmax
                     ReDim Preserve X(i)
-                    ' Xad keeps the angles from before the anode change. The polarization
+                    ' originalAngles keeps the angles from before the anode change. The polarization
                     ' correction later uses them as the source angles even after X has been
                     ' converted.
-                    ReDim Preserve Xad(i)
-                    X(i) = CDbl(ltemp)
-                    Xad(i) = CDbl(ltemp)
-                    ltemp = ltemp + LStep
+                    ReDim Preserve originalAngles(i)
+                    X(i) = CDbl(angle)
+                    originalAngles(i) = CDbl(angle)
+                    angle = angle + LStep
                     ReDim Preserve y(i)
                     y(i) = CDbl(Me.Y(i))
 
@@ -78,39 +78,39 @@ Partial Public Class PowderFileTypes
                     Else
                         LStep = lstepT
                     End If
-                    ' kk is used afterwards as the number of grid points in xi and xTemp.
-                    xi = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), kk)
-                    xTemp = dataLib.CSplineAFunc(X, y, Nmax + 1, xi, kk)
+                    ' gridCount is used afterwards as the number of grid points in gridAngles and gridCounts.
+                    gridAngles = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), gridCount)
+                    gridCounts = dataLib.CSplineAFunc(X, y, Nmax + 1, gridAngles, gridCount)
 
-                    For i = 0 To kk - 1
+                    For i = 0 To gridCount - 1
                         If itype = 1 Then
-                            xTemp(i) = Sqrt(xTemp(i))
+                            gridCounts(i) = Sqrt(gridCounts(i))
                         ElseIf itype = 2 Then
-                            xTemp(i) = Log10(xTemp(i))
+                            gridCounts(i) = Log10(gridCounts(i))
                         Else
-                            xTemp(i) = xTemp(i)
+                            gridCounts(i) = gridCounts(i)
                         End If
                     Next
 
                     ' X is replaced by the new grid, so the anode block and the header see the
                     ' resampled angles.
-                    ReDim X(kk - 1)
-                    For i = 0 To kk - 1
-                        X(i) = xi(i)
+                    ReDim X(gridCount - 1)
+                    For i = 0 To gridCount - 1
+                        X(i) = gridAngles(i)
                     Next
-                    ReDim Me.Y(kk - 1)
-                    For i = 0 To kk - 1
-                        Me.Y(i) = CDec(xTemp(i))
+                    ReDim Me.Y(gridCount - 1)
+                    For i = 0 To gridCount - 1
+                        Me.Y(i) = CDec(gridCounts(i))
                     Next
                     ' The anode change below starts from the resampled pattern.
-                    Nmax = kk - 1
-                    y = xTemp
-                    Xad = xi
+                    Nmax = gridCount - 1
+                    y = gridCounts
+                    originalAngles = gridAngles
                 End If
                 ' If the pair of anodes has no branch below, X stays unchanged. The step is still
                 ' recomputed and the data still rebinned.
                 If iAnodeTypeFrom <> iAnodeTypeTo And DoChangeAnode = True Then
-                    Dim tempA() As Decimal
+                    Dim gaps() As Decimal
                     Dim sum As Decimal
                     Select Case iAnodeTypeFrom
                         Case AnodeSubType.Cu
@@ -214,45 +214,45 @@ Partial Public Class PowderFileTypes
                     ' not linear in 2θ.
                     LStart = X(0)
                     LStop = X(Nmax)
-                    ReDim tempA(Nmax)
-                    ' tempA(i) holds the gap before point i, and tempA(0) stays 0.
+                    ReDim gaps(Nmax)
+                    ' gaps(i) holds the gap before point i, and gaps(0) stays 0.
                     For i = Nmax To 1 Step -1
-                        tempA(i) = X(i) - X(i - 1)
+                        gaps(i) = X(i) - X(i - 1)
                     Next
                     ' These lines shift left by one and then trim, which drops the zero and keeps
                     ' all Nmax gaps.
-                    For i = 1 To UBound(tempA)
-                        tempA(i - 1) = tempA(i)
+                    For i = 1 To UBound(gaps)
+                        gaps(i - 1) = gaps(i)
                     Next
                     ' With a single point, the later division throws, and the function returns 0.
-                    ReDim Preserve tempA(UBound(tempA) - 1)
+                    ReDim Preserve gaps(UBound(gaps) - 1)
 
                     sum = 0
-                    For i = 0 To tempA.Length - 1
-                        sum += tempA(i)
+                    For i = 0 To gaps.Length - 1
+                        sum += gaps(i)
                     Next
                     ' The new step is the mean of the gaps. For example, gaps of 0.021
                     ' and 0.023 give a step of 0.022.
-                    LStep = Decimal.Divide(sum, tempA.Length)
-                    xi = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), kk)
-                    xTemp = dataLib.CSplineAFunc(X, y, Nmax + 1, xi, kk)
-                    ' From here on the pattern has the kk points of the new grid.
-                    Nmax = kk - 1
+                    LStep = Decimal.Divide(sum, gaps.Length)
+                    gridAngles = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), gridCount)
+                    gridCounts = dataLib.CSplineAFunc(X, y, Nmax + 1, gridAngles, gridCount)
+                    ' From here on the pattern has the gridCount points of the new grid.
+                    Nmax = gridCount - 1
                     ' Each intensity is scaled by the factor at its new angle over the factor at
-                    ' its original angle Xad(i).
+                    ' its original angle originalAngles(i).
                     If LPCorrection = True Then
                         For i = 0 To Nmax
-                            ReDim Preserve g(i)
-                            ReDim Preserve h(i)
-                            g(i) = (1.0 + Cos(Xad(i) * PI / 180) ^ 2) / Sin(Xad(i) * 2 * PI / 360) / Sin(Xad(i) * PI / 360)
-                            h(i) = (1.0 + Cos(xi(i) * PI / 180) ^ 2) / Sin(xi(i) * 2 * PI / 360) / Sin(xi(i) * PI / 360)
-                            xTemp(i) = xTemp(i) * (h(i) / g(i))
+                            ReDim Preserve oldFactor(i)
+                            ReDim Preserve newFactor(i)
+                            oldFactor(i) = (1.0 + Cos(originalAngles(i) * PI / 180) ^ 2) / Sin(originalAngles(i) * 2 * PI / 360) / Sin(originalAngles(i) * PI / 360)
+                            newFactor(i) = (1.0 + Cos(gridAngles(i) * PI / 180) ^ 2) / Sin(gridAngles(i) * 2 * PI / 360) / Sin(gridAngles(i) * PI / 360)
+                            gridCounts(i) = gridCounts(i) * (newFactor(i) / oldFactor(i))
                         Next
                     End If
 
                     ReDim Me.Y(Nmax)
                     For i = 0 To Nmax
-                        Me.Y(i) = CDec(xTemp(i))
+                        Me.Y(i) = CDec(gridCounts(i))
                     Next
                 End If
                 ' A zero TimePerStep skips both conversions, which avoids a division by zero. If
@@ -268,47 +268,47 @@ Partial Public Class PowderFileTypes
                         End If
                     Next
                 End If
-                CheckLine = "X"
+                outputLine = "X"
                 ' 999 marks an unset radius or step time. The header then omits the radius and
                 ' uses the default text for the step time.
                 If DefaultGoniometerRadius <> 999 Then
-                    CheckLine = CheckLine & mgr.getstring(24100) & CStr(DefaultGoniometerRadius) & ""
+                    outputLine = outputLine & mgr.getstring(24100) & CStr(DefaultGoniometerRadius) & ""
                 Else
-                    CheckLine = CheckLine & ""
+                    outputLine = outputLine & ""
                 End If
-                CheckLine = CheckLine & mgr.getstring(24102) & Format(FileDateTime, "") & _
+                outputLine = outputLine & mgr.getstring(24102) & Format(FileDateTime, "") & _
                     ";Scan Mode      189    (Coupled TwoTheta/Theta)" & Format(Alpha1, "") & _
                     mgr.getstring(24106) & Format(Alpha2, "") & _
                     mgr.getstring(24107) & Format(Ratio, "") & _
                     mgr.getstring(24108) & Str(Alpha1) & mgr.getstring(24109)
                 If DefaultCommonStepTime <> 999 Then
-                    CheckLine = CheckLine & mgr.getstring(24110) & CStr(DefaultCommonStepTime) & ""
+                    outputLine = outputLine & mgr.getstring(24110) & CStr(DefaultCommonStepTime) & ""
                 Else
-                    CheckLine = CheckLine & mgr.getstring(24111)
+                    outputLine = outputLine & mgr.getstring(24111)
                 End If
-                CheckLine = CheckLine & ";Start Theta    7" & Format(LStart, "") & _
+                outputLine = outputLine & ";Start Theta    7" & Format(LStart, "") & _
                     ";Stepsize       " & Format(LStep, "") & _
                     ";Start Angle    6" & Format(LStart / 2, "") & _
                     ";Start Angle 2Theta    " & Format(LStart, "") & ""
-                objWriter.WriteLine(CheckLine)
-                CheckLine = ""
-                aborted = False
+                objWriter.WriteLine(outputLine)
+                outputLine = ""
+                done = False
                 ' One intensity is written per line because the inner loop runs once. When j
                 ' passes the last index, one empty line is still written, so the file ends with a
                 ' blank line.
                 Nmaxt = UBound(Me.Y)
                 j = 0
-                Do While Not aborted
+                Do While Not done
                     For k = 0 To 0
                         If j > Nmaxt Then
-                            aborted = True
+                            done = True
                             Exit For
                         End If
-                        CheckLine = CheckLine & FormHeader(12, 2, Me.Y(j))
+                        outputLine = outputLine & FormHeader(12, 2, Me.Y(j))
                         j += 1
                     Next
-                    objWriter.WriteLine(CheckLine & "")
-                    CheckLine = ""
+                    objWriter.WriteLine(outputLine & "")
+                    outputLine = ""
                 Loop
                 objWriter.Close()
                 ' Both defaults return to the unset marker only after a successful write, so the
