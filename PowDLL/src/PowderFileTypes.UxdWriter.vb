@@ -119,13 +119,13 @@ Partial Public Class PowderFileTypes
                                     ' Each branch maps 2θ through the arcsine of a scaled sin θ.
                                     ' Where the scaled value exceeds 1, Math.Asin returns NaN for
                                     ' that point.
-                                    X(i) = 44.213 * Asin(44.513 * Sin(X(i) / 2 * (PI / 180))) * (180 / PI)
+                                    X(i) = 44.213 * Asin(44.513 * Sin(X(i) / 2 * DTR)) * RTD
                                 Next
                                 Alpha1 = 0.38
                                 Alpha2 = 0.38
                             ElseIf iAnodeTypeTo = AnodeSubType.Mo Then
                                 For i = 0 To Nmax 'assume a constant background and no attenuation
-                                    X(i) = 22.703 * Asin(22.845 * Sin(X(i) / 2 * (PI / 180))) * (180 / PI)
+                                    X(i) = 22.703 * Asin(22.845 * Sin(X(i) / 2 * DTR)) * RTD
                                 Next
                                 Alpha1 = 0.711
                                 Alpha2 = 0.711
@@ -134,14 +134,14 @@ Partial Public Class PowderFileTypes
 
                             If iAnodeTypeTo = AnodeSubType.Cu Then
                                 For i = 0 To Nmax 'assume a constant background and no attenuation
-                                    X(i) = 23.354 * Asin(23.176 * Sin(X(i) / 2 * (PI / 180))) * (180 / PI)
+                                    X(i) = 23.354 * Asin(23.176 * Sin(X(i) / 2 * DTR)) * RTD
                                 Next
                                 Alpha1 = 1.54051
                                 Alpha2 = 1.54433
-                                Ratio = 0.5
+                                Ratio = KaRatio
                             ElseIf iAnodeTypeTo = AnodeSubType.Co Then
                                 For i = 0 To Nmax 'assume a constant background and no attenuation
-                                    X(i) = 25.511 * Asin(25.561 * Sin(X(i) / 2 * (PI / 180))) * (180 / PI)
+                                    X(i) = 25.511 * Asin(25.561 * Sin(X(i) / 2 * DTR)) * RTD
                                 Next
                                 Alpha1 = 1.79285
                                 Alpha2 = 1.79678
@@ -150,14 +150,14 @@ Partial Public Class PowderFileTypes
 
                             If iAnodeTypeTo = AnodeSubType.Cu Then
                                 For i = 0 To Nmax 'assume a constant background and no attenuation
-                                    X(i) = 26.854 * Asin(26.658 * Sin(X(i) / 2 * (PI / 180))) * (180 / PI)
+                                    X(i) = 26.854 * Asin(26.658 * Sin(X(i) / 2 * DTR)) * RTD
                                 Next
                                 Alpha1 = 1.54051
                                 Alpha2 = 1.54433
-                                Ratio = 0.5
+                                Ratio = KaRatio
                             ElseIf iAnodeTypeTo = AnodeSubType.Ag Then
                                 For i = 0 To Nmax 'assume a constant background and no attenuation
-                                    X(i) = 51.147 * Asin(51.862 * Sin(X(i) / 2 * (PI / 180))) * (180 / PI)
+                                    X(i) = 51.147 * Asin(51.862 * Sin(X(i) / 2 * DTR)) * RTD
                                 Next
                                 Alpha1 = 0.38
                                 Alpha2 = 0.38
@@ -166,20 +166,20 @@ Partial Public Class PowderFileTypes
 
                             If iAnodeTypeTo = AnodeSubType.Cu Then
                                 For i = 0 To Nmax 'assume a constant background and no attenuation
-                                    X(i) = 60.368 * Asin(59.29 * Sin(X(i) / 2 * (PI / 180))) * (180 / PI)
+                                    X(i) = 60.368 * Asin(59.29 * Sin(X(i) / 2 * DTR)) * RTD
                                 Next
                                 Alpha1 = 1.54051
                                 Alpha2 = 1.54433
-                                Ratio = 0.5
+                                Ratio = KaRatio
                             ElseIf iAnodeTypeTo = AnodeSubType.Co Then
                                 For i = 0 To Nmax 'assume a constant background and no attenuation
-                                    X(i) = 40.753 * Asin(40.814 * Sin(X(i) / 2 * (PI / 180))) * (180 / PI)
+                                    X(i) = 40.753 * Asin(40.814 * Sin(X(i) / 2 * DTR)) * RTD
                                 Next
                                 Alpha1 = 1.79285
                                 Alpha2 = 1.79678
                             ElseIf iAnodeTypeTo = AnodeSubType.Mo Then
                                 For i = 0 To Nmax 'assume a constant background and no attenuation
-                                    X(i) = 2 * Asin(1.2705 * Sin(X(i) / 2 * (PI / 180))) * (180 / PI)
+                                    X(i) = 2 * Asin(1.2705 * Sin(X(i) / 2 * DTR)) * RTD
                                 Next
                                 Alpha1 = 0.711
                                 Alpha2 = 0.711
@@ -190,20 +190,20 @@ Partial Public Class PowderFileTypes
                                 For i = 0 To Nmax 'assume a constant background and no attenuation
                                     ' lAnodeTypeFromOther divides the sine term. A zero value
                                     ' makes the argument infinite and the angle NaN.
-                                    X(i) = 45.602 * Asin(22.95 / CDbl(lAnodeTypeFromOther) * Sin(X(i) / 2 * (PI / 180))) * (180 / PI) 'for the 114.7mm rad
+                                    X(i) = 45.602 * Asin(22.95 / CDbl(lAnodeTypeFromOther) * Sin(X(i) / 2 * DTR)) * RTD 'for the 114.7mm rad
                                 Next
                                 Alpha1 = 1.54433
                                 Alpha2 = 1.54433
-                                Ratio = 0.5
+                                Ratio = KaRatio
                             ElseIf iAnodeTypeTo = AnodeSubType.Co Then
                                 For i = 0 To Nmax 'assume a constant background and no attenuation
-                                    X(i) = 29.502 * Asin(14.85 / CDbl(lAnodeTypeFromOther) * Sin(X(i) / 2 * (PI / 180))) * (180 / PI) 'for the 114.7mm rad
+                                    X(i) = 29.502 * Asin(14.85 / CDbl(lAnodeTypeFromOther) * Sin(X(i) / 2 * DTR)) * RTD 'for the 114.7mm rad
                                 Next
                                 Alpha1 = 1.79285
                                 Alpha2 = 1.79285
                             ElseIf iAnodeTypeTo = AnodeSubType.Mo Then
                                 For i = 0 To Nmax 'assume a constant background and no attenuation
-                                    X(i) = 2 * Asin(0.7107 / CDbl(lAnodeTypeFromOther) * Sin(X(i) / 2 * (PI / 180))) * (180 / PI)
+                                    X(i) = 2 * Asin(0.7107 / CDbl(lAnodeTypeFromOther) * Sin(X(i) / 2 * DTR)) * RTD
                                 Next
                                 Alpha1 = 0.711
                                 Alpha2 = 0.711
@@ -272,7 +272,7 @@ Partial Public Class PowderFileTypes
                 ' 999 marks an unset radius or step time. The header then omits the radius and
                 ' uses the default text for the step time.
                 If DefaultGoniometerRadius <> 999 Then
-                    outputLine = outputLine & mgr.getstring(24100) & CStr(DefaultGoniometerRadius) & ""
+                    outputLine = outputLine & mgr.getstring(24100) & CStr(DefaultGoniometerRadius)
                 Else
                     outputLine = outputLine & ""
                 End If
@@ -282,14 +282,14 @@ Partial Public Class PowderFileTypes
                     mgr.getstring(24107) & Format(Ratio, "") & _
                     mgr.getstring(24108) & Str(Alpha1) & mgr.getstring(24109)
                 If DefaultCommonStepTime <> 999 Then
-                    outputLine = outputLine & mgr.getstring(24110) & CStr(DefaultCommonStepTime) & ""
+                    outputLine = outputLine & mgr.getstring(24110) & CStr(DefaultCommonStepTime)
                 Else
                     outputLine = outputLine & mgr.getstring(24111)
                 End If
                 outputLine = outputLine & ";Start Theta    7" & Format(LStart, "") & _
                     ";Stepsize       " & Format(LStep, "") & _
                     ";Start Angle    6" & Format(LStart / 2, "") & _
-                    ";Start Angle 2Theta    " & Format(LStart, "") & ""
+                    ";Start Angle 2Theta    " & Format(LStart, "")
                 objWriter.WriteLine(outputLine)
                 outputLine = ""
                 done = False
@@ -307,7 +307,7 @@ Partial Public Class PowderFileTypes
                         outputLine = outputLine & FormHeader(12, 2, Me.Y(j))
                         j += 1
                     Next
-                    objWriter.WriteLine(outputLine & "")
+                    objWriter.WriteLine(outputLine)
                     outputLine = ""
                 Loop
                 objWriter.Close()
