@@ -22,18 +22,18 @@ Partial Public Class PowderFileTypes
             Dim sr As System.IO.StreamReader
             Try
                 sr = System.IO.File.OpenText(Fname)
-                Dim FileBuf1 As String = String.Empty
-                Dim FileBuf2 As String = String.Empty
-                Dim S1 As String = String.Empty
+                Dim line As String = String.Empty
+                Dim header As String = String.Empty
+                Dim marker As String = String.Empty
 
-                FileBuf1 = sr.ReadLine
+                line = sr.ReadLine
                 'Searches for Block 1 data: 
-                Do Until FileBuf1 = "DATASTART" OrElse FileBuf1 Is Nothing
+                Do Until line = "DATASTART" OrElse line Is Nothing
                     ' Header lines are joined with no separator, so each key below is found in one
                     ' string and its value ends at the next "_" or space.
-                    FileBuf2 &= FileBuf1
-                    FileBuf1 = sr.ReadLine
-                    If FileBuf1 = "_2_ANGLE_CORRECTED=YES_" Then
+                    header &= line
+                    line = sr.ReadLine
+                    If line = "_2_ANGLE_CORRECTED=YES_" Then
                         Datablocks = True
                         Exit Do
                     End If
@@ -41,39 +41,39 @@ Partial Public Class PowderFileTypes
 
                 If Datablocks Then
                     'Searches for Block 2 data:
-                    S1 = "DATASTART"
-                    Do Until FileBuf1 = S1 OrElse FileBuf1 Is Nothing
-                        FileBuf2 &= FileBuf1
-                        FileBuf1 = sr.ReadLine
+                    marker = "DATASTART"
+                    Do Until line = marker OrElse line Is Nothing
+                        header &= line
+                        line = sr.ReadLine
                     Loop
                 End If
 
-                LStep = ReturnFirstValueFromString_UXD(FileBuf2, "_DELTA=", "_")
-                LStart = ReturnFirstValueFromString_UXD(FileBuf2, "_START=", " ")
-                Alpha1 = CSng(ReturnFirstValueFromString_UXD(FileBuf2, "_ALPHA1=", " "))
-                Alpha2 = CSng(ReturnFirstValueFromString_UXD(FileBuf2, "_ALPHA2=", " "))
-                Ratio = CSng(ReturnFirstValueFromString_UXD(FileBuf2, "_RATIO=", " "))
+                LStep = ReturnFirstValueFromString_UXD(header, "_DELTA=", "_")
+                LStart = ReturnFirstValueFromString_UXD(header, "_START=", " ")
+                Alpha1 = CSng(ReturnFirstValueFromString_UXD(header, "_ALPHA1=", " "))
+                Alpha2 = CSng(ReturnFirstValueFromString_UXD(header, "_ALPHA2=", " "))
+                Ratio = CSng(ReturnFirstValueFromString_UXD(header, "_RATIO=", " "))
 
                 Do While sr.Peek <> -1
                     ' The scan starts at the line that begins with the start angle to two
                     ' decimals, e.g. 10.5 matches "10.50*". The line after it holds the values.
                     If sr.ReadLine Like LStart.ToString("0.00") & "*" Then
-                        FileBuf1 = sr.ReadLine
+                        line = sr.ReadLine
                         Exit Do
                     End If
                 Loop
                 If Datablocks Then
-                    FileBuf1 = Replace(FileBuf1, ",", ".")
-                    FileBuf1 = Replace(FileBuf1, "  ", " ")
+                    line = Replace(line, ",", ".")
+                    line = Replace(line, "  ", " ")
                 End If
 
                 ' This parse only checks the line. Y is rebuilt below.
-                If Not CutStringIntoIntegers(FileBuf1, Y) Then
+                If Not CutStringIntoIntegers(line, Y) Then
                     sr.Close()
                     Return 26
                 End If
                 Dim l() As Decimal
-                CutStringIntoIntegers(FileBuf1, l)
+                CutStringIntoIntegers(line, l)
                 Dim i, k As Integer
                 ' Keeps every tenth value from index 10. With UBound(l) = 35 it copies l(10),
                 ' l(20) and l(30) into Y(0) to Y(2).
