@@ -13,51 +13,51 @@ Partial Public Class PowderFileTypes
 
                 ' Decimal keeps repeated step additions exact, so 0.02 added a thousand times
                 ' lands on the decimal grid with no binary drift.
-                Dim St, St0, E, Step1 As Decimal
-                St0 = LStart : E = LStop : Step1 = LStep
+                Dim angle, saveStart, saveStop, saveStep As Decimal
+                saveStart = LStart : saveStop = LStop : saveStep = LStep
 
 
                 ' N is the last index, not the count.
                 Dim N As Integer = Y.Length - 1
                 Dim i As Integer
-                St = St0
-                Dim X(), X0(), XE() As Double
+                angle = saveStart
+                Dim X(), counts(), originalAngles() As Double
                 For i = 0 To N
                     ReDim Preserve X(i)
-                    ' XE keeps the original angles after X is converted, because the correction
+                    ' originalAngles keeps the original angles after X is converted, because the correction
                     ' step needs both.
-                    ReDim Preserve XE(i)
-                    X(i) = St
-                    XE(i) = St
-                    St = St + Step1
-                    ReDim Preserve X0(i)
-                    X0(i) = Y(i)
+                    ReDim Preserve originalAngles(i)
+                    X(i) = angle
+                    originalAngles(i) = angle
+                    angle = angle + saveStep
+                    ReDim Preserve counts(i)
+                    counts(i) = Y(i)
                 Next i
-                Dim XN(), X01() As Double
-                Dim N2 As Integer
+                Dim gridAngles(), gridCounts() As Double
+                Dim gridCount As Integer
                 If (Transform) Then
                     ' Any value at or below -360 means "not set", so the stored range and step are
                     ' kept.
-                    If (xmin > -360) Then LStart = xmin Else LStart = St0
-                    If (xmax > -360) Then LStop = xmax Else LStop = E
-                    If (DeltaX > 0) Then LStep = DeltaX Else LStep = Step1
-                    XN = dataLib.createX0data(LStart, LStop, LStep, N2)
-                    X01 = dataLib.CSplineAFunc(X, X0, N + 1, XN, N2)
-                    For i = 0 To N2 - 1
+                    If (xmin > -360) Then LStart = xmin Else LStart = saveStart
+                    If (xmax > -360) Then LStop = xmax Else LStop = saveStop
+                    If (DeltaX > 0) Then LStep = DeltaX Else LStep = saveStep
+                    gridAngles = dataLib.createX0data(LStart, LStop, LStep, gridCount)
+                    gridCounts = dataLib.CSplineAFunc(X, counts, N + 1, gridAngles, gridCount)
+                    For i = 0 To gridCount - 1
                         If itype = 1 Then
                             ' Sqrt of a negative value gives NaN, and Log10 gives -Infinity at 0
                             ' and NaN below it.
-                            X01(i) = Sqrt(X01(i))
+                            gridCounts(i) = Sqrt(gridCounts(i))
                         ElseIf itype = 2 Then
-                            X01(i) = Log10(X01(i))
+                            gridCounts(i) = Log10(gridCounts(i))
                         Else
-                            X01(i) = X01(i)
+                            gridCounts(i) = gridCounts(i)
                         End If
                     Next i
-                    ReDim X(N2 - 1) : For i = 0 To N2 - 1 : X(i) = XN(i) : Next i
-                    ReDim Y(N2 - 1) : For i = 0 To N2 - 1 : Y(i) = X01(i) : Next i
+                    ReDim X(gridCount - 1) : For i = 0 To gridCount - 1 : X(i) = gridAngles(i) : Next i
+                    ReDim Y(gridCount - 1) : For i = 0 To gridCount - 1 : Y(i) = gridCounts(i) : Next i
                     ' The anode change below starts from the resampled pattern.
-                    N = N2 - 1 : X0 = X01 : XE = XN
+                    N = gridCount - 1 : counts = gridCounts : originalAngles = gridAngles
                 End If
                 ' Pairs not listed below leave X unchanged, but the step is still recomputed and
                 ' the data still regridded.
@@ -145,55 +145,55 @@ Partial Public Class PowderFileTypes
                     End Select
                     LStart = X(0)
                     LStop = X(N)
-                    Dim St2(), E2 As Decimal
-                    ReDim St2(N + 1)
+                    Dim gaps(), gapSum As Decimal
+                    ReDim gaps(N + 1)
                     ' Asin is nonlinear, so the converted angles are no longer evenly spaced and
-                    ' the step is recomputed as the mean spacing. St2 takes the N differences at
+                    ' the step is recomputed as the mean spacing. gaps takes the N differences at
                     ' 1..N, is shifted down to 0..N-1 and trimmed. The sum telescopes to (X(N) -
                     ' X(0)) / N; angles 10, 20, 30, 41 give 31 / 3 = 10.333.
                     For i = N To 1 Step -1
-                        St2(i) = X(i) - X(i - 1)
+                        gaps(i) = X(i) - X(i - 1)
                     Next i
-                    For i = 1 To UBound(St2)
-                        St2(i - 1) = St2(i)
+                    For i = 1 To UBound(gaps)
+                        gaps(i - 1) = gaps(i)
                     Next i
-                    ReDim Preserve St2(UBound(St2) - 2)
-                    E2 = 0
-                    For i = 0 To St2.Length - 1
-                        E2 = E2 + St2(i)
+                    ReDim Preserve gaps(UBound(gaps) - 2)
+                    gapSum = 0
+                    For i = 0 To gaps.Length - 1
+                        gapSum = gapSum + gaps(i)
                     Next i
-                    LStep = E2 / St2.Length
-                    XN = dataLib.createX0data(LStart, LStop, LStep, N2)
-                    X01 = dataLib.CSplineAFunc(X, X0, N + 1, XN, N2)
-                    ' From here on the pattern has the N2 points of the new grid.
-                    N = N2 - 1
+                    LStep = gapSum / gaps.Length
+                    gridAngles = dataLib.createX0data(LStart, LStop, LStep, gridCount)
+                    gridCounts = dataLib.CSplineAFunc(X, counts, N + 1, gridAngles, gridCount)
+                    ' From here on the pattern has the gridCount points of the new grid.
+                    N = gridCount - 1
 
                     If LPCorrection Then
-                        Dim CorrectionOriginal(), Correctiontemp() As Double
+                        Dim CorrectionOriginal(), CorrectionNew() As Double
                         For i = 0 To N
                             ReDim Preserve CorrectionOriginal(i)
-                            ReDim Preserve Correctiontemp(i)
-                            ' The factor is evaluated at the original angle XE(i) and at the new
-                            ' grid angle XN(i), and each intensity is scaled by new over original.
+                            ReDim Preserve CorrectionNew(i)
+                            ' The factor is evaluated at the original angle originalAngles(i) and at the new
+                            ' grid angle gridAngles(i), and each intensity is scaled by new over original.
                             ' At 0 or 180 degrees a sine in the denominator is zero.
-                            CorrectionOriginal(i) = (1 + Cos(XE(i) * Math.PI / 180) ^ 2) / Sin(XE(i) * 2 * Math.PI / 180) / Sin(XE(i) * Math.PI / 180)
-                            Correctiontemp(i) = (1 + Cos(XN(i) * Math.PI / 180) ^ 2) / Sin(XN(i) * 2 * Math.PI / 180) / Sin(XN(i) * Math.PI / 180)
-                            X01(i) = X01(i) * (Correctiontemp(i) / CorrectionOriginal(i))
+                            CorrectionOriginal(i) = (1 + Cos(originalAngles(i) * Math.PI / 180) ^ 2) / Sin(originalAngles(i) * 2 * Math.PI / 180) / Sin(originalAngles(i) * Math.PI / 180)
+                            CorrectionNew(i) = (1 + Cos(gridAngles(i) * Math.PI / 180) ^ 2) / Sin(gridAngles(i) * 2 * Math.PI / 180) / Sin(gridAngles(i) * Math.PI / 180)
+                            gridCounts(i) = gridCounts(i) * (CorrectionNew(i) / CorrectionOriginal(i))
                         Next i
                     End If
                     ' Y takes the N + 1 points of the new grid.
                     ReDim Y(N)
                     For i = 0 To N
-                        Y(i) = X01(i)
+                        Y(i) = gridCounts(i)
                     Next i
                 End If
 
                 ' A zero TimePerStep skips the scaling rather than dividing by zero. If both flags
                 ' are set the value is divided and then multiplied back.
                 If TimePerStep <> 0 Then
-                    Dim le1o As Integer = Y.Length - 1
+                    Dim lastIndex As Integer = Y.Length - 1
                     Dim j As Integer
-                    For j = 0 To le1o
+                    For j = 0 To lastIndex
                         If COUNTS2CPS Then
                             Y(j) = CDbl(Y(j)) / TimePerStep
                         End If
@@ -203,47 +203,47 @@ Partial Public Class PowderFileTypes
                     Next j
                 End If
 
-                Dim IN0 As Integer = Y.Length
-                ' Integer ceiling of IN0 / 8, the number of data lines written below, so 161
+                Dim pointCount As Integer = Y.Length
+                ' Integer ceiling of pointCount / 8, the number of data lines written below, so 161
                 ' points give 21.
-                Dim NumerLini As Integer = CInt(Int(IN0 / 8))
-                If IN0 > NumerLini * 8 Then
-                    NumerLini = NumerLini + 1
+                Dim lineCount As Integer = CInt(Int(pointCount / 8))
+                If pointCount > lineCount * 8 Then
+                    lineCount = lineCount + 1
                 End If
                 sw.WriteLine(Chr(12))
                 ' Start and step are written times 100 with two decimals. Start 10 and step 0.02
                 ' give "1000.00" and "2.00".
-                sw.WriteLine("BANK" + vbTab + "1" + vbTab + CStr(IN0) + vbTab + CStr(NumerLini) + vbTab + "TYPE" + vbTab + "NCHAN= " + Format(LStart * 100, "0.00") + vbTab + Format(LStep * 100, "0.00") + vbTab + "STD")
+                sw.WriteLine("BANK" + vbTab + "1" + vbTab + CStr(pointCount) + vbTab + CStr(lineCount) + vbTab + "TYPE" + vbTab + "NCHAN= " + Format(LStart * 100, "0.00") + vbTab + Format(LStep * 100, "0.00") + vbTab + "STD")
 
-                Dim letme As Boolean = False
+                Dim done As Boolean = False
                 Dim maxel As Integer = UBound(Y)
                 Dim i1, i2, i3 As Integer
                 i2 = 0
-                Dim S1 As String = String.Empty
-                Do Until letme = True
+                Dim dataLine As String = String.Empty
+                Do Until done = True
                     i1 = 0
                     ' Eight values go on each line, and i1 counts those already on the current
                     ' line.
                     Do
                         If i2 > maxel Then
-                            letme = True 'konec
+                            done = True 'konec
                             Exit Do
                         End If
-                        S1 = S1 + FormHeader(12, 1, Y(i2))
+                        dataLine = dataLine + FormHeader(12, 1, Y(i2))
                         i2 = i2 + 1
                         i1 = i1 + 1
                     Loop While i1 <= 7
                     If i2 > maxel Then
-                        sw.Write(S1)
+                        sw.Write(dataLine)
                         ' The line with the last value is padded with 9 - i1 tabs.
                         For i3 = 1 To (8 - (i1 * 1 - 1))
                             sw.Write(vbTab)
                         Next i3
                         sw.Write(vbCrLf)
-                        letme = True
+                        done = True
                     Else
-                        sw.Write(S1 + vbCrLf)
-                        S1 = ""
+                        sw.Write(dataLine + vbCrLf)
+                        dataLine = ""
                     End If
                 Loop
                 sw.Close()
