@@ -72,36 +72,36 @@ Partial Public Class PowderFileTypes
                                     ' 2-theta in degrees, it is halved before Sin and doubled
                                     ' after ASin. Where the product exceeds 1 no real angle
                                     ' exists.
-                                    X(i) = 2 * ASin(CoKa1 / CuKa1 * Sin(X(i) / 2 * DTR)) * (180 / Math.PI)
+                                    X(i) = 2 * ASin(CoKa1 / CuKa1 * Sin(X(i) / 2 * DTR)) * RTD
                                 Next i
                                 Alpha1 = CSng(0) : Alpha2 = CSng(0)
                             ElseIf iAnodeTypeTo = 2 Then
                                 For i = 0 To N
-                                    X(i) = 2 * ASin(CrKa1 / CuKa1 * Sin(X(i) / 2 * DTR)) * (180 / Math.PI)
+                                    X(i) = 2 * ASin(CrKa1 / CuKa1 * Sin(X(i) / 2 * DTR)) * RTD
                                 Next i
                                 Alpha1 = 0 : Alpha2 = CSng(0)
                             End If
                         Case 1 'juz Co
                             If iAnodeTypeTo = 0 Then
                                 For i = 0 To N
-                                    X(i) = 2 * ASin(CuKa1 / CoKa1 * Sin(X(i) / 2 * DTR)) * (180 / Math.PI)
+                                    X(i) = 2 * ASin(CuKa1 / CoKa1 * Sin(X(i) / 2 * DTR)) * RTD
                                 Next i
                                 Alpha1 = CSng(1.389) : Alpha2 = CSng(1.392) : Ratio = 2
                             ElseIf iAnodeTypeTo = 2 Then
                                 For i = 0 To N
-                                    X(i) = 2 * ASin(CrKa1 / CoKa1 * Sin(X(i) / 2 * DTR)) * (180 / Math.PI)
+                                    X(i) = 2 * ASin(CrKa1 / CoKa1 * Sin(X(i) / 2 * DTR)) * RTD
                                 Next i
                                 Alpha1 = CSng(1.389) : Alpha2 = CSng(1.392)
                             End If
                         Case 2 'juz Cr
                             If iAnodeTypeTo = 0 Then
                                 For i = 0 To N
-                                    X(i) = 2 * ASin(CuKa1 / CrKa1 * Sin(X(i) / 2 * DTR)) * (180 / Math.PI)
+                                    X(i) = 2 * ASin(CuKa1 / CrKa1 * Sin(X(i) / 2 * DTR)) * RTD
                                 Next i
                                 Alpha1 = CSng(2.286) : Alpha2 = CSng(2.291) : Ratio = 2
                             ElseIf iAnodeTypeTo = 1 Then
                                 For i = 0 To N
-                                    X(i) = 2 * ASin(CoKa1 / CrKa1 * Sin(X(i) / 2 * DTR)) * (180 / Math.PI)
+                                    X(i) = 2 * ASin(CoKa1 / CrKa1 * Sin(X(i) / 2 * DTR)) * RTD
                                 Next i
 
                                 Alpha1 = CSng(2.286) : Alpha2 = CSng(2.291)
@@ -109,17 +109,17 @@ Partial Public Class PowderFileTypes
                         Case 3 'juz Fe
                             If iAnodeTypeTo = 0 Then
                                 For i = 0 To N
-                                    X(i) = 2 * ASin(CuKa1 / FeKa1 * Sin(X(i) / 2 * DTR)) * (180 / Math.PI)
+                                    X(i) = 2 * ASin(CuKa1 / FeKa1 * Sin(X(i) / 2 * DTR)) * RTD
                                 Next i
                                 Alpha1 = CSng(1.936) : Alpha2 = CSng(1.939) : Ratio = 2
                             ElseIf iAnodeTypeTo = 1 Then
                                 For i = 0 To N
-                                    X(i) = 2 * ASin(CoKa1 / FeKa1 * Sin(X(i) / 2 * DTR)) * (180 / Math.PI)
+                                    X(i) = 2 * ASin(CoKa1 / FeKa1 * Sin(X(i) / 2 * DTR)) * RTD
                                 Next i
                                 Alpha1 = CSng(1.936) : Alpha2 = CSng(1.939)
                             ElseIf iAnodeTypeTo = 2 Then
                                 For i = 0 To N
-                                    X(i) = 2 * ASin(CrKa1 / FeKa1 * Sin(X(i) / 2 * DTR)) * (180 / Math.PI)
+                                    X(i) = 2 * ASin(CrKa1 / FeKa1 * Sin(X(i) / 2 * DTR)) * RTD
                                 Next i
                                 Alpha1 = CSng(1.936) : Alpha2 = CSng(1.939)
                             End If
@@ -128,17 +128,17 @@ Partial Public Class PowderFileTypes
                         Case 5 'other
                             If iAnodeTypeTo = 0 Then
                                 For i = 0 To N
-                                    X(i) = 2 * ASin(CuKa1 / CDbl(lAnodeTypeFromOther) * Sin(X(i) / 2 * DTR)) * (180 / Math.PI)
+                                    X(i) = 2 * ASin(CuKa1 / CDbl(lAnodeTypeFromOther) * Sin(X(i) / 2 * DTR)) * RTD
                                 Next i
                                 Alpha1 = CSng(0) : Alpha2 = CSng(0) : Ratio = CSng(1)
                             ElseIf iAnodeTypeTo = 1 Then
                                 For i = 0 To N
-                                    X(i) = 2 * ASin(CoKa1 / CDbl(lAnodeTypeFromOther) * Sin(X(i) / 2 * DTR)) * (180 / Math.PI)
+                                    X(i) = 2 * ASin(CoKa1 / CDbl(lAnodeTypeFromOther) * Sin(X(i) / 2 * DTR)) * RTD
                                 Next i
                                 Alpha1 = CSng(0) : Alpha2 = CSng(0)
                             ElseIf iAnodeTypeTo = 2 Then
                                 For i = 0 To N
-                                    X(i) = 2 * ASin(CrKa1 / CDbl(lAnodeTypeFromOther) * Sin(X(i) / 2 * DTR)) * (180 / Math.PI)
+                                    X(i) = 2 * ASin(CrKa1 / CDbl(lAnodeTypeFromOther) * Sin(X(i) / 2 * DTR)) * RTD
                                 Next i
                                 Alpha1 = CSng(0) : Alpha2 = CSng(0)
                             End If
