@@ -39,9 +39,9 @@ Partial Public Class PowderFileTypes
                 LStart = ReturnFirstValueFromDoubleString(Buff, " ", ChrW(5)) / 100D
                 LStep = ReturnFirstValueFromTripleString(Buff, " ", ChrW(6)) / 100D
                 ' The wavelengths are fixed here, not read from the file.
-                Alpha1 = 1.54056F
-                Alpha2 = 1.54439F
-                Ratio = 0.5F
+                Alpha1 = CuKa1
+                Alpha2 = CuKa2
+                Ratio = KaRatio
 
                 Buff = reader.ReadToEnd()
                 If Not CutStringIntoIntegers(Buff, Y) Then
