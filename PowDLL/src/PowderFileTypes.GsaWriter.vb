@@ -10,32 +10,32 @@ Partial Public Class PowderFileTypes
         ''' box only with ShowErr.
         ''' </summary>
         Public Function FromObjectToFile(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
-            Dim X(), Y(), X0() As Double, CX As Integer
-            Dim Y4(), Y5() As Double
+            Dim X(), Y(), originalAngles() As Double, gridCount As Integer
+            Dim oldFactor(), newFactor() As Double
             Dim sd As IO.StreamWriter = Nothing
             Try
                 sd = New IO.StreamWriter(Fname)
-                Dim Lc As Decimal
+                Dim angle As Decimal
                 Dim OldStart As Decimal = LStart
                 Dim OldStop As Decimal = LStop
                 Dim OldStep As Decimal = LStep
                 Dim i As Integer
                 Dim LastIndex As Integer = Me.Y.GetUpperBound(0)
-                Lc = OldStart
-                Dim X2(), Y3() As Double
-                Dim Ylen, ylen2 As Integer
-                Dim Hasonloksagbanvan As Boolean
+                angle = OldStart
+                Dim gridAngles(), gridCounts() As Double
+                Dim Ylen, recordCount As Integer
+                Dim done As Boolean
                 Dim maxi, a, c, r As Integer
                 Dim st As String
 
                 ' The angle grid is rebuilt from LStart and LStep with Decimal accumulation, so it
-                ' does not drift. X0 keeps these original angles for the LP correction below.
+                ' does not drift. originalAngles keeps these original angles for the LP correction below.
                 For i = 0 To LastIndex
                     ReDim Preserve X(i)
-                    ReDim Preserve X0(i)
-                    X(i) = CDbl(Lc)
-                    X0(i) = CDbl(Lc)
-                    Lc = Lc + OldStep
+                    ReDim Preserve originalAngles(i)
+                    X(i) = CDbl(angle)
+                    originalAngles(i) = CDbl(angle)
+                    angle = angle + OldStep
                     ReDim Preserve Y(i)
                     Y(i) = CDbl(Me.Y(i))
                 Next
@@ -44,32 +44,32 @@ Partial Public Class PowderFileTypes
                     If xmin > 0 Then LStart = CDec(xmin) Else LStart = OldStart
                     If xmax > 0 Then LStop = CDec(xmax) Else LStop = OldStop
                     If DeltaX > 0 Then LStep = CDec(DeltaX) Else LStep = OldStep
-                    X2 = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), CX)
-                    Y3 = dataLib.CSplineAFunc(X, Y, LastIndex + 1, X2, CX)
-                    For i = 0 To CX - 1
+                    gridAngles = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), gridCount)
+                    gridCounts = dataLib.CSplineAFunc(X, Y, LastIndex + 1, gridAngles, gridCount)
+                    For i = 0 To gridCount - 1
                         ' PolyLinear takes the absolute value. Polynomial floors with Int, so -2.5
                         ' becomes -3. Other interpolation types are left as interpolated.
                         If itype = InterpolationType.PolyLinear Then
-                            Y3(i) = Math.Abs(Y3(i))
+                            gridCounts(i) = Math.Abs(gridCounts(i))
                         ElseIf itype = InterpolationType.Polynomial Then
-                            Y3(i) = Int(Y3(i))
-                        Else : Y3(i) = Y3(i)
+                            gridCounts(i) = Int(gridCounts(i))
+                        Else : gridCounts(i) = gridCounts(i)
                         End If
                     Next
 
-                    X = New Double(CX - 1) {}
-                    For i = 0 To CX - 1
-                        X(i) = X2(i)
+                    X = New Double(gridCount - 1) {}
+                    For i = 0 To gridCount - 1
+                        X(i) = gridAngles(i)
                     Next
 
-                    Me.Y = New Decimal(CX - 1) {}
-                    For i = 0 To CX - 1
-                        Me.Y(i) = CDec(Y3(i))
+                    Me.Y = New Decimal(gridCount - 1) {}
+                    For i = 0 To gridCount - 1
+                        Me.Y(i) = CDec(gridCounts(i))
                     Next
                     ' The anode change below starts from the resampled pattern.
-                    LastIndex = CX - 1
-                    Y = Y3
-                    X0 = X2
+                    LastIndex = gridCount - 1
+                    Y = gridCounts
+                    originalAngles = gridAngles
 
                 End If
                 ' Each branch maps 2θ to 2θ' = 2·asin(k·sin θ), with k the constant for that anode
@@ -194,24 +194,24 @@ Partial Public Class PowderFileTypes
                     LStep = sumdiff / CDec(diffs.Length)
                     ' The converted pattern is resampled back onto an even grid, because the file
                     ' header holds only a start and a step.
-                    X2 = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), CX)
-                    Y3 = dataLib.CSplineAFunc(X, Y, LastIndex + 1, X2, CX)
-                    ' From here on the pattern has the CX points of the new grid.
-                    LastIndex = CX - 1
+                    gridAngles = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), gridCount)
+                    gridCounts = dataLib.CSplineAFunc(X, Y, LastIndex + 1, gridAngles, gridCount)
+                    ' From here on the pattern has the gridCount points of the new grid.
+                    LastIndex = gridCount - 1
                     If LPCorrection = True Then
                         For i = 0 To LastIndex
-                            ReDim Preserve Y4(i)
-                            ReDim Preserve Y5(i)
+                            ReDim Preserve oldFactor(i)
+                            ReDim Preserve newFactor(i)
                             ' Each point is scaled by f(new angle)/f(old angle), where f is the
-                            ' factor written here. X0 holds the old angles and X2 the new ones.
-                            Y4(i) = (1.0# + Math.Cos(X0(i) * Math.PI / 180.0#) ^ 2.0#) / Math.Sin(X0(i) * 0.5# * Math.PI / 180.0#) / Math.Sin(X0(i) * Math.PI / 360.0#)
-                            Y5(i) = (1.0# + Math.Cos(X2(i) * Math.PI / 180.0#) ^ 2.0#) / Math.Sin(X2(i) * 0.5# * Math.PI / 180.0#) / Math.Sin(X2(i) * Math.PI / 360.0#)
-                            Y3(i) = Y3(i) * (Y5(i) / Y4(i))
+                            ' factor written here. originalAngles holds the old angles and gridAngles the new ones.
+                            oldFactor(i) = (1.0# + Math.Cos(originalAngles(i) * Math.PI / 180.0#) ^ 2.0#) / Math.Sin(originalAngles(i) * 0.5# * Math.PI / 180.0#) / Math.Sin(originalAngles(i) * Math.PI / 360.0#)
+                            newFactor(i) = (1.0# + Math.Cos(gridAngles(i) * Math.PI / 180.0#) ^ 2.0#) / Math.Sin(gridAngles(i) * 0.5# * Math.PI / 180.0#) / Math.Sin(gridAngles(i) * Math.PI / 360.0#)
+                            gridCounts(i) = gridCounts(i) * (newFactor(i) / oldFactor(i))
                         Next
                     End If
                     ReDim Me.Y(LastIndex)
                     For i = 0 To LastIndex
-                        Me.Y(i) = CDec(Y3(i))
+                        Me.Y(i) = CDec(gridCounts(i))
                     Next
 
                 End If
@@ -229,23 +229,23 @@ Partial Public Class PowderFileTypes
                 End If
                 Ylen = Me.Y.Length
                 ' CInt rounds half to even, so Ylen = 3 gives 3.75, which becomes 4.
-                ylen2 = CInt((Ylen * 10) / 8)
-                If Ylen > (ylen2 * 8) Then ylen2 = ylen2 + 1
+                recordCount = CInt((Ylen * 10) / 8)
+                If Ylen > (recordCount * 8) Then recordCount = recordCount + 1
 
                 sd.WriteLine("CPS")
                 ' GSAS stores angles in centidegrees, hence start and step × 100.
-                sd.WriteLine("" & Ylen & " " & ylen2 & "  4 4 5 0.0 " & Format(LStart * 100, "0.0000") & " " & Format(LStep * 100, "0.0000") & "  100.0  CPS")
-                Hasonloksagbanvan = False
+                sd.WriteLine("" & Ylen & " " & recordCount & "  4 4 5 0.0 " & Format(LStart * 100, "0.0000") & " " & Format(LStep * 100, "0.0000") & "  100.0  CPS")
+                done = False
 
                 maxi = Me.Y.GetUpperBound(0)
                 a = 0
                 st = String.Empty
                 ' Each pass appends up to nine intensity/ESD pairs. tmpPIN_ESD_list must have at
                 ' least as many entries as Me.Y.
-                While (Hasonloksagbanvan = False)
+                While (done = False)
                     For c = 0 To 8
                         If a > maxi Then
-                            Hasonloksagbanvan = True
+                            done = True
                             Exit For
                         End If
 
@@ -260,7 +260,7 @@ Partial Public Class PowderFileTypes
                             sd.Write(" ")
                         Next
                         sd.Write("")
-                        Hasonloksagbanvan = True
+                        done = True
                     Else
                         ' Write adds no line breaks, so successive passes are concatenated.
                         sd.Write(st & "")
