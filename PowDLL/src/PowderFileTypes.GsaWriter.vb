@@ -82,14 +82,14 @@ Partial Public Class PowderFileTypes
                         Case AnodeType.CuAno
                             If (iAnodeTypeTo = AnodeType.FeAno) Then
                                 For i = 0 To LastIndex
-                                    X(i) = 2.0# * Math.Asin(CDbl(FeKa1 / CuKa1) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                    X(i) = 2.0# * Math.Asin(FeKa1 / CuKa1 * Math.Sin(X(i) / 360.0# * Math.PI)) * RTD
                                 Next
                                 Alpha1 = FeKa1
                                 Alpha2 = FeKa2
 
                             ElseIf (iAnodeTypeTo = AnodeType.MoAno) Then
                                 For i = 0 To LastIndex
-                                    X(i) = 2.0# * Math.Asin(CDbl(MoKa1 / CuKa1) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                    X(i) = 2.0# * Math.Asin(MoKa1 / CuKa1 * Math.Sin(X(i) / 360.0# * Math.PI)) * RTD
                                 Next
                                 Alpha1 = MoKa1
                                 Alpha2 = MoKa2
@@ -99,14 +99,14 @@ Partial Public Class PowderFileTypes
                         Case AnodeType.FeAno
                             If (iAnodeTypeTo = AnodeType.CuAno) Then
                                 For i = 0 To LastIndex
-                                    X(i) = 2.0# * Math.Asin(CDbl(CuKa1 / FeKa1) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                    X(i) = 2.0# * Math.Asin(CuKa1 / FeKa1 * Math.Sin(X(i) / 360.0# * Math.PI)) * RTD
                                 Next
                                 Alpha1 = CuKa1
                                 Alpha2 = CuKa2
                                 Ratio = KaRatio
                             ElseIf (iAnodeTypeTo = AnodeType.MoAno) Then
                                 For i = 0 To LastIndex
-                                    X(i) = 2.0# * Math.Asin(CDbl(MoKa1 / FeKa1) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                    X(i) = 2.0# * Math.Asin(MoKa1 / FeKa1 * Math.Sin(X(i) / 360.0# * Math.PI)) * RTD
                                 Next
                                 Alpha1 = MoKa1
                                 Alpha2 = MoKa2
@@ -114,14 +114,14 @@ Partial Public Class PowderFileTypes
                         Case AnodeType.MoAno
                             If (iAnodeTypeTo = AnodeType.CuAno) Then
                                 For i = 0 To LastIndex
-                                    X(i) = 2.0# * Math.Asin(CDbl(CuKa1 / MoKa1) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                    X(i) = 2.0# * Math.Asin(CuKa1 / MoKa1 * Math.Sin(X(i) / 360.0# * Math.PI)) * RTD
                                 Next
                                 Alpha1 = CuKa1
                                 Alpha2 = CuKa2
                                 Ratio = KaRatio
                             ElseIf (iAnodeTypeTo = AnodeType.FeAno) Then
                                 For i = 0 To LastIndex
-                                    X(i) = 2.0# * Math.Asin(CDbl(FeKa1 / MoKa1) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                    X(i) = 2.0# * Math.Asin(FeKa1 / MoKa1 * Math.Sin(X(i) / 360.0# * Math.PI)) * RTD
                                 Next
                                 Alpha1 = FeKa1
                                 Alpha2 = FeKa2
@@ -129,20 +129,20 @@ Partial Public Class PowderFileTypes
                         Case AnodeType.CoAno
                             If (iAnodeTypeTo = AnodeType.CuAno) Then
                                 For i = 0 To LastIndex
-                                    X(i) = 2.0# * Math.Asin(CDbl(CuKa1 / CoKa1) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                    X(i) = 2.0# * Math.Asin(CuKa1 / CoKa1 * Math.Sin(X(i) / 360.0# * Math.PI)) * RTD
                                 Next
                                 Alpha1 = CuKa1
                                 Alpha2 = CuKa2
                                 Ratio = KaRatio
                             ElseIf (iAnodeTypeTo = AnodeType.FeAno) Then
                                 For i = 0 To LastIndex
-                                    X(i) = 2.0# * Math.Asin(CDbl(FeKa1 / CoKa1) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                    X(i) = 2.0# * Math.Asin(FeKa1 / CoKa1 * Math.Sin(X(i) / 360.0# * Math.PI)) * RTD
                                 Next
                                 Alpha1 = FeKa1
                                 Alpha2 = FeKa2
                             ElseIf (iAnodeTypeTo = AnodeType.MoAno) Then
                                 For i = 0 To LastIndex
-                                    X(i) = 2.0# * Math.Asin(CDbl(MoKa1 / CoKa1) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                    X(i) = 2.0# * Math.Asin(MoKa1 / CoKa1 * Math.Sin(X(i) / 360.0# * Math.PI)) * RTD
                                 Next
                                 Alpha1 = MoKa1
                                 Alpha2 = MoKa2
@@ -153,20 +153,20 @@ Partial Public Class PowderFileTypes
                         Case AnodeType.OtherAno
                             If (iAnodeTypeTo = AnodeType.CuAno) Then
                                 For i = 0 To LastIndex
-                                    X(i) = 2.0# * Math.Asin(CDbl(CuKa1) / CDbl(lAnodeTypeFromOther) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                    X(i) = 2.0# * Math.Asin(CuKa1 / CDbl(lAnodeTypeFromOther) * Math.Sin(X(i) / 360.0# * Math.PI)) * RTD
                                 Next
                                 Alpha1 = CuKa1
                                 Alpha2 = CuKa2
                                 Ratio = KaRatio
                             ElseIf (iAnodeTypeTo = AnodeType.FeAno) Then
                                 For i = 0 To LastIndex
-                                    X(i) = 2.0# * Math.Asin(CDbl(FeKa1) / CDbl(lAnodeTypeFromOther) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                    X(i) = 2.0# * Math.Asin(FeKa1 / CDbl(lAnodeTypeFromOther) * Math.Sin(X(i) / 360.0# * Math.PI)) * RTD
                                 Next
                                 Alpha1 = FeKa1
                                 Alpha2 = FeKa2
                             ElseIf (iAnodeTypeTo = AnodeType.MoAno) Then
                                 For i = 0 To LastIndex
-                                    X(i) = 2.0# * Math.Asin(CDbl(MoKa1) / CDbl(lAnodeTypeFromOther) * Math.Sin(X(i) / 360.0# * Math.PI)) * (180.0# / Math.PI)
+                                    X(i) = 2.0# * Math.Asin(MoKa1 / CDbl(lAnodeTypeFromOther) * Math.Sin(X(i) / 360.0# * Math.PI)) * RTD
                                 Next
                                 Alpha1 = MoKa1
                                 Alpha2 = MoKa2
@@ -234,7 +234,7 @@ Partial Public Class PowderFileTypes
 
                 sd.WriteLine("CPS")
                 ' GSAS stores angles in centidegrees, hence start and step × 100.
-                sd.WriteLine("" & Ylen & " " & recordCount & "  4 4 5 0.0 " & Format(LStart * 100, "0.0000") & " " & Format(LStep * 100, "0.0000") & "  100.0  CPS")
+                sd.WriteLine(Ylen & " " & recordCount & "  4 4 5 0.0 " & Format(LStart * 100, "0.0000") & " " & Format(LStep * 100, "0.0000") & "  100.0  CPS")
                 done = False
 
                 maxi = Me.Y.GetUpperBound(0)
@@ -263,7 +263,7 @@ Partial Public Class PowderFileTypes
                         done = True
                     Else
                         ' Write adds no line breaks, so successive passes are concatenated.
-                        sd.Write(st & "")
+                        sd.Write(st)
                         st = ""
                     End If
                 End While
