@@ -4,7 +4,7 @@ Partial Public Class PowderFileTypes
     ''' first 16 characters as they stand, so each word is padded with blanks to 16 characters. Any
     ''' other start is read as the default text layout.
     ''' </summary>
-    Private NotInheritable Class ftype
+    Private NotInheritable Class DatLayoutMarkers
         ''' <summary>Binary layout: singles for start, stop, step and Alpha1, Int32 intensities.</summary>
         Public Const GTIPAT5000 As String = "GTIPAT5000      "
         ''' <summary>Text layout: angle and intensity pairs after the line holding " #".</summary>

@@ -27,7 +27,7 @@ Partial Public Class PowderFileTypes
                 ' The first 16 characters select the layout; anything other than GTIPAT5000 or
                 ' GTIPAT6000 is read as the default text layout.
                 Select Case New String(magicword) 'this probably won't crash if the file is a binary file.
-                    Case PowderFileTypes.ftype.GTIPAT5000
+                    Case PowderFileTypes.DatLayoutMarkers.GTIPAT5000
                         'structure is 8 byte name (1000 filename, 21 datafile)
                         'following 4 bytes is the number of steps or (angles)
                         'then each angle in a 4 byte, 1 precision float.
@@ -73,7 +73,7 @@ Partial Public Class PowderFileTypes
                         'here the assumption is made that there are 4 whitespaces
                         'between data points and a negative number will have a whitespace char in the first place (inside the 4 left characters).
                         fs.Close()
-                    Case PowderFileTypes.ftype.GTIPAT6000 'IF THE FILE IS A TEXT FILE, THEN IT SHOULD HAVE 5 LINES.
+                    Case PowderFileTypes.DatLayoutMarkers.GTIPAT6000 'IF THE FILE IS A TEXT FILE, THEN IT SHOULD HAVE 5 LINES.
                         ' The FileStream has write access, so it must be closed before the file is
                         ' reopened as text.
                         BR.Close()
