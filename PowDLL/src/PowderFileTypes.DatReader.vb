@@ -32,24 +32,23 @@ Partial Public Class PowderFileTypes
                         'following 4 bytes is the number of steps or (angles)
                         'then each angle in a 4 byte, 1 precision float.
                         'then the intensities in the same order as 4 byte floats.
-                        Dim ultilty() As Byte = BR.ReadBytes(4)
-                        Dim angles As Single = BR.ReadSingle
+                        Dim skipped() As Byte = BR.ReadBytes(4)
 
                         'Two theta low, two theta high,step in degrees.
-                        LStart = CDec(angles) : LstartTest = LStart
+                        LStart = CDec(BR.ReadSingle) : LstartTest = LStart
                         LStop = CDec(BR.ReadSingle)
-                        Dim tempS As Single = BR.ReadSingle : LStep = CDec(tempS)
+                        LStep = CDec(BR.ReadSingle)
 
                         'now determine how many steps there are.
                         Dim DataCount As Integer = (LStop - LStart) / LStep
 
                         ' Data starts at a fixed offset of 52 bytes: 16 header, 4 skipped, start,
                         ' stop, step, 12 skipped, Alpha1 and 4 more skipped.
-                        ultilty = BR.ReadBytes(12)
+                        skipped = BR.ReadBytes(12)
                         Alpha1 = BR.ReadSingle
-                        ultilty = BR.ReadBytes(4)
+                        skipped = BR.ReadBytes(4)
 
-                        Dim inten As New StringBuilder("")
+                        Dim intensityText As New StringBuilder("")
                         Dim i As Integer
 
                         For i = 0 To DataCount
@@ -63,10 +62,10 @@ Partial Public Class PowderFileTypes
                             ' Intensities are stored as 4 byte integers and joined with spaces so
                             ' CutStringIntoIntegers can parse them.
                             x = BR.ReadInt32()
-                            inten.Append(x.ToString & " ")
+                            intensityText.Append(x.ToString & " ")
                             LstartTest = LstartTest + LStep
                         Next
-                        If Not CutStringIntoIntegers(inten.ToString, Y) Then
+                        If Not CutStringIntoIntegers(intensityText.ToString, Y) Then
                             BR.Close()
                             Return 5
                         End If
@@ -84,7 +83,6 @@ Partial Public Class PowderFileTypes
 
                         Dim tReader As IO.StreamReader = IO.File.OpenText(Fname)
                         Dim temp As String = String.Empty
-                        Dim [nothing] As String = String.Empty
                         temp = tReader.ReadLine
                         ' Skips lines up to and including the first one containing " #", or to the
                         ' end of the file.
