@@ -15,20 +15,20 @@ Partial Public Class PowderFileTypes
             Try
                 Dim sr As StreamReader = File.OpenText(Fname)
                 Dim l As String
-                Dim line As String = String.Empty
+                Dim header As String = String.Empty
                 l = sr.ReadLine
                 ' The header runs to the first empty line, and its lines are joined without a
                 ' separator. A file with no empty line reaches Nothing here and ends as ERR_READ.
                 While l.Length <> 0
-                    line += l
+                    header += l
                     l = sr.ReadLine
                 End While
-                Me.LStart = CDec(ReturnFirstValueFromString(line, "#Lstart#", ControlChars.NullChar))
-                Me.LStop = CDec(ReturnFirstValueFromString(line, "#Lstop#", ControlChars.NullChar))
-                Me.LStep = CDec(ReturnFirstValueFromString(line, "#Lstep#", ControlChars.NullChar))
-                Me.Alpha1 = CSng(ReturnFirstValueFromString(line, "<UDF>#Alpha1:", "#"c))
-                Me.Alpha2 = CSng(ReturnFirstValueFromString(line, "#Alpha2:", "#"c))
-                Me.Ratio = CSng(ReturnFirstValueFromString(line, "#Ratio:", "#"c))
+                Me.LStart = ReturnFirstValueFromString(header, "#Lstart#", ControlChars.NullChar)
+                Me.LStop = ReturnFirstValueFromString(header, "#Lstop#", ControlChars.NullChar)
+                Me.LStep = ReturnFirstValueFromString(header, "#Lstep#", ControlChars.NullChar)
+                Me.Alpha1 = CSng(ReturnFirstValueFromString(header, "<UDF>#Alpha1:", "#"c))
+                Me.Alpha2 = CSng(ReturnFirstValueFromString(header, "#Alpha2:", "#"c))
+                Me.Ratio = CSng(ReturnFirstValueFromString(header, "#Ratio:", "#"c))
                 ' Only the single line after the blank one holds the intensity points.
                 l = sr.ReadLine
                 If CutStringIntoIntegers(l, Me.YValues) = False Then
