@@ -12,33 +12,33 @@ Partial Public Class PowderFileTypes
         ''' </summary>
         Public Function FromObjectToFile(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
             SetValues(Alpha1, Alpha2, Ratio, PowderFileTypes.DefaultAlpha1, PowderFileTypes.DefaultAlpha2, PowderFileTypes.DefaultRatio)
-            Dim ang(), chan(), cnts() As Double
-            Dim cn As Integer
-            Dim n As StreamWriter = Nothing
+            Dim ang(), origAngles(), cnts() As Double
+            Dim newCount As Integer
+            Dim sw As StreamWriter = Nothing
             Try
                 ' The target file is overwritten if it already exists.
-                n = New StreamWriter(Fname)
-                Dim sb As Decimal
-                Dim sc As Decimal
-                Dim sd As Decimal
+                sw = New StreamWriter(Fname)
+                Dim savedStart As Decimal
+                Dim savedStop As Decimal
+                Dim savedStep As Decimal
                 Dim i As Integer
-                sb = LStart
-                sc = LStop
-                sd = LStep
+                savedStart = LStart
+                savedStop = LStop
+                savedStep = LStep
                 Dim Nstp As Integer = UBound(Y)
-                Dim ll As Decimal
-                ll = sb
-                Dim shiny() As Double
-                Dim neew() As Double
+                Dim angle As Decimal
+                angle = savedStart
+                Dim newAngles() As Double
+                Dim newIntensities() As Double
                 ' Rebuilds one angle per intensity as LStart + i·LStep, giving Nstp + 1 points.
                 ' Accumulating in Decimal keeps a step such as 0.02 exact, so point 3 from 10 is
                 ' exactly 10.06.
                 For i = 0 To Nstp
                     ReDim Preserve ang(i)
-                    ReDim Preserve chan(i)
-                    ang(i) = ll
-                    chan(i) = ll
-                    ll = ll + sd
+                    ReDim Preserve origAngles(i)
+                    ang(i) = angle
+                    origAngles(i) = angle
+                    angle = angle + savedStep
                     ReDim Preserve cnts(i)
                     cnts(i) = Y(i)
                 Next
@@ -48,45 +48,45 @@ Partial Public Class PowderFileTypes
                     If PowderFileTypes.xmin > 0 Then
                         LStart = CDec(PowderFileTypes.xmin)
                     Else
-                        LStart = sb
+                        LStart = savedStart
                     End If
                     If PowderFileTypes.xmax > 0 Then
                         LStop = CDec(PowderFileTypes.xmax)
                     Else
-                        LStop = sc
+                        LStop = savedStop
                     End If
                     If PowderFileTypes.DeltaX > 0 Then
                         LStep = CDec(PowderFileTypes.DeltaX)
                     Else
-                        LStep = sd
+                        LStep = savedStep
                     End If
                     ' The interpolated intensities replace Y, so every later step and the written
                     ' rows use the new grid.
-                    shiny = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), cn)
-                    neew = dataLib.CSplineAFunc(ang, cnts, Nstp + 1, shiny, cn)
-                    For i = 0 To cn - 1
+                    newAngles = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), newCount)
+                    newIntensities = dataLib.CSplineAFunc(ang, cnts, Nstp + 1, newAngles, newCount)
+                    For i = 0 To newCount - 1
                         ' itype 1 and 2 choose between the two intensity conversions. Any other
                         ' value leaves the interpolated intensities as they are.
                         If PowderFileTypes.itype = 1 Then
-                            neew(i) = Math.Sqrt(neew(i))
+                            newIntensities(i) = Math.Sqrt(newIntensities(i))
                         ElseIf PowderFileTypes.itype = 2 Then
-                            neew(i) = Math.Log10(neew(i))
+                            newIntensities(i) = Math.Log10(newIntensities(i))
                         Else
-                            neew(i) = neew(i)
+                            newIntensities(i) = newIntensities(i)
                         End If
                     Next
-                    ReDim ang(cn - 1)
-                    For i = 0 To cn - 1
-                        ang(i) = shiny(i)
+                    ReDim ang(newCount - 1)
+                    For i = 0 To newCount - 1
+                        ang(i) = newAngles(i)
                     Next
-                    ReDim Y(cn - 1)
-                    For i = 0 To cn - 1
-                        Y(i) = CDec(neew(i))
+                    ReDim Y(newCount - 1)
+                    For i = 0 To newCount - 1
+                        Y(i) = CDec(newIntensities(i))
                     Next
                     ' The anode change below starts from the resampled pattern.
-                    Nstp = cn - 1
-                    cnts = neew
-                    chan = shiny
+                    Nstp = newCount - 1
+                    cnts = newIntensities
+                    origAngles = newAngles
                 End If
                 ' Runs only when the source and target anodes differ and DoChangeAnode is set. A
                 ' pair with no case here leaves the angles unchanged but still goes through
@@ -201,41 +201,41 @@ Partial Public Class PowderFileTypes
                     ' division throws, and the function returns 2.
                     LStart = CDec(ang(0))
                     LStop = CDec(ang(Nstp))
-                    Dim yyz() As Decimal
-                    ReDim yyz(Nstp)
+                    Dim gaps() As Decimal
+                    ReDim gaps(Nstp)
                     For i = Nstp To 1 Step -1
-                        yyz(i) = CDec(ang(i) - ang(i - 1))
+                        gaps(i) = CDec(ang(i) - ang(i - 1))
                     Next i
-                    For i = 1 To UBound(yyz)
-                        yyz(i - 1) = yyz(i)
+                    For i = 1 To UBound(gaps)
+                        gaps(i - 1) = gaps(i)
                     Next i
-                    ReDim Preserve yyz(UBound(yyz) - 1)
-                    Dim avg As Decimal
-                    avg = 0
-                    For i = 0 To yyz.Length - 1
-                        avg = avg + yyz(i)
+                    ReDim Preserve gaps(UBound(gaps) - 1)
+                    Dim gapSum As Decimal
+                    gapSum = 0
+                    For i = 0 To gaps.Length - 1
+                        gapSum = gapSum + gaps(i)
                     Next i
-                    LStep = avg / yyz.Length
-                    shiny = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), cn)
-                    neew = dataLib.CSplineAFunc(ang, cnts, Nstp + 1, shiny, cn)
-                    ' From here on the pattern has the cn points of the new grid.
-                    Nstp = cn - 1
+                    LStep = gapSum / gaps.Length
+                    newAngles = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), newCount)
+                    newIntensities = dataLib.CSplineAFunc(ang, cnts, Nstp + 1, newAngles, newCount)
+                    ' From here on the pattern has the newCount points of the new grid.
+                    Nstp = newCount - 1
                     ' Rescales each point by the factor at its new angle divided by the factor at
-                    ' its original angle. chan still holds the angles from before conversion,
+                    ' its original angle. origAngles still holds the angles from before conversion,
                     ' which is why it was kept separate from ang.
                     If PowderFileTypes.LPCorrection Then
-                        Dim l1(), l2() As Double
+                        Dim lpOld(), lpNew() As Double
                         For i = 0 To Nstp
-                            ReDim Preserve l1(i)
-                            ReDim Preserve l2(i)
-                            l1(i) = (0.5 + 0.5 * Math.Cos(chan(i) * PI / 180.0#) ^ 2) / Math.Sin(chan(i) * 2.0# * PI / 180.0#) / Math.Sin(chan(i) * PI / 180.0#)
-                            l2(i) = (0.5 + 0.5 * Math.Cos(shiny(i) * PI / 180.0#) ^ 2) / Math.Sin(shiny(i) * 2.0# * PI / 180.0#) / Math.Sin(shiny(i) * PI / 180.0#)
-                            neew(i) = neew(i) * (l2(i) / l1(i))
+                            ReDim Preserve lpOld(i)
+                            ReDim Preserve lpNew(i)
+                            lpOld(i) = (0.5 + 0.5 * Math.Cos(origAngles(i) * PI / 180.0#) ^ 2) / Math.Sin(origAngles(i) * 2.0# * PI / 180.0#) / Math.Sin(origAngles(i) * PI / 180.0#)
+                            lpNew(i) = (0.5 + 0.5 * Math.Cos(newAngles(i) * PI / 180.0#) ^ 2) / Math.Sin(newAngles(i) * 2.0# * PI / 180.0#) / Math.Sin(newAngles(i) * PI / 180.0#)
+                            newIntensities(i) = newIntensities(i) * (lpNew(i) / lpOld(i))
                         Next
                     End If
                     ReDim Y(Nstp)
                     For i = 0 To Nstp
-                        Y(i) = CDec(neew(i))
+                        Y(i) = CDec(newIntensities(i))
                     Next
                 End If
                 ' A zero TimePerStep skips scaling entirely and so avoids dividing by zero. For
@@ -249,53 +249,53 @@ Partial Public Class PowderFileTypes
                 End If
                 ' The first line holds the three wavelength-header values, each formatted with
                 ' seven decimals.
-                Dim j(6) As String
-                j(0) = ": ALPHA1 VALUE    "
-                j(1) = Format(Alpha1, "0.0000000")
-                j(2) = ": ALPHA2 VALUE    "
-                j(3) = Format(Alpha2, "0.0000000")
-                j(4) = ": RATIO VALUE    "
-                j(5) = Format(Ratio, "0.0000000")
-                j(6) = " : RATIO_F IF FLAG FOR RATIO CHANGE"
-                Dim head As String = String.Concat(j)
-                n.WriteLine(head)
-                Dim k(5) As String
+                Dim headParts(6) As String
+                headParts(0) = ": ALPHA1 VALUE    "
+                headParts(1) = Format(Alpha1, "0.0000000")
+                headParts(2) = ": ALPHA2 VALUE    "
+                headParts(3) = Format(Alpha2, "0.0000000")
+                headParts(4) = ": RATIO VALUE    "
+                headParts(5) = Format(Ratio, "0.0000000")
+                headParts(6) = " : RATIO_F IF FLAG FOR RATIO CHANGE"
+                Dim head As String = String.Concat(headParts)
+                sw.WriteLine(head)
+                Dim rangeParts(5) As String
                 ' The range line is built from LStart, LStep and LStop as they stand after any
                 ' regridding or anode change.
-                k(0) = PowderFileTypes.FormHeader(10, 4, LStart, LStep, LStop)
-                k(1) = " DAT2 FILE Created at "
+                rangeParts(0) = PowderFileTypes.FormHeader(10, 4, LStart, LStep, LStop)
+                rangeParts(1) = " DAT2 FILE Created at "
                 ' The header records both the scan's FileDateTime and the moment of writing.
-                k(2) = Format(PowderFileTypes.FileDateTime, "General Date")
-                k(3) = Space(3)
-                k(4) = Format(Now, "dd/MM/yyyy HH:mm")
-                k(5) = ": 1"
-                n.WriteLine(String.Concat(k))
+                rangeParts(2) = Format(PowderFileTypes.FileDateTime, "General Date")
+                rangeParts(3) = Space(3)
+                rangeParts(4) = Format(Now, "dd/MM/yyyy HH:mm")
+                rangeParts(5) = ": 1"
+                sw.WriteLine(String.Concat(rangeParts))
                 Dim st As String
                 st = ""
-                Dim px As Boolean
-                px = False
-                Dim nv As Integer = UBound(Y)
+                Dim done As Boolean
+                done = False
+                Dim lastIndex As Integer = UBound(Y)
                 Dim v As Integer = 0
-                Dim rd As Integer
+                Dim col As Integer
                 ' Writes up to five values per row, each row ending in ": 1". The end is detected
                 ' only at the start of a pass, so when the count is a multiple of five, one extra
                 ' row holding only ": 1" is written. For example, 10 values give two full rows and
                 ' one empty row.
-                Do While Not px
-                    For rd = 0 To 4
-                        If v > nv Then
-                            px = True
+                Do While Not done
+                    For col = 0 To 4
+                        If v > lastIndex Then
+                            done = True
                             Exit For
                         End If
                         st = st & PowderFileTypes.FormHeader(10, 0, Y(v))
                         v = v + 1
-                    Next rd
-                    n.WriteLine(st & ": 1")
+                    Next col
+                    sw.WriteLine(st & ": 1")
                     st = ""
                 Loop
-                n.Close()
+                sw.Close()
             Catch ex As Exception
-                If n IsNot Nothing Then n.Close()
+                If sw IsNot Nothing Then sw.Close()
                 If sh = ShowErrors.ShowErr Then MsgBox(ex.Message, MsgBoxStyle.Critical)
                 Return 2
             End Try
