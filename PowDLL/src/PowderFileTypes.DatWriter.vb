@@ -102,7 +102,7 @@ Partial Public Class PowderFileTypes
                                         ' 2·asin(λnew/λold · sin(2θ/2)). For example, Cr to Cu
                                         ' with 2θ = 30°: 0.673 × sin 15° = 0.174, which gives 2θ'
                                         ' ≈ 20.05°.
-                                        ang(i) = 180.0# / PI * ASin(CuKa1 / CrKa1 * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
+                                        ang(i) = RTD * ASin(CuKa1 / CrKa1 * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
                                     Next
                                     ' Ratio is reassigned only when the target is Cr. For every
                                     ' other target it keeps the value it already had.
@@ -121,14 +121,14 @@ Partial Public Class PowderFileTypes
                             Select Case PowderFileTypes.iAnodeTypeTo
                                 Case PowderFileTypes.AnodeType.Cr
                                     For i = 0 To Nstp
-                                        ang(i) = 180.0# / PI * ASin(CrKa1 / CuKa1 * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
+                                        ang(i) = RTD * ASin(CrKa1 / CuKa1 * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
                                     Next
                                     Alpha1 = CSng(2.28965)
                                     Alpha2 = CSng(2.2934656)
                                     Ratio = CSng(0.087600705)
                                 Case PowderFileTypes.AnodeType.Fe
                                     For i = 0 To Nstp
-                                        ang(i) = 180.0# / PI * ASin(FeKa1 / CuKa1 * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
+                                        ang(i) = RTD * ASin(FeKa1 / CuKa1 * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
                                     Next
                                     Alpha1 = CSng(1.9360038)
                                     Alpha2 = CSng(1.9399641)
@@ -137,14 +137,14 @@ Partial Public Class PowderFileTypes
                             Select Case PowderFileTypes.iAnodeTypeTo
                                 Case PowderFileTypes.AnodeType.Cr
                                     For i = 0 To Nstp
-                                        ang(i) = 180.0# / PI * ASin(CrKa1 / FeKa1 * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
+                                        ang(i) = RTD * ASin(CrKa1 / FeKa1 * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
                                     Next
                                     Alpha1 = CSng(2.28965)
                                     Alpha2 = CSng(2.2934656)
                                     Ratio = CSng(0.087600705)
                                 Case PowderFileTypes.AnodeType.Cu
                                     For i = 0 To Nstp
-                                        ang(i) = 180.0# / PI * ASin(CuKa1 / FeKa1 * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
+                                        ang(i) = RTD * ASin(CuKa1 / FeKa1 * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
                                     Next
                                     Alpha1 = CSng(1.5405927)
                                     Alpha2 = CSng(1.5443133)
@@ -153,20 +153,20 @@ Partial Public Class PowderFileTypes
                             Select Case PowderFileTypes.iAnodeTypeTo
                                 Case PowderFileTypes.AnodeType.Cr
                                     For i = 0 To Nstp
-                                        ang(i) = 180.0# / PI * ASin(CrKa1 / CoKa1 * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
+                                        ang(i) = RTD * ASin(CrKa1 / CoKa1 * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
                                     Next
                                     Alpha1 = CSng(2.28965)
                                     Alpha2 = CSng(2.2934656)
                                     Ratio = CSng(0.087600705)
                                 Case PowderFileTypes.AnodeType.Fe
                                     For i = 0 To Nstp
-                                        ang(i) = 180.0# / PI * ASin(FeKa1 / CoKa1 * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
+                                        ang(i) = RTD * ASin(FeKa1 / CoKa1 * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
                                     Next
                                     Alpha1 = CSng(1.9360038)
                                     Alpha2 = CSng(1.9399641)
                                 Case PowderFileTypes.AnodeType.Cu
                                     For i = 0 To Nstp
-                                        ang(i) = 180.0# / PI * ASin(CuKa1 / CoKa1 * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
+                                        ang(i) = RTD * ASin(CuKa1 / CoKa1 * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
                                     Next
                                     Alpha1 = CSng(1.5405927)
                                     Alpha2 = CSng(1.5443133)
@@ -175,20 +175,20 @@ Partial Public Class PowderFileTypes
                             Select Case PowderFileTypes.iAnodeTypeTo
                                 Case PowderFileTypes.AnodeType.Cr
                                     For i = 0 To Nstp
-                                        ang(i) = 180.0# / PI * ASin(CrKa1 / CDbl(PowderFileTypes.lAnodeTypeFromOther) * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
+                                        ang(i) = RTD * ASin(CrKa1 / CDbl(PowderFileTypes.lAnodeTypeFromOther) * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
                                     Next
                                     Alpha1 = CSng(2.28965)
                                     Alpha2 = CSng(2.2934656)
                                     Ratio = CSng(0.087600705)
                                 Case PowderFileTypes.AnodeType.Cu
                                     For i = 0 To Nstp
-                                        ang(i) = 180.0# / PI * ASin(CuKa1 / CDbl(PowderFileTypes.lAnodeTypeFromOther) * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
+                                        ang(i) = RTD * ASin(CuKa1 / CDbl(PowderFileTypes.lAnodeTypeFromOther) * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
                                     Next
                                     Alpha1 = CSng(1.5405927)
                                     Alpha2 = CSng(1.5443133)
                                 Case PowderFileTypes.AnodeType.Fe
                                     For i = 0 To Nstp
-                                        ang(i) = 180.0# / PI * ASin(FeKa1 / CDbl(PowderFileTypes.lAnodeTypeFromOther) * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
+                                        ang(i) = RTD * ASin(FeKa1 / CDbl(PowderFileTypes.lAnodeTypeFromOther) * Math.Sin(ang(i) / 360.0# * PI)) * 2.0#
                                     Next
                                     Alpha1 = CSng(1.9360038)
                                     Alpha2 = CSng(1.9399641)
@@ -257,8 +257,7 @@ Partial Public Class PowderFileTypes
                 headParts(4) = ": RATIO VALUE    "
                 headParts(5) = Format(Ratio, "0.0000000")
                 headParts(6) = " : RATIO_F IF FLAG FOR RATIO CHANGE"
-                Dim head As String = String.Concat(headParts)
-                sw.WriteLine(head)
+                sw.WriteLine(String.Concat(headParts))
                 Dim rangeParts(5) As String
                 ' The range line is built from LStart, LStep and LStop as they stand after any
                 ' regridding or anode change.
