@@ -14,34 +14,34 @@ Partial Public Class PowderFileTypes
         ''' fails.
         ''' </summary>
         Public Function FromObjectToFile(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
-            Dim xold() As Double, yold() As Double, yq() As Double
+            Dim xold() As Double, yold() As Double, origAngles() As Double
             Dim numel As Integer
             ' This runs before the Try, so an exception here reaches the caller instead of the
             ' error handler below.
             Call SetValues(Alpha1, Alpha2, Ratio, DefaultAlpha1, DefaultAlpha2, DefaultRatio)
-            Dim fs As StreamWriter = Nothing
+            Dim sw As StreamWriter = Nothing
             Try
-                fs = New StreamWriter(Fname)
+                sw = New StreamWriter(Fname)
                 '************************************************************************************
                 Dim xtmp As Decimal
-                Dim i As Integer, NumOfChar As Integer
+                Dim i As Integer, LastIndex As Integer
                 Dim LstartTmp As Decimal, LStopTmp As Decimal, LStepTmp As Decimal 'para temp para guardar o valor original deste campos
                 '************************* Guarda o valor original para Lstart, Lstop e lstep, então se iremos alterar esses valores temporariamente, usar a var. temp. LstartTmp, LStopTmp e LStepTmp **********************************************
                 LstartTmp = LStart : LStopTmp = LStop : LStepTmp = LStep
-                ' NumOfChar is the last index, not a count. An empty YValues gives -1, and the
+                ' LastIndex is the last index, not a count. An empty YValues gives -1, and the
                 ' loops bounded by it do not run.
-                NumOfChar = UBound(YValues)
+                LastIndex = UBound(YValues)
                 Dim xnew2() As Double, ynew() As Double
                 ' xtmp is Decimal, so adding a step such as 0.02 over and over stays exact. From
                 ' 5, the 100th step gives exactly 7, with no binary drift.
                 xtmp = LstartTmp
-                For i = NumericBlobReader.ReadInt32(21016) To NumOfChar Step NumericBlobReader.ReadInt32(21032)            'Cria a variável do eixo x (xold), partindo da pos. inicial de ponteiro (variável xtmp) e incrementando com o passo do intervalo (variável LStepTmp)
+                For i = NumericBlobReader.ReadInt32(21016) To LastIndex Step NumericBlobReader.ReadInt32(21032)            'Cria a variável do eixo x (xold), partindo da pos. inicial de ponteiro (variável xtmp) e incrementando com o passo do intervalo (variável LStepTmp)
                     ReDim Preserve xold(i)
-                    ReDim Preserve yq(i)
+                    ReDim Preserve origAngles(i)
                     xold(i) = CDbl(xtmp)
-                    ' yq keeps the angles from before the anode conversion, which overwrites xold.
+                    ' origAngles keeps the angles from before the anode conversion, which overwrites xold.
                     ' The intensity correction needs the old angles.
-                    yq(i) = CDbl(xtmp)
+                    origAngles(i) = CDbl(xtmp)
                     xtmp = xtmp + LStepTmp
                     ReDim Preserve yold(i)
                     ' yold keeps the intensities that the anode re-grid reads, since YValues is
@@ -59,7 +59,7 @@ Partial Public Class PowderFileTypes
                     ' numel is passed in uninitialised and the loops below read it as the size of
                     ' the new grid.
                     xnew2 = dataLib.createX0data(LStart, LStop, LStep, numel) '**** Cria vetor para atender ao intervalo perante as caixas Lstart, lstop e lstep
-                    ynew = dataLib.CSplineAFunc(xold, yold, NumOfChar + 1, xnew2, numel)
+                    ynew = dataLib.CSplineAFunc(xold, yold, LastIndex + 1, xnew2, numel)
                     ' The itype transform (square root or log) happens only on the re-grid
                     ' path. Any other itype leaves the values unchanged.
                     For i = NumericBlobReader.ReadInt32(21064) To numel - NumericBlobReader.ReadInt32(21060) Step NumericBlobReader.ReadInt32(21076)
@@ -82,20 +82,20 @@ Partial Public Class PowderFileTypes
                         YValues(i) = CDec(ynew(i))
                     Next
                     ' The anode change below starts from the resampled pattern.
-                    NumOfChar = UBound(YValues)
+                    LastIndex = UBound(YValues)
                     yold = ynew
-                    yq = xnew2
+                    origAngles = xnew2
                 End If
                 '******************************************************
                 If If(iAnodeTypeFrom = iAnodeTypeTo, 1, 0) = NumericBlobReader.ReadInt32(21120) And DoChangeAnode Then
-                    Dim DifVet() As Decimal, DifMedia As Decimal
+                    Dim DifVet() As Decimal, DifSum As Decimal
                     ' Only cases 0, 1, 2, 3 and 5 convert. Any other source, or an unmatched
                     ' target inside a case, leaves xold as is, but the grid below is still rebuilt
                     ' from it.
                     Select Case iAnodeTypeFrom
                         Case 0 'from Mo
                             If iAnodeTypeTo = NumericBlobReader.ReadInt32(21124) Then
-                                For i = NumericBlobReader.ReadInt32(21128) To NumOfChar Step NumericBlobReader.ReadInt32(21172)
+                                For i = NumericBlobReader.ReadInt32(21128) To LastIndex Step NumericBlobReader.ReadInt32(21172)
                                     ' Math.Asin returns NaN when its argument is outside -1 to 1,
                                     ' and that NaN carries into the converted angle.
                                     xold(i) = NumericBlobReader.ReadDouble(21132) * Asin(NumericBlobReader.ReadDouble(21140) * Sin(xold(i) / NumericBlobReader.ReadDouble(21148) * NumericBlobReader.ReadDouble(21156))) * NumericBlobReader.ReadDouble(21164)
@@ -105,7 +105,7 @@ Partial Public Class PowderFileTypes
                                 Alpha1 = NumericBlobReader.ReadSingle(21176)
                                 Alpha2 = NumericBlobReader.ReadSingle(21180)
                             ElseIf iAnodeTypeTo = NumericBlobReader.ReadInt32(21184) Then
-                                For i = NumericBlobReader.ReadInt32(21188) To NumOfChar Step NumericBlobReader.ReadInt32(21224)
+                                For i = NumericBlobReader.ReadInt32(21188) To LastIndex Step NumericBlobReader.ReadInt32(21224)
                                     xold(i) = NumericBlobReader.ReadDouble(21192) * Asin(NumericBlobReader.ReadDouble(21200) * Sin(xold(i) / NumericBlobReader.ReadDouble(21208) * NumericBlobReader.ReadDouble(21216)))
                                 Next
                                 Alpha1 = NumericBlobReader.ReadSingle(21228)
@@ -113,14 +113,14 @@ Partial Public Class PowderFileTypes
                             End If
                         Case 1 'from Ag
                             If iAnodeTypeTo = 0 Then
-                                For i = NumericBlobReader.ReadInt32(21236) To NumOfChar Step NumericBlobReader.ReadInt32(21280)
+                                For i = NumericBlobReader.ReadInt32(21236) To LastIndex Step NumericBlobReader.ReadInt32(21280)
                                     xold(i) = NumericBlobReader.ReadDouble(21240) * Asin(NumericBlobReader.ReadDouble(21248) * Sin(xold(i) / NumericBlobReader.ReadDouble(21256) * NumericBlobReader.ReadDouble(21264))) * NumericBlobReader.ReadDouble(21272)
                                 Next
                                 Alpha1 = NumericBlobReader.ReadSingle(21284)
                                 Alpha2 = NumericBlobReader.ReadSingle(21288)
                                 Ratio = NumericBlobReader.ReadSingle(21292)
                             ElseIf iAnodeTypeTo = NumericBlobReader.ReadInt32(21296) Then
-                                For i = NumericBlobReader.ReadInt32(21300) To NumOfChar Step NumericBlobReader.ReadInt32(21344)
+                                For i = NumericBlobReader.ReadInt32(21300) To LastIndex Step NumericBlobReader.ReadInt32(21344)
                                     xold(i) = NumericBlobReader.ReadDouble(21304) * Asin(NumericBlobReader.ReadDouble(21312) * Sin(xold(i) / NumericBlobReader.ReadDouble(21320) * NumericBlobReader.ReadDouble(21328))) * NumericBlobReader.ReadDouble(21336)
                                 Next
                                 Alpha1 = NumericBlobReader.ReadSingle(21348)
@@ -128,14 +128,14 @@ Partial Public Class PowderFileTypes
                             End If
                         Case 2   'From Cu
                             If iAnodeTypeTo = 0 Then
-                                For i = NumericBlobReader.ReadInt32(21356) To NumOfChar Step NumericBlobReader.ReadInt32(21400)
+                                For i = NumericBlobReader.ReadInt32(21356) To LastIndex Step NumericBlobReader.ReadInt32(21400)
                                     xold(i) = NumericBlobReader.ReadDouble(21360) * Asin(NumericBlobReader.ReadDouble(21368) * Sin(xold(i) / NumericBlobReader.ReadDouble(21376) * NumericBlobReader.ReadDouble(21384))) * NumericBlobReader.ReadDouble(21392)
                                 Next
                                 Alpha1 = NumericBlobReader.ReadSingle(21404)
                                 Alpha2 = NumericBlobReader.ReadSingle(21408)
                                 Ratio = NumericBlobReader.ReadSingle(21412)
                             ElseIf iAnodeTypeTo = NumericBlobReader.ReadInt32(21416) Then
-                                For i = NumericBlobReader.ReadInt32(21420) To NumOfChar Step NumericBlobReader.ReadInt32(21464)
+                                For i = NumericBlobReader.ReadInt32(21420) To LastIndex Step NumericBlobReader.ReadInt32(21464)
                                     xold(i) = NumericBlobReader.ReadDouble(21424) * Asin(NumericBlobReader.ReadDouble(21432) * Sin(xold(i) / NumericBlobReader.ReadDouble(21440) * NumericBlobReader.ReadDouble(21448))) * NumericBlobReader.ReadDouble(21456)
                                 Next
                                 Alpha1 = NumericBlobReader.ReadSingle(21468)
@@ -143,20 +143,20 @@ Partial Public Class PowderFileTypes
                             End If
                         Case 3   'From Co
                             If iAnodeTypeTo = 0 Then
-                                For i = NumericBlobReader.ReadInt32(21476) To NumOfChar Step NumericBlobReader.ReadInt32(21520)
+                                For i = NumericBlobReader.ReadInt32(21476) To LastIndex Step NumericBlobReader.ReadInt32(21520)
                                     xold(i) = NumericBlobReader.ReadDouble(21480) * Asin(NumericBlobReader.ReadDouble(21488) * Sin(xold(i) / NumericBlobReader.ReadDouble(21496) * NumericBlobReader.ReadDouble(21504))) * NumericBlobReader.ReadDouble(21512)
                                 Next
                                 Alpha1 = NumericBlobReader.ReadSingle(21524)
                                 Alpha2 = NumericBlobReader.ReadSingle(21528)
                                 Ratio = NumericBlobReader.ReadSingle(21532)
                             ElseIf iAnodeTypeTo = NumericBlobReader.ReadInt32(21536) Then
-                                For i = NumericBlobReader.ReadInt32(21540) To NumOfChar Step NumericBlobReader.ReadInt32(21584)
+                                For i = NumericBlobReader.ReadInt32(21540) To LastIndex Step NumericBlobReader.ReadInt32(21584)
                                     xold(i) = NumericBlobReader.ReadDouble(21544) * Asin(NumericBlobReader.ReadDouble(21552) * Sin(xold(i) / NumericBlobReader.ReadDouble(21560) * NumericBlobReader.ReadDouble(21568))) * NumericBlobReader.ReadDouble(21576)
                                 Next
                                 Alpha1 = NumericBlobReader.ReadSingle(21588)
                                 Alpha2 = NumericBlobReader.ReadSingle(21592)
                             ElseIf iAnodeTypeTo = NumericBlobReader.ReadInt32(21596) Then
-                                For i = NumericBlobReader.ReadInt32(21600) To NumOfChar Step NumericBlobReader.ReadInt32(21644)
+                                For i = NumericBlobReader.ReadInt32(21600) To LastIndex Step NumericBlobReader.ReadInt32(21644)
                                     xold(i) = NumericBlobReader.ReadDouble(21604) * Asin(NumericBlobReader.ReadDouble(21612) * Sin(xold(i) / NumericBlobReader.ReadDouble(21620) * NumericBlobReader.ReadDouble(21628))) * NumericBlobReader.ReadDouble(21636)
                                 Next
                                 Alpha1 = NumericBlobReader.ReadSingle(21648)
@@ -164,7 +164,7 @@ Partial Public Class PowderFileTypes
                             End If
                         Case 5   'from Cr
                             If iAnodeTypeTo = 0 Then
-                                For i = NumericBlobReader.ReadInt32(21656) To NumOfChar Step NumericBlobReader.ReadInt32(21700)
+                                For i = NumericBlobReader.ReadInt32(21656) To LastIndex Step NumericBlobReader.ReadInt32(21700)
                                     ' The Cr branches divide by lAnodeTypeFromOther. If it is
                                     ' zero, the Double division gives an infinity and Asin gives
                                     ' NaN.
@@ -174,13 +174,13 @@ Partial Public Class PowderFileTypes
                                 Alpha2 = NumericBlobReader.ReadSingle(21708)
                                 Ratio = NumericBlobReader.ReadSingle(21712)
                             ElseIf iAnodeTypeTo = NumericBlobReader.ReadInt32(21716) Then
-                                For i = NumericBlobReader.ReadInt32(21720) To NumOfChar Step NumericBlobReader.ReadInt32(21764)
+                                For i = NumericBlobReader.ReadInt32(21720) To LastIndex Step NumericBlobReader.ReadInt32(21764)
                                     xold(i) = NumericBlobReader.ReadDouble(21724) * Asin(NumericBlobReader.ReadDouble(21732) / CDbl(lAnodeTypeFromOther) * Sin(xold(i) / NumericBlobReader.ReadDouble(21740) * NumericBlobReader.ReadDouble(21748))) * NumericBlobReader.ReadDouble(21756)
                                 Next
                                 Alpha1 = NumericBlobReader.ReadSingle(21768)
                                 Alpha2 = NumericBlobReader.ReadSingle(21772)
                             ElseIf iAnodeTypeTo = NumericBlobReader.ReadInt32(21776) Then
-                                For i = NumericBlobReader.ReadInt32(21780) To NumOfChar Step NumericBlobReader.ReadInt32(21824)
+                                For i = NumericBlobReader.ReadInt32(21780) To LastIndex Step NumericBlobReader.ReadInt32(21824)
                                     xold(i) = NumericBlobReader.ReadDouble(21784) * Asin(NumericBlobReader.ReadDouble(21792) / CDbl(lAnodeTypeFromOther) * Sin(xold(i) / NumericBlobReader.ReadDouble(21800) * NumericBlobReader.ReadDouble(21808))) * NumericBlobReader.ReadDouble(21816)
                                 Next
                                 Alpha1 = NumericBlobReader.ReadSingle(21828)
@@ -189,9 +189,9 @@ Partial Public Class PowderFileTypes
                     End Select
                     '====================================================================================================
                     LStart = xold(NumericBlobReader.ReadInt32(21836))
-                    LStop = xold(NumOfChar)
-                    ReDim DifVet(NumOfChar)
-                    For i = NumOfChar To NumericBlobReader.ReadInt32(21852) Step NumericBlobReader.ReadInt32(21848)
+                    LStop = xold(LastIndex)
+                    ReDim DifVet(LastIndex)
+                    For i = LastIndex To NumericBlobReader.ReadInt32(21852) Step NumericBlobReader.ReadInt32(21848)
                         ' CDec throws OverflowException on NaN or infinity, so a failed angle
                         ' conversion ends in the Catch with the error result.
                         DifVet(i) = CDec(xold(i) - xold(i - NumericBlobReader.ReadInt32(21844)))
@@ -202,30 +202,30 @@ Partial Public Class PowderFileTypes
                         DifVet(i - NumericBlobReader.ReadInt32(21864)) = DifVet(i)
                     Next
                     ReDim Preserve DifVet(UBound(DifVet) - NumericBlobReader.ReadInt32(21876))
-                    DifMedia = 0
+                    DifSum = 0
                     ' The converted spacing need not be constant, so their mean is used as a
                     ' single regular step.
                     For i = NumericBlobReader.ReadInt32(21888) To DifVet.Length - NumericBlobReader.ReadInt32(21884) Step NumericBlobReader.ReadInt32(21892)
-                        DifMedia = DifMedia + CDec(DifVet(i))
+                        DifSum = DifSum + CDec(DifVet(i))
                     Next
                     ' With an empty DifVet this Decimal division throws DivideByZeroException, and
                     ' the Catch handles it.
-                    LStep = CDec(DifMedia / DifVet.Length)
+                    LStep = CDec(DifSum / DifVet.Length)
 
                     ' This re-grids again on the converted limits. numel and xnew2 are replaced.
                     xnew2 = dataLib.createX0data(LStart, LStop, LStep, numel)
-                    ynew = dataLib.CSplineAFunc(xold, yold, NumOfChar + 1, xnew2, numel)
+                    ynew = dataLib.CSplineAFunc(xold, yold, LastIndex + 1, xnew2, numel)
                     ' From here on the pattern has the points of the new grid.
-                    NumOfChar = UBound(xnew2)
+                    LastIndex = UBound(xnew2)
                     '==========================================================================
                     If LPCorrection Then
                         Dim LPCorr() As Double, LPCorrnew() As Double
-                        For i = NumericBlobReader.ReadInt32(21896) To NumOfChar Step NumericBlobReader.ReadInt32(22068)
+                        For i = NumericBlobReader.ReadInt32(21896) To LastIndex Step NumericBlobReader.ReadInt32(22068)
                             ReDim Preserve LPCorr(i)
                             ReDim Preserve LPCorrnew(i)
-                            ' This indexes yq, xnew2 and ynew with the same i, so all three must
-                            ' reach NumOfChar or the loop throws.
-                            LPCorr(i) = (NumericBlobReader.ReadDouble(21908) + NumericBlobReader.ReadDouble(21916) * Cos(yq(i) * NumericBlobReader.ReadDouble(21948) / NumericBlobReader.ReadDouble(21956)) ^ NumericBlobReader.ReadDouble(21964)) / Sin(yq(i) * NumericBlobReader.ReadDouble(21924) * NumericBlobReader.ReadDouble(21932) / NumericBlobReader.ReadDouble(21940)) / Sin(yq(i) * NumericBlobReader.ReadDouble(21972) / NumericBlobReader.ReadDouble(21980))
+                            ' This indexes origAngles, xnew2 and ynew with the same i, so all three must
+                            ' reach LastIndex or the loop throws.
+                            LPCorr(i) = (NumericBlobReader.ReadDouble(21908) + NumericBlobReader.ReadDouble(21916) * Cos(origAngles(i) * NumericBlobReader.ReadDouble(21948) / NumericBlobReader.ReadDouble(21956)) ^ NumericBlobReader.ReadDouble(21964)) / Sin(origAngles(i) * NumericBlobReader.ReadDouble(21924) * NumericBlobReader.ReadDouble(21932) / NumericBlobReader.ReadDouble(21940)) / Sin(origAngles(i) * NumericBlobReader.ReadDouble(21972) / NumericBlobReader.ReadDouble(21980))
                             LPCorrnew(i) = (NumericBlobReader.ReadDouble(21988) + NumericBlobReader.ReadDouble(21996) * Cos(xnew2(i) * NumericBlobReader.ReadDouble(22028) / NumericBlobReader.ReadDouble(22036)) ^ NumericBlobReader.ReadDouble(22044)) / Sin(xnew2(i) * NumericBlobReader.ReadDouble(22004) * NumericBlobReader.ReadDouble(22012) / NumericBlobReader.ReadDouble(22020)) / Sin(xnew2(i) * NumericBlobReader.ReadDouble(22052) / NumericBlobReader.ReadDouble(22060))
                             ' Multiplying by new over old removes the correction at the old angle
                             ' and applies it at the new one.
@@ -233,8 +233,8 @@ Partial Public Class PowderFileTypes
                         Next
                     End If
                     '==========================================================================
-                    ReDim YValues(NumOfChar)
-                    For i = NumericBlobReader.ReadInt32(22076) To NumOfChar Step NumericBlobReader.ReadInt32(22080)
+                    ReDim YValues(LastIndex)
+                    For i = NumericBlobReader.ReadInt32(22076) To LastIndex Step NumericBlobReader.ReadInt32(22080)
                         YValues(i) = CDec(ynew(i))
                     Next
                 End If
@@ -254,11 +254,11 @@ Partial Public Class PowderFileTypes
                 End If
                 '==========================================================================================================
 
-                Dim ComboExportTXT As String
+                Dim header As String
                 ' The header is built after the anode step, so it records the target wavelengths
                 ' and the grid actually written.
-                ComboExportTXT = StringBlobReader.ReadString(13941) & CStr(Alpha1) & StringBlobReader.ReadString(14157) & Format(Alpha1, StringBlobReader.ReadString(4334)) & StringBlobReader.ReadString(14192) & Format(Alpha2, StringBlobReader.ReadString(4334)) & StringBlobReader.ReadString(14227) & Format(Ratio, StringBlobReader.ReadString(4334)) & StringBlobReader.ReadString(14264) & Format(FileDateTime, StringBlobReader.ReadString(5689)) & StringBlobReader.ReadString(14536) & Format(LStart, StringBlobReader.ReadString(1813)) & StringBlobReader.ReadString(14579) & Format(LStop, StringBlobReader.ReadString(1813)) & StringBlobReader.ReadString(14584) & Format(LStep, StringBlobReader.ReadString(1813)) & StringBlobReader.ReadString(14627)
-                Call fs.Write(ComboExportTXT)
+                header = StringBlobReader.ReadString(13941) & CStr(Alpha1) & StringBlobReader.ReadString(14157) & Format(Alpha1, StringBlobReader.ReadString(4334)) & StringBlobReader.ReadString(14192) & Format(Alpha2, StringBlobReader.ReadString(4334)) & StringBlobReader.ReadString(14227) & Format(Ratio, StringBlobReader.ReadString(4334)) & StringBlobReader.ReadString(14264) & Format(FileDateTime, StringBlobReader.ReadString(5689)) & StringBlobReader.ReadString(14536) & Format(LStart, StringBlobReader.ReadString(1813)) & StringBlobReader.ReadString(14579) & Format(LStop, StringBlobReader.ReadString(1813)) & StringBlobReader.ReadString(14584) & Format(LStep, StringBlobReader.ReadString(1813)) & StringBlobReader.ReadString(14627)
+                Call sw.Write(header)
 
                 '------------------------------- Faz a Concatenação das séries de Data para salvar --------------------------------------
                 Dim N As Integer, whiledone As Boolean, NN As Integer, NNmax As Integer
@@ -291,20 +291,20 @@ Partial Public Class PowderFileTypes
                         N = N + NumericBlobReader.ReadInt32(22236)
                     Loop While N <= NumericBlobReader.ReadInt32(22240)
                     If whiledone Then
-                        Call fs.Write(M)
-                        Call fs.Write(StringBlobReader.ReadString(2027))
+                        Call sw.Write(M)
+                        Call sw.Write(StringBlobReader.ReadString(2027))
                     Else
                         ' Each full line gets its terminator and M is cleared. The last line
                         ' instead goes through the whiledone branch with the closing text.
-                        Call fs.Write(M & StringBlobReader.ReadString(5624))
+                        Call sw.Write(M & StringBlobReader.ReadString(5624))
                         M = ""
                     End If
                 End While
                 ' Close flushes the writer, and it is reached only when no step above threw.
-                fs.Close()
+                sw.Close()
                 '************************************************************************************
             Catch ex As Exception
-                If fs IsNot Nothing Then fs.Close()
+                If sw IsNot Nothing Then sw.Close()
                 Dim ans As MsgBoxResult
                 ' Only ShowErr shows the message box. Otherwise the error is reported only
                 ' through the return value.
