@@ -206,11 +206,11 @@ Partial Public Class PowderFileTypes
                     ' The converted spacing need not be constant, so their mean is used as a
                     ' single regular step.
                     For i = NumericBlobReader.ReadInt32(21888) To DifVet.Length - NumericBlobReader.ReadInt32(21884) Step NumericBlobReader.ReadInt32(21892)
-                        DifSum = DifSum + CDec(DifVet(i))
+                        DifSum = DifSum + DifVet(i)
                     Next
                     ' With an empty DifVet this Decimal division throws DivideByZeroException, and
                     ' the Catch handles it.
-                    LStep = CDec(DifSum / DifVet.Length)
+                    LStep = DifSum / DifVet.Length
 
                     ' This re-grids again on the converted limits. numel and xnew2 are replaced.
                     xnew2 = dataLib.createX0data(LStart, LStop, LStep, numel)
