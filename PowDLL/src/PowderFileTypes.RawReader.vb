@@ -22,10 +22,10 @@ Partial Public Class PowderFileTypes
             Dim badValueCount As Integer
             Dim parsedDate As Date
             Dim junk As Byte()
-            ' DataLen and Use2Theta start from fixed values. They are changed only by the
-            ' multi-scan branch that uses tjj.
-            Dim DataLen As Integer = NumericBlobReader.ReadInt32(24948)
-            Dim Use2Theta As Boolean = NumericBlobReader.ReadInt32(24952) <> 0
+            ' LastScan and Reread32Bit start from fixed values. They are changed only by the
+            ' multi-scan branch that uses scanSteps.
+            Dim LastScan As Integer = NumericBlobReader.ReadInt32(24948)
+            Dim Reread32Bit As Boolean = NumericBlobReader.ReadInt32(24952) <> 0
 
             Try
                 'Open the file Fname as a FileStream and read
@@ -34,7 +34,7 @@ Partial Public Class PowderFileTypes
 
                 'Read the ID string and convert to string
                 Dim idChars As Char() = br.ReadChars(NumericBlobReader.ReadInt32(24960))
-                Dim bb As String = New String(idChars)
+                Dim idText As String = New String(idChars)
 
                 ' The third argument is the ignoreCase flag of String.Compare, and a result of
                 ' zero means a match.
@@ -63,7 +63,7 @@ Partial Public Class PowderFileTypes
                     br.Close()
                     Return CByte(NumericBlobReader.ReadInt32(25016))
 
-                ElseIf String.Compare(bb, StringBlobReader.ReadString(20310), NumericBlobReader.ReadInt32(25020) <> 0) = 0 Then
+                ElseIf String.Compare(idText, StringBlobReader.ReadString(20310), NumericBlobReader.ReadInt32(25020) <> 0) = 0 Then
                     br.ReadBytes(NumericBlobReader.ReadInt32(25024))
                     ' Range values in this layout are stored as scaled integers and are divided
                     ' back into angles.
@@ -89,11 +89,11 @@ Partial Public Class PowderFileTypes
                     br.Close()
                     Return CByte(NumericBlobReader.ReadInt32(25064))
 
-                ElseIf String.Compare(bb, StringBlobReader.ReadString(20319), NumericBlobReader.ReadInt32(25068) <> 0) = 0 Then
-                    ' tjj is sized by a fixed count. An index beyond it during the loop throws
+                ElseIf String.Compare(idText, StringBlobReader.ReadString(20319), NumericBlobReader.ReadInt32(25068) <> 0) = 0 Then
+                    ' scanSteps is sized by a fixed count. An index beyond it during the loop throws
                     ' IndexOutOfRangeException, and the Catch returns the error code.
-                    Dim tj As Short = CShort(NumericBlobReader.ReadInt32(25072))
-                    Dim tjj(NumericBlobReader.ReadInt32(25076) - 1) As Short
+                    Dim stepCount As Short = CShort(NumericBlobReader.ReadInt32(25072))
+                    Dim scanSteps(NumericBlobReader.ReadInt32(25076) - 1) As Short
                     junk = br.ReadBytes(NumericBlobReader.ReadInt32(25080))
                     Alpha1 = br.ReadSingle
                     Alpha2 = br.ReadSingle
@@ -101,17 +101,17 @@ Partial Public Class PowderFileTypes
                     Dim i As Integer = NumericBlobReader.ReadInt32(25088)
                     i = NumericBlobReader.ReadInt32(25092)
                     Do
-                        tj = br.ReadInt16
-                        If tj = NumericBlobReader.ReadInt32(25096) Or i > NumericBlobReader.ReadInt32(25100) Then Exit Do
-                        DataLen = DataLen + NumericBlobReader.ReadInt32(25104)
-                        ' DataLen starts at the value set at the top and advances once per entry
-                        ' stored. After the loop it is the last filled index of tjj, and it bounds
+                        stepCount = br.ReadInt16
+                        If stepCount = NumericBlobReader.ReadInt32(25096) Or i > NumericBlobReader.ReadInt32(25100) Then Exit Do
+                        LastScan = LastScan + NumericBlobReader.ReadInt32(25104)
+                        ' LastScan starts at the value set at the top and advances once per entry
+                        ' stored. After the loop it is the last filled index of scanSteps, and it bounds
                         ' the scan export loop below.
-                        tjj(DataLen) = tj
+                        scanSteps(LastScan) = stepCount
                         i = i + NumericBlobReader.ReadInt32(25108)
                     Loop While i <= NumericBlobReader.ReadInt32(25112)
-                    If tjj(NumericBlobReader.ReadInt32(25116)) = tjj(NumericBlobReader.ReadInt32(25120)) + NumericBlobReader.ReadInt32(25124) Then
-                        tjj(NumericBlobReader.ReadInt32(25128)) = tjj(NumericBlobReader.ReadInt32(25132))
+                    If scanSteps(NumericBlobReader.ReadInt32(25116)) = scanSteps(NumericBlobReader.ReadInt32(25120)) + NumericBlobReader.ReadInt32(25124) Then
+                        scanSteps(NumericBlobReader.ReadInt32(25128)) = scanSteps(NumericBlobReader.ReadInt32(25132))
                     End If
                     ' The skip length depends on how far i advanced. Where the reader lands
                     ' therefore depends on how many table entries the loop consumed.
@@ -140,14 +140,14 @@ Partial Public Class PowderFileTypes
                         junk = br.ReadBytes(NumericBlobReader.ReadInt32(25164))
                         Dim DataStart As Long = fr.Position
                         Dim BadCount As Short = CShort(NumericBlobReader.ReadInt32(25168))
-                        Dim tj6Str As New StringBuilder("")
+                        Dim PointData As New StringBuilder("")
                         ' The block is first read as 16-bit counts. Each value is turned into
                         ' text, and the tail of that text is checked against a marker string.
                         ' Enough matches are taken to mean the width is wrong, and the whole block
                         ' is then reread as 32-bit values from DataStart.
                         For iCount As Integer = NumericBlobReader.ReadInt32(25172) To iTotalNoOfSteps Step NumericBlobReader.ReadInt32(25204)
-                            tj6Str.Append(br.ReadInt16.ToString & StringBlobReader.ReadString(1802))
-                            If String.Compare(Right(tj6Str.ToString, NumericBlobReader.ReadInt32(25176)), StringBlobReader.ReadString(20328), NumericBlobReader.ReadInt32(25180) <> 0) = 0 Then
+                            PointData.Append(br.ReadInt16.ToString & StringBlobReader.ReadString(1802))
+                            If String.Compare(Right(PointData.ToString, NumericBlobReader.ReadInt32(25176)), StringBlobReader.ReadString(20328), NumericBlobReader.ReadInt32(25180) <> 0) = 0 Then
                                 BadCount = CShort(BadCount + NumericBlobReader.ReadInt32(25184))
                                 If BadCount > NumericBlobReader.ReadInt32(25188) Then
                                     ' Rewinding to DataStart discards every 16-bit value already
@@ -157,15 +157,15 @@ Partial Public Class PowderFileTypes
                                     ' Remove is passed the builder's full current length as its
                                     ' count. It therefore clears the text without throwing only
                                     ' when the start index is zero.
-                                    tj6Str.Remove(NumericBlobReader.ReadInt32(25192), tj6Str.Length)
+                                    PointData.Remove(NumericBlobReader.ReadInt32(25192), PointData.Length)
                                     For jCount As Integer = NumericBlobReader.ReadInt32(25196) To iTotalNoOfSteps Step NumericBlobReader.ReadInt32(25200)
-                                        tj6Str.Append(br.ReadInt32.ToString & StringBlobReader.ReadString(1802))
+                                        PointData.Append(br.ReadInt32.ToString & StringBlobReader.ReadString(1802))
                                     Next jCount
                                     Exit For
                                 End If
                             End If
                         Next iCount
-                        If CutStringIntoIntegers(tj6Str.ToString, YValues) Then GoTo Bye
+                        If CutStringIntoIntegers(PointData.ToString, YValues) Then GoTo Bye
                         br.Close()
                         Return CByte(NumericBlobReader.ReadInt32(25208))
                     End If
@@ -175,23 +175,23 @@ Partial Public Class PowderFileTypes
                         ' A Windows Forms timer ticks only through the message loop. The modal
                         ' loop of MsgBox keeps it running, so tmTick fires while the box is open.
                         ' The box's result is not used.
-                        Dim t6 As New System.Windows.Forms.Timer
+                        Dim msgTimer As New System.Windows.Forms.Timer
                         Dim MessageText As String = Path.GetFileName(Fname) & StringBlobReader.ReadString(3691) & (i - NumericBlobReader.ReadInt32(25212)) & StringBlobReader.ReadString(20335)
                         Dim msgboxtitle As String
-                        Dim b1 As MsgBoxStyle = CType(NumericBlobReader.ReadInt32(25216), MsgBoxStyle)
+                        Dim msgStyle As MsgBoxStyle = CType(NumericBlobReader.ReadInt32(25216), MsgBoxStyle)
                         msgboxtitle = StringBlobReader.ReadString(20765)
-                        t6.Interval = NumericBlobReader.ReadInt32(25220)
-                        AddHandler t6.Tick, AddressOf tmTick
-                        t6.Start()
-                        Dim test As MsgBoxResult = MsgBox(MessageText, b1, msgboxtitle)
-                        t6.Stop()
-                        t6.Dispose()
+                        msgTimer.Interval = NumericBlobReader.ReadInt32(25220)
+                        AddHandler msgTimer.Tick, AddressOf tmTick
+                        msgTimer.Start()
+                        Dim answer As MsgBoxResult = MsgBox(MessageText, msgStyle, msgboxtitle)
+                        msgTimer.Stop()
+                        msgTimer.Dispose()
                     End If
 
                     junk = br.ReadBytes(NumericBlobReader.ReadInt32(25224))
-                    ' DataLen is the last tjj index filled, so it bounds the number of scans
+                    ' LastScan is the last scanSteps index filled, so it bounds the number of scans
                     ' exported.
-                    For scan As Integer = NumericBlobReader.ReadInt32(25228) To DataLen Step NumericBlobReader.ReadInt32(25368)
+                    For scan As Integer = NumericBlobReader.ReadInt32(25228) To LastScan Step NumericBlobReader.ReadInt32(25368)
                         junk = br.ReadBytes(NumericBlobReader.ReadInt32(25232))
                         LStart = CDec(br.ReadSingle)
                         If LStart = 0 Then
@@ -212,10 +212,10 @@ Partial Public Class PowderFileTypes
                             If String.Compare(Right(ScanData.ToString, NumericBlobReader.ReadInt32(25260)), StringBlobReader.ReadString(20328), NumericBlobReader.ReadInt32(25264) <> 0) = 0 Then
                                 BadValues = CShort(BadValues + NumericBlobReader.ReadInt32(25268))
                                 If BadValues > NumericBlobReader.ReadInt32(25272) Then
-                                    ' Use2Theta is reused here as a per-scan flag meaning "this
+                                    ' Reread32Bit is reused here as a per-scan flag meaning "this
                                     ' scan was reread as 32-bit". It selects the other skip
                                     ' formula below and is reset after that skip.
-                                    Use2Theta = NumericBlobReader.ReadInt32(25276) <> 0
+                                    Reread32Bit = NumericBlobReader.ReadInt32(25276) <> 0
                                     fr.Position = ScanStart
                                     ScanData.Remove(NumericBlobReader.ReadInt32(25280), ScanData.Length)
                                     For jCount As Integer = NumericBlobReader.ReadInt32(25284) To NumSteps Step NumericBlobReader.ReadInt32(25288)
@@ -245,19 +245,19 @@ Partial Public Class PowderFileTypes
                                 TwoTheta = TwoTheta + LStep
                             Next k
                         End Using
-                        If Not Use2Theta Then
-                            ' Each tjj entry is compared with the steps actually read, and the
+                        If Not Reread32Bit Then
+                            ' Each scanSteps entry is compared with the steps actually read, and the
                             ' rest of that scan's block is skipped. The two formulas differ
                             ' because the byte width of a value changes with the flag set above.
-                            junk = br.ReadBytes((tjj(scan) - NumSteps) * NumericBlobReader.ReadInt32(25344))
+                            junk = br.ReadBytes((scanSteps(scan) - NumSteps) * NumericBlobReader.ReadInt32(25344))
                         Else
                             ' CInt rounds the Double quotient to the nearest whole byte count.
-                            junk = br.ReadBytes(CInt(((tjj(scan) - NumSteps) * NumericBlobReader.ReadInt32(25348) - NumSteps * NumericBlobReader.ReadInt32(25352)) / NumericBlobReader.ReadDouble(25356)))
-                            Use2Theta = NumericBlobReader.ReadInt32(25364) <> 0
+                            junk = br.ReadBytes(CInt(((scanSteps(scan) - NumSteps) * NumericBlobReader.ReadInt32(25348) - NumSteps * NumericBlobReader.ReadInt32(25352)) / NumericBlobReader.ReadDouble(25356)))
+                            Reread32Bit = NumericBlobReader.ReadInt32(25364) <> 0
                         End If
                     Next scan
 
-                ElseIf String.Compare(bb, StringBlobReader.ReadString(20818), NumericBlobReader.ReadInt32(25372) <> 0) = 0 Then
+                ElseIf String.Compare(idText, StringBlobReader.ReadString(20818), NumericBlobReader.ReadInt32(25372) <> 0) = 0 Then
                     junk = br.ReadBytes(NumericBlobReader.ReadInt32(25376))
                     Alpha1 = br.ReadSingle
                     Alpha2 = br.ReadSingle
@@ -277,11 +277,11 @@ Partial Public Class PowderFileTypes
                     br.Close()
                     Return CByte(NumericBlobReader.ReadInt32(25400))
 
-                ElseIf String.Compare(Mid(bb, NumericBlobReader.ReadInt32(25404)), StringBlobReader.ReadString(20827), NumericBlobReader.ReadInt32(25408) <> 0) = 0 Then
+                ElseIf String.Compare(Mid(idText, NumericBlobReader.ReadInt32(25404)), StringBlobReader.ReadString(20827), NumericBlobReader.ReadInt32(25408) <> 0) = 0 Then
                     ' A single byte selects the sub-layout: one exact value, or a range of values.
                     ' Any other value reads nothing more and ends at Bye.
-                    Dim notday As Byte = br.ReadByte
-                    If notday = NumericBlobReader.ReadInt32(25412) Then
+                    Dim subLayout As Byte = br.ReadByte
+                    If subLayout = NumericBlobReader.ReadInt32(25412) Then
                         junk = br.ReadBytes(NumericBlobReader.ReadInt32(25416))
                         Alpha1 = CSng(br.ReadDouble)
                         Alpha2 = CSng(br.ReadDouble)
@@ -317,16 +317,16 @@ Partial Public Class PowderFileTypes
                                 End If
                             End If
                         End While
-                        Dim tj6Str As New StringBuilder("")
+                        Dim PointData As New StringBuilder("")
                         For iCount As Integer = NumericBlobReader.ReadInt32(25460) To iTotalNoOfSteps Step NumericBlobReader.ReadInt32(25464)
                             LstartTest = LstartTest + CSng(LStep)
                             If LstartTest > CSng(LStop) Then Exit For
-                            tj6Str.Append(br.ReadSingle.ToString & StringBlobReader.ReadString(1802))
+                            PointData.Append(br.ReadSingle.ToString & StringBlobReader.ReadString(1802))
                         Next iCount
-                        If CutStringIntoIntegers(tj6Str.ToString, YValues) Then GoTo Bye
+                        If CutStringIntoIntegers(PointData.ToString, YValues) Then GoTo Bye
                         br.Close()
                         Return CByte(NumericBlobReader.ReadInt32(25468))
-                    ElseIf notday >= NumericBlobReader.ReadInt32(25472) AndAlso notday <= NumericBlobReader.ReadInt32(25476) Then
+                    ElseIf subLayout >= NumericBlobReader.ReadInt32(25472) AndAlso subLayout <= NumericBlobReader.ReadInt32(25476) Then
                         br.ReadBytes(NumericBlobReader.ReadInt32(25480))
                         Alpha1 = CSng(br.ReadDouble)
                         Alpha2 = CSng(br.ReadDouble)
@@ -337,18 +337,18 @@ Partial Public Class PowderFileTypes
                         LStep = CDec(br.ReadSingle)
                         Dim iTotalNoOfSteps As Integer = CInt((LStop - LStart) / LStep + 1)
                         br.ReadBytes(NumericBlobReader.ReadInt32(25488))
-                        Dim tj6Str As New StringBuilder("")
+                        Dim PointData As New StringBuilder("")
                         For iCount As Integer = NumericBlobReader.ReadInt32(25492) To iTotalNoOfSteps Step NumericBlobReader.ReadInt32(25496)
                             LstartTest = LstartTest + CSng(LStep)
                             If LstartTest > CSng(LStop) Then Exit For
-                            tj6Str.Append(br.ReadSingle.ToString & StringBlobReader.ReadString(1802))
+                            PointData.Append(br.ReadSingle.ToString & StringBlobReader.ReadString(1802))
                         Next iCount
-                        If CutStringIntoIntegers(tj6Str.ToString, YValues) Then GoTo Bye
+                        If CutStringIntoIntegers(PointData.ToString, YValues) Then GoTo Bye
                         br.Close()
                         Return CByte(NumericBlobReader.ReadInt32(25500))
                     End If
 
-                ElseIf String.Compare(bb, StringBlobReader.ReadString(20842), NumericBlobReader.ReadInt32(25504) <> 0) = 0 Then
+                ElseIf String.Compare(idText, StringBlobReader.ReadString(20842), NumericBlobReader.ReadInt32(25504) <> 0) = 0 Then
                     Dim NumPoints As Integer = br.ReadInt32
                     junk = br.ReadBytes(NumericBlobReader.ReadInt32(25508))
                     LStep = CDec(br.ReadSingle)
@@ -367,7 +367,7 @@ Partial Public Class PowderFileTypes
                     br.Close()
                     Return CByte(NumericBlobReader.ReadInt32(25536))
 
-                ElseIf String.Compare(bb, StringBlobReader.ReadString(20851), NumericBlobReader.ReadInt32(25540) <> 0) = 0 Then
+                ElseIf String.Compare(idText, StringBlobReader.ReadString(20851), NumericBlobReader.ReadInt32(25540) <> 0) = 0 Then
                     junk = br.ReadBytes(NumericBlobReader.ReadInt32(25544))
                     ' ReadChar returns a char, and it is converted to its code to give the scan
                     ' count.
@@ -376,17 +376,17 @@ Partial Public Class PowderFileTypes
                     ' count shows the notice and exports each scan to its own file.
                     If NumScans <> NumericBlobReader.ReadInt32(25548) Then
                         If Not suppressMsg Then
-                            Dim t6 As New System.Windows.Forms.Timer
+                            Dim msgTimer As New System.Windows.Forms.Timer
                             Dim MessageText As String = Path.GetFileName(Fname) & StringBlobReader.ReadString(3691) & NumScans & StringBlobReader.ReadString(20860)
                             Dim msgboxtitle As String
-                            Dim b1 As MsgBoxStyle = CType(NumericBlobReader.ReadInt32(25552), MsgBoxStyle)
+                            Dim msgStyle As MsgBoxStyle = CType(NumericBlobReader.ReadInt32(25552), MsgBoxStyle)
                             msgboxtitle = StringBlobReader.ReadString(21300)
-                            t6.Interval = NumericBlobReader.ReadInt32(25556)
-                            AddHandler t6.Tick, AddressOf tmTick
-                            t6.Start()
-                            Dim test As MsgBoxResult = MsgBox(MessageText, b1, msgboxtitle)
-                            t6.Stop()
-                            t6.Dispose()
+                            msgTimer.Interval = NumericBlobReader.ReadInt32(25556)
+                            AddHandler msgTimer.Tick, AddressOf tmTick
+                            msgTimer.Start()
+                            Dim answer As MsgBoxResult = MsgBox(MessageText, msgStyle, msgboxtitle)
+                            msgTimer.Stop()
+                            msgTimer.Dispose()
                         End If
                         While fr.Position <> fr.Length
                             If Convert.ToInt16(br.ReadChar) = NumericBlobReader.ReadInt32(25560) Then
@@ -601,36 +601,36 @@ Partial Public Class PowderFileTypes
                         Return CByte(NumericBlobReader.ReadInt32(25960))
                     End If
 
-                ElseIf String.Compare(bb, StringBlobReader.ReadString(21349), NumericBlobReader.ReadInt32(25964) <> 0) <> 0 Then
-                    Dim t6 As New System.Windows.Forms.Timer
+                ElseIf String.Compare(idText, StringBlobReader.ReadString(21349), NumericBlobReader.ReadInt32(25964) <> 0) <> 0 Then
+                    Dim msgTimer As New System.Windows.Forms.Timer
                     Dim MessageText As String = StringBlobReader.ReadString(21358)
                     Dim msgboxtitle As String
-                    Dim b1 As MsgBoxStyle = CType(NumericBlobReader.ReadInt32(25968), MsgBoxStyle)
+                    Dim msgStyle As MsgBoxStyle = CType(NumericBlobReader.ReadInt32(25968), MsgBoxStyle)
                     msgboxtitle = StringBlobReader.ReadString(21598)
-                    Dim test As MsgBoxResult
+                    Dim answer As MsgBoxResult
                     ' When ScintagOrVMS already holds one of the two stored answers, the dialog is
                     ' skipped and the matching result is used. Both outcomes below record their
                     ' answer in ScintagOrVMS.
                     If ScintagOrVMS = NumericBlobReader.ReadInt32(25972) Then
-                        test = CType(NumericBlobReader.ReadInt32(25976), MsgBoxResult)
+                        answer = CType(NumericBlobReader.ReadInt32(25976), MsgBoxResult)
                     ElseIf ScintagOrVMS = NumericBlobReader.ReadInt32(25980) Then
-                        test = CType(NumericBlobReader.ReadInt32(25984), MsgBoxResult)
+                        answer = CType(NumericBlobReader.ReadInt32(25984), MsgBoxResult)
                     Else
-                        t6.Interval = NumericBlobReader.ReadInt32(25988)
-                        AddHandler t6.Tick, AddressOf tmTick
-                        t6.Start()
-                        test = MsgBox(MessageText, b1, msgboxtitle)
-                        t6.Stop()
-                        t6.Dispose()
+                        msgTimer.Interval = NumericBlobReader.ReadInt32(25988)
+                        AddHandler msgTimer.Tick, AddressOf tmTick
+                        msgTimer.Start()
+                        answer = MsgBox(MessageText, msgStyle, msgboxtitle)
+                        msgTimer.Stop()
+                        msgTimer.Dispose()
                     End If
 
                     ' The answer selects between two layouts, and each layout stores its own value
                     ' in ScintagOrVMS for later reads.
-                    If CInt(test) = NumericBlobReader.ReadInt32(25992) Then
+                    If CInt(answer) = NumericBlobReader.ReadInt32(25992) Then
                         ScintagOrVMS = NumericBlobReader.ReadInt32(25996)
                         junk = br.ReadBytes(NumericBlobReader.ReadInt32(26000))
-                        Dim notday As Short = Convert.ToInt16(br.ReadChar)
-                        If notday = NumericBlobReader.ReadInt32(26004) Then
+                        Dim subLayout As Short = Convert.ToInt16(br.ReadChar)
+                        If subLayout = NumericBlobReader.ReadInt32(26004) Then
                             fr.Position = NumericBlobReader.ReadInt32(26008)
                             br.ReadBytes(NumericBlobReader.ReadInt32(26012))
                             LStart = CDec(br.ReadDouble)
@@ -694,18 +694,18 @@ Partial Public Class PowderFileTypes
                                 iTotalNoOfSteps = br.ReadInt32
                                 LStep = (LStop - LStart) / (iTotalNoOfSteps - NumericBlobReader.ReadInt32(26120))
                             End If
-                            Dim tj6Str As New StringBuilder("")
+                            Dim PointData As New StringBuilder("")
                             ' Each point is a pair of Int32 values: the count, then a time.
                             ' DefaultCommonStepTime is overwritten on every pair, so it ends
                             ' holding the last point's scaled time.
                             For iCount As Integer = NumericBlobReader.ReadInt32(26124) To iTotalNoOfSteps Step NumericBlobReader.ReadInt32(26132)
-                                tj6Str.Append(br.ReadInt32.ToString & StringBlobReader.ReadString(1802))
+                                PointData.Append(br.ReadInt32.ToString & StringBlobReader.ReadString(1802))
                                 DefaultCommonStepTime = br.ReadInt32 / NumericBlobReader.ReadSingle(26128)
                             Next iCount
-                            If CutStringIntoIntegers(tj6Str.ToString, YValues) Then GoTo Bye
+                            If CutStringIntoIntegers(PointData.ToString, YValues) Then GoTo Bye
                             br.Close()
                             Return CByte(NumericBlobReader.ReadInt32(26136))
-                        ElseIf notday = NumericBlobReader.ReadInt32(26140) Then
+                        ElseIf subLayout = NumericBlobReader.ReadInt32(26140) Then
                             fr.Position = NumericBlobReader.ReadInt32(26144)
                             br.ReadBytes(NumericBlobReader.ReadInt32(26148))
                             LStart = CDec(br.ReadDouble)
@@ -721,15 +721,15 @@ Partial Public Class PowderFileTypes
                             junk = br.ReadBytes(NumericBlobReader.ReadInt32(26164))
                             Dim iTotalNoOfSteps As Integer = br.ReadInt32
                             LStep = (LStop - LStart) / (iTotalNoOfSteps - NumericBlobReader.ReadInt32(26168))
-                            Dim tj6Str As New StringBuilder("")
+                            Dim PointData As New StringBuilder("")
                             br.ReadBytes(NumericBlobReader.ReadInt32(26172))
                             ' Each Int32 count is followed by a fixed number of bytes that are
                             ' skipped.
                             For iCount As Integer = NumericBlobReader.ReadInt32(26176) To iTotalNoOfSteps Step NumericBlobReader.ReadInt32(26184)
-                                tj6Str.Append(br.ReadInt32.ToString & StringBlobReader.ReadString(1802))
+                                PointData.Append(br.ReadInt32.ToString & StringBlobReader.ReadString(1802))
                                 junk = br.ReadBytes(NumericBlobReader.ReadInt32(26180))
                             Next iCount
-                            If CutStringIntoIntegers(tj6Str.ToString, YValues) Then GoTo Bye
+                            If CutStringIntoIntegers(PointData.ToString, YValues) Then GoTo Bye
                             br.Close()
                             Return CByte(NumericBlobReader.ReadInt32(26188))
                         End If
@@ -756,18 +756,18 @@ Partial Public Class PowderFileTypes
                         Else
                             junk = br.ReadBytes(NumericBlobReader.ReadInt32(26248))
                         End If
-                        Dim tj6Str As New StringBuilder("")
+                        Dim PointData As New StringBuilder("")
                         For iCount As Integer = NumericBlobReader.ReadInt32(26252) To iTotalNoOfSteps Step NumericBlobReader.ReadInt32(26260)
                             LstartTest = LstartTest + CSng(LStep)
                             If LstartTest > CSng(LStop) Then Exit For
-                            tj6Str.Append((br.ReadSingle / NumericBlobReader.ReadSingle(26256)).ToString & StringBlobReader.ReadString(1802))
+                            PointData.Append((br.ReadSingle / NumericBlobReader.ReadSingle(26256)).ToString & StringBlobReader.ReadString(1802))
                         Next iCount
-                        If CutStringIntoIntegers(tj6Str.ToString, YValues) Then GoTo Bye
+                        If CutStringIntoIntegers(PointData.ToString, YValues) Then GoTo Bye
                         br.Close()
                         Return CByte(NumericBlobReader.ReadInt32(26264))
                     End If
 
-                ElseIf String.Compare(bb, StringBlobReader.ReadString(21349), NumericBlobReader.ReadInt32(26268) <> 0) = 0 Then
+                ElseIf String.Compare(idText, StringBlobReader.ReadString(21349), NumericBlobReader.ReadInt32(26268) <> 0) = 0 Then
                     junk = br.ReadBytes(NumericBlobReader.ReadInt32(26272))
                     Dim NumScans As Short = Convert.ToInt16(br.ReadChar)
                     junk = br.ReadBytes(NumericBlobReader.ReadInt32(26276))
@@ -821,17 +821,17 @@ Partial Public Class PowderFileTypes
                     End If
 
                     If Not suppressMsg Then
-                        Dim t6 As New System.Windows.Forms.Timer
+                        Dim msgTimer As New System.Windows.Forms.Timer
                         Dim MessageText As String = Path.GetFileName(Fname) & StringBlobReader.ReadString(3691) & NumScans & StringBlobReader.ReadString(20860)
                         Dim msgboxtitle As String
-                        Dim b1 As MsgBoxStyle = CType(NumericBlobReader.ReadInt32(26352), MsgBoxStyle)
+                        Dim msgStyle As MsgBoxStyle = CType(NumericBlobReader.ReadInt32(26352), MsgBoxStyle)
                         msgboxtitle = StringBlobReader.ReadString(21300)
-                        t6.Interval = NumericBlobReader.ReadInt32(26356)
-                        AddHandler t6.Tick, AddressOf tmTick
-                        t6.Start()
-                        Dim test As MsgBoxResult = MsgBox(MessageText, b1, msgboxtitle)
-                        t6.Stop()
-                        t6.Dispose()
+                        msgTimer.Interval = NumericBlobReader.ReadInt32(26356)
+                        AddHandler msgTimer.Tick, AddressOf tmTick
+                        msgTimer.Start()
+                        Dim answer As MsgBoxResult = MsgBox(MessageText, msgStyle, msgboxtitle)
+                        msgTimer.Stop()
+                        msgTimer.Dispose()
                     End If
 
                     For scan As Integer = NumericBlobReader.ReadInt32(26360) To NumScans Step NumericBlobReader.ReadInt32(26444)
