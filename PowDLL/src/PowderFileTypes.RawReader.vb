@@ -44,8 +44,7 @@ Partial Public Class PowderFileTypes
                     Dim dl As Short = br.ReadInt16
                     br.ReadBytes(NumericBlobReader.ReadInt32(24972))
                     LStep = CDec(br.ReadSingle)
-                    Dim iv As Single = br.ReadSingle
-                    LStart = CDec(iv)
+                    LStart = CDec(br.ReadSingle)
                     ' LStop is not stored in this layout. It is computed from the point count, so
                     ' it always lands on the start-plus-step grid.
                     LStop = (dl - NumericBlobReader.ReadInt32(24976)) * LStep + LStart
