@@ -258,14 +258,14 @@ Partial Public Class PowderFileTypes
                 End If
 
                 With sw
-                    .WriteLine(C0100000)
-                    .WriteLine(FormHeader(C1036, C4040, New Decimal() {LStart, LStop, LStep, LStart, CDec(Alpha1)}))
+                    .WriteLine(TitleLine)
+                    .WriteLine(FormHeader(HeaderFieldWidth, DecimalPlaces, New Decimal() {LStart, LStop, LStep, LStart, CDec(Alpha1)}))
                     ' The point count in the header comes from the final length of Points.
-                    .WriteLine(C1037 & CStr(Points.Length) & C40)
-                    .WriteLine(C8 & Format(PowderFileTypes.FileDateTime, ""))
-                    .WriteLine(C8 & Format(PowderFileTypes.FileDateTime, ""))
-                    .WriteLine(C0000000)
-                    .WriteLine(C00000FF)
+                    .WriteLine(ScanPrefix & CStr(Points.Length) & PointsSuffix)
+                    .WriteLine(DatePrefix & Format(PowderFileTypes.FileDateTime, ""))
+                    .WriteLine(DatePrefix & Format(PowderFileTypes.FileDateTime, ""))
+                    .WriteLine(ColumnsLine)
+                    .WriteLine(DataLine)
                 End With
 
                 ' The angle column is rebuilt as LStart + k*LStep, not read from buf.
@@ -273,7 +273,7 @@ Partial Public Class PowderFileTypes
 
                 For k As Integer = 0 To UBound(Points)
                     ' Each row holds the angle, the intensity and a fixed zero column.
-                    sw.WriteLine(FormHeader(C1038, C4040, New Decimal() {l}) & FormHeader(C1039, C4040, New Decimal() {Points(k)}) & C0X00M1699 & FormHeader(C1039, C4040, New Decimal() {0}) & C0X00M1699)
+                    sw.WriteLine(FormHeader(AngleFieldWidth, DecimalPlaces, New Decimal() {l}) & FormHeader(IntensityFieldWidth, DecimalPlaces, New Decimal() {Points(k)}) & ColumnSeparator & FormHeader(IntensityFieldWidth, DecimalPlaces, New Decimal() {0}) & ColumnSeparator)
                     l = l + LStep
                 Next k
 
