@@ -6,6 +6,6 @@ Partial Public Class PowderFileTypes
         ''' Extra delimiter of the CIF header look-ups: the line feed that ends each collected header
         ''' line (the RIG reader passes the same Chr(10) for its header).
         ''' </summary>
-        Private Const mqok As Char = ControlChars.Lf
+        Private Const HeaderLineEnd As Char = ControlChars.Lf
     End Structure
 End Class

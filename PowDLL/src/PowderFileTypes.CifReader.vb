@@ -36,10 +36,10 @@ Partial Public Class PowderFileTypes
             Loop
 
             ' Only header lines before the wavelength tag are searched.
-            LStep = CDec(ReturnFirstValueFromString(RawData, "_pd_proc_2theta_range_increment", mqok))
-            LStart = CDec(ReturnFirstValueFromString(RawData, "_pd_proc_2theta_range_min", mqok))
-            LStop = CDec(ReturnFirstValueFromString(RawData, "_pd_proc_2theta_range_max", mqok))
-            Alpha1 = CSng(ReturnFirstValueFromString(RawData, "_pd_meas_wavelength_ka1", mqok))
+            LStep = CDec(ReturnFirstValueFromString(RawData, "_pd_proc_2theta_range_increment", HeaderLineEnd))
+            LStart = CDec(ReturnFirstValueFromString(RawData, "_pd_proc_2theta_range_min", HeaderLineEnd))
+            LStop = CDec(ReturnFirstValueFromString(RawData, "_pd_proc_2theta_range_max", HeaderLineEnd))
+            Alpha1 = CSng(ReturnFirstValueFromString(RawData, "_pd_meas_wavelength_ka1", HeaderLineEnd))
             ' Fixed, not read from the file.
             Alpha2 = 1.54429F
             Ratio = 0.5F
