@@ -5,16 +5,16 @@ Partial Public Class PowderFileTypes
     Partial Private Structure filePLV
         ' Markers and keys of the PLV header: the writer writes them, the reader looks for them.
         ''' <summary>First word of the header's first line; a first line holding it selects the keyed header.</summary>
-        Const SaxsPLV As String = "PLV"
+        Const PlvMarker As String = "PLV"
         ''' <summary>Start of the Alpha1 line.</summary>
-        Const FromAlphaC As String = "alpha1 ="
+        Const Alpha1Key As String = "alpha1 ="
         ''' <summary>Start of the Alpha2 line.</summary>
-        Const FromTypic As String = "alpha2 ="
+        Const Alpha2Key As String = "alpha2 ="
         ''' <summary>Start of the ratio line.</summary>
-        Const FromRatio As String = "ratio ="
+        Const RatioKey As String = "ratio ="
         ''' <summary>Token that comes before a header value ("alpha1 = 1.540560 rad").</summary>
-        Const SaxsASCII As String = "="
+        Const ValueMarker As String = "="
         ''' <summary>Last header line; the angle/intensity pairs follow it.</summary>
-        Const NextPart As String = "fixed format for xystep"
+        Const LastHeaderLine As String = "fixed format for xystep"
     End Structure
 End Class

@@ -27,13 +27,13 @@ Partial Public Class PowderFileTypes
                 wasAlpha = True
                 BufferLn = Strm.ReadLine()
 
-                ' A first line holding SaxsPLV selects the header layout. Any other file is read
+                ' A first line holding PlvMarker selects the header layout. Any other file is read
                 ' as start, step and Alpha1 on one line each, followed by the intensities.
-                If InStr(BufferLn, SaxsPLV) > 0 Then
+                If InStr(BufferLn, PlvMarker) > 0 Then
 L23_Alpha1:
-                    ' Once the NextPart line is reached, BufferLn still holds it, so every later
+                    ' Once LastHeaderLine is reached, BufferLn still holds it, so every later
                     ' search stops at once and its field takes the default.
-                    If InStr(BufferLn, NextPart) > 0 OrElse Strm.EndOfStream Then
+                    If InStr(BufferLn, LastHeaderLine) > 0 OrElse Strm.EndOfStream Then
                         'не нашли альфа1.
                         Alpha1 = DefaultAlpha1
                         wasAlpha = False
@@ -44,12 +44,12 @@ L23_Alpha1:
                     ' an empty string, so InStr keeps working.
                     BufferLn = Strm.ReadLine() & ""
                     tmpStr = BufferLn
-                    If InStr(BufferLn, FromAlphaC) <= 0 Then
+                    If InStr(BufferLn, Alpha1Key) <= 0 Then
                         GoTo L23_Alpha1
                     End If
                     If wasAlpha = True Then
 
-                        Alpha1 = CSng(ReturnFirstValueFromString(tmpStr, SaxsASCII, " "c))
+                        Alpha1 = CSng(ReturnFirstValueFromString(tmpStr, ValueMarker, " "c))
                     End If
 L23_Alpha2:
                     'Ищем по Alpha1
@@ -75,7 +75,7 @@ L23_Alpha2:
 L16_Alpha2:
                     wasAlpha = True
 L17_A2:
-                    If InStr(BufferLn, NextPart) > 0 OrElse Strm.EndOfStream Then
+                    If InStr(BufferLn, LastHeaderLine) > 0 OrElse Strm.EndOfStream Then
                         'не нашли альфа2.
                         Alpha2 = DefaultAlpha2
                         wasAlpha = False
@@ -85,17 +85,17 @@ L17_A2:
                     BufferLn = Strm.ReadLine() & ""
                     tmpStr = BufferLn
                     buf = BufferLn
-                    If InStr(buf, FromTypic) <= 0 Then
+                    If InStr(buf, Alpha2Key) <= 0 Then
                         GoTo L17_A2
                     End If
                     If wasAlpha = True Then
-                        Dim tmpalpha2 As Decimal = ReturnFirstValueFromString(tmpStr, SaxsASCII, " "c)
+                        Dim tmpalpha2 As Decimal = ReturnFirstValueFromString(tmpStr, ValueMarker, " "c)
                         Alpha2 = CSng(tmpalpha2)
                     End If
 L19_Ratio:
                     wasAlpha = True
 L21_Ratio:
-                    If InStr(BufferLn, NextPart) > 0 OrElse Strm.EndOfStream Then
+                    If InStr(BufferLn, LastHeaderLine) > 0 OrElse Strm.EndOfStream Then
                         'не нашли соотношение.
                         Ratio = DefaultRatio
                         wasAlpha = False
@@ -104,22 +104,22 @@ L21_Ratio:
                     BufferLn = String.Empty
                     BufferLn = Strm.ReadLine() & ""
                     tmpStr = BufferLn
-                    If InStr(BufferLn, FromRatio) <= 0 Then
+                    If InStr(BufferLn, RatioKey) <= 0 Then
                         GoTo L21_Ratio
                     End If
                     If wasAlpha = True Then
-                        Dim tmpRatio As Single = ReturnFirstValueFromString(tmpStr, SaxsASCII, " "c)
+                        Dim tmpRatio As Single = ReturnFirstValueFromString(tmpStr, ValueMarker, " "c)
                         Ratio = tmpRatio
                     End If
 L23_Manual:
-                    ' This skips to the NextPart line unless the header search already stopped
+                    ' This skips to LastHeaderLine unless the header search already stopped
                     ' there. Everything after it is the data block.
-                    If InStr(BufferLn, NextPart) = 0 Then
+                    If InStr(BufferLn, LastHeaderLine) = 0 Then
                         Do
                             BufferLn = String.Empty
                             BufferLn = Strm.ReadLine() & ""
                             tmpStr = BufferLn
-                        Loop While InStr(BufferLn, NextPart) <= 0 AndAlso Not Strm.EndOfStream
+                        Loop While InStr(BufferLn, LastHeaderLine) <= 0 AndAlso Not Strm.EndOfStream
                     Else
                         BufferLn = String.Empty
                         buf = String.Empty

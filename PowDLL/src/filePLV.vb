@@ -273,7 +273,7 @@ Partial Public Class PowderFileTypes
                 End If
 
 
-                l_vote = SaxsPLV & " " & PowderFileTypes.VersionID & vbCrLf & Fname & vbCrLf & "project = " & Chr(34) & "Prefereed Orientation Correction" & Chr(34) & vbCrLf & _
+                l_vote = PlvMarker & " " & PowderFileTypes.VersionID & vbCrLf & Fname & vbCrLf & "project = " & Chr(34) & "Prefereed Orientation Correction" & Chr(34) & vbCrLf & _
                          "PreferredOrientationCorrection = " & Chr(34) & Now.ToString("yyyy-MM-dd HH:mm:ss") & Chr(34) & vbCrLf & "FrV = " & Chr(34) & _
                          Now.ToString("yyyy-MM-dd HH:mm:ss") & Chr(34) & vbCrLf & _
                          "start = " & LStart.ToString("0.00000", Globalization.CultureInfo.InvariantCulture) & " eV" & vbCrLf & "stop = " & LStop.ToString("0.00000", Globalization.CultureInfo.InvariantCulture) & " eV" & vbCrLf & "step = " & LStep.ToString("0.00000", Globalization.CultureInfo.InvariantCulture) & " eV" & vbCrLf & _
