@@ -13,5 +13,5 @@ Partial Public Class PowderFileTypes
     ''' Separator the INEL, RD and SD readers put after each value before the list is parsed into
     ''' Points: a blank, as the DAT reader joins its intensities.
     ''' </summary>
-    Private Const ReplaceTableText As String = " "
+    Private Const ValueSeparator As String = " "
 End Class

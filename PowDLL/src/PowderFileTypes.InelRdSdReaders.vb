@@ -50,9 +50,9 @@ Partial Public Class PowderFileTypes
                     For j = 0 To 0
                         ' Exactly 1800 singles are read, whatever LStop holds.
                         For i = 1 To 1801 - 1
-                            ' ReplaceTableText separates the values so that CutStringIntoIntegers can
+                            ' ValueSeparator separates the values so that CutStringIntoIntegers can
                             ' split them into Points.
-                            buf.Append(CStr(CStr(binR.ReadSingle) & ReplaceTableText))
+                            buf.Append(CStr(CStr(binR.ReadSingle) & ValueSeparator))
                         Next i
                         If i = 1801 And j = 0 Then
                             Exit For
@@ -125,13 +125,13 @@ Partial Public Class PowderFileTypes
                         ' Intensities are stored as unsigned integers in thousandths. Values above
                         ' 2^24 lose precision in Single.
                         Dim buf9 = CSng(binR.ReadUInt32) / 1000
-                        buf.Append(CStr(CStr(buf9) & ReplaceTableText))
+                        buf.Append(CStr(CStr(buf9) & ValueSeparator))
                     Next j
                     ' One more value may follow the scan. If the stream ends first, the exception
                     ' is swallowed and the points already read are kept.
                     Try
                         Dim buf10 = (CSng(binR.ReadUInt32) / 1000)
-                        buf.Append(CStr(CStr(buf10) & ReplaceTableText))
+                        buf.Append(CStr(CStr(buf10) & ValueSeparator))
                     Catch
                     End Try
                     If CutStringIntoIntegers(buf.ToString, Me.Points) = False Then
@@ -157,7 +157,7 @@ Partial Public Class PowderFileTypes
                     Dim buf12 As New StringBuilder("")
                     For j = 1 To tempStep
                         Dim buf10 = (CSng(binR.ReadUInt32) / 1000)
-                        buf12.Append(CStr(CStr(buf10) & ReplaceTableText))
+                        buf12.Append(CStr(CStr(buf10) & ValueSeparator))
                         ' Each pair is an intensity followed by a step time, both in thousandths.
                         ' Only the last step time stays in DefaultCommonStepTime.
                         DefaultCommonStepTime = CSng(binR.ReadUInt32) / 1000
@@ -225,7 +225,7 @@ Partial Public Class PowderFileTypes
                         ' Multiplying and dividing by 1000 leaves the raw count, so SD points are
                         ' not scaled the way RD points are.
                         Dim buf10 = (CSng(binR.ReadUInt32) * (1000)) / 1000
-                        buf.Append(CStr(CStr(buf10) & ReplaceTableText))
+                        buf.Append(CStr(CStr(buf10) & ValueSeparator))
                     Next i
                     If CutStringIntoIntegers(buf.ToString, Me.Points) = False Then
                         binR.Close()
