@@ -34,20 +34,20 @@ Partial Public Class PowderFileTypes
                 Dim n As Integer = UBound(Points)
 
                 l = startOrig
-                Dim lambda(), Y1a() As Double, x(), Y2a() As Double, xx(), buf() As Double
-                Dim n1 As Integer
+                Dim intensities(), newIntensities() As Double, x(), originalAngles() As Double, lpOld(), newAngles() As Double
+                Dim newCount As Integer
 
                 Dim i As Integer
-                ' The original grid is LStart + i*LStep for i = 0..n. Y2a keeps these original
+                ' The original grid is LStart + i*LStep for i = 0..n. originalAngles keeps these original
                 ' angles because x is replaced later, and the LP correction needs the angles from
                 ' before the change.
                 For i = 0 To n
-                    ReDim Preserve x(i), Y2a(i)
+                    ReDim Preserve x(i), originalAngles(i)
                     x(i) = CDbl(l)
-                    Y2a(i) = CDbl(l)
+                    originalAngles(i) = CDbl(l)
                     l += stepOrig
-                    ReDim Preserve lambda(i)
-                    lambda(i) = CDbl(Points(i))
+                    ReDim Preserve intensities(i)
+                    intensities(i) = CDbl(Points(i))
                 Next i
 
                 'transform needed
@@ -73,34 +73,34 @@ Partial Public Class PowderFileTypes
                         Case Else
                             LStep = stepOrig
                     End Select
-                    ' From here on, n1 is used as the number of points in the new grid buf.
-                    buf = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), n1)
-                    Y1a = dataLib.CSplineAFunc(x, lambda, n + 1, buf, n1)
+                    ' From here on, newCount is used as the number of points in the new grid newAngles.
+                    newAngles = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), newCount)
+                    newIntensities = dataLib.CSplineAFunc(x, intensities, n + 1, newAngles, newCount)
 
-                    For i = 0 To n1 - 1
+                    For i = 0 To newCount - 1
                         If itype = 2 Then
-                            Y1a(i) = Math.Log10(Y1a(i))
+                            newIntensities(i) = Math.Log10(newIntensities(i))
                         ElseIf itype = 1 Then
-                            Y1a(i) = Math.Sqrt(Y1a(i))
+                            newIntensities(i) = Math.Sqrt(newIntensities(i))
                         Else
-                            Y1a(i) = Y1a(i)
+                            newIntensities(i) = newIntensities(i)
                         End If
                     Next i
                     ' x now holds the resampled angles, so the anode conversion below works on the
                     ' new grid.
-                    ReDim x(n1 - 1)
-                    For i = 0 To n1 - 1
-                        x(i) = buf(i)
+                    ReDim x(newCount - 1)
+                    For i = 0 To newCount - 1
+                        x(i) = newAngles(i)
                     Next i
                     'now write to ARD and UXD file
-                    ReDim Points(n1 - 1)
-                    For i = 0 To n1 - 1
-                        Points(i) = CDec(Y1a(i))
+                    ReDim Points(newCount - 1)
+                    For i = 0 To newCount - 1
+                        Points(i) = CDec(newIntensities(i))
                     Next i
                     ' The anode change below starts from the resampled pattern.
-                    n = n1 - 1
-                    lambda = Y1a
-                    Y2a = buf
+                    n = newCount - 1
+                    intensities = newIntensities
+                    originalAngles = newAngles
                 End If
 
                 Select Case True
@@ -228,24 +228,24 @@ Partial Public Class PowderFileTypes
                         ' With a single point there are no gaps. The Decimal division then throws
                         ' and the function returns 1.
                         LStep = sum / step_ar.Length
-                        buf = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), n1)
-                        Y1a = dataLib.CSplineAFunc(x, lambda, n + 1, buf, n1)
-                        ' From here on the pattern has the n1 points of the new grid.
-                        n = n1 - 1
+                        newAngles = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), newCount)
+                        newIntensities = dataLib.CSplineAFunc(x, intensities, n + 1, newAngles, newCount)
+                        ' From here on the pattern has the newCount points of the new grid.
+                        n = newCount - 1
                         If LPCorrection Then
-                            Dim yk() As Double
+                            Dim lpNew() As Double
                             For i = 0 To n
-                                ReDim Preserve xx(i), yk(i)
+                                ReDim Preserve lpOld(i), lpNew(i)
                                 ' Each intensity is scaled by the correction factor at the new
-                                ' angle divided by the factor at the original angle from Y2a.
-                                xx(i) = (1 + Math.Pow(Math.Cos(Y2a(i) * Math.PI / 360), 2)) / Math.Sin(Y2a(i) * 2 * Math.PI / 360) / Math.Sin(Y2a(i) * Math.PI / 360)
-                                yk(i) = (1 + Math.Pow(Math.Cos(buf(i) * Math.PI / 360), 2)) / Math.Sin(buf(i) * 2 * Math.PI / 360) / Math.Sin(buf(i) * Math.PI / 360)
-                                Y1a(i) = Y1a(i) * (yk(i) / xx(i))
+                                ' angle divided by the factor at the original angle from originalAngles.
+                                lpOld(i) = (1 + Math.Pow(Math.Cos(originalAngles(i) * Math.PI / 360), 2)) / Math.Sin(originalAngles(i) * 2 * Math.PI / 360) / Math.Sin(originalAngles(i) * Math.PI / 360)
+                                lpNew(i) = (1 + Math.Pow(Math.Cos(newAngles(i) * Math.PI / 360), 2)) / Math.Sin(newAngles(i) * 2 * Math.PI / 360) / Math.Sin(newAngles(i) * Math.PI / 360)
+                                newIntensities(i) = newIntensities(i) * (lpNew(i) / lpOld(i))
                             Next i
                         End If
                         ReDim Points(n)
                         For i = 0 To n
-                            Points(i) = CDec(Y1a(i))
+                            Points(i) = CDec(newIntensities(i))
                         Next i
                 End Select
 
@@ -268,7 +268,7 @@ Partial Public Class PowderFileTypes
                     .WriteLine(DataLine)
                 End With
 
-                ' The angle column is rebuilt as LStart + k*LStep, not read from buf.
+                ' The angle column is rebuilt as LStart + k*LStep, not read from newAngles.
                 l = LStart
 
                 For k As Integer = 0 To UBound(Points)
