@@ -6,13 +6,13 @@ Partial Public Class PowderFileTypes
 
         Public Function FromObjectToFile(ByVal Fname As String, Optional ByVal sh As ShowErrors = ShowErrors.DontShowErr) As Byte
             Dim X() As Double
-            Dim XRaw() As Double
-            Dim ZZ() As Double
-            Dim XX() As Double = Nothing
-            Dim YNew() As Double = Nothing
-            Dim IndXNew As Integer
-            Dim dcalc As Double()
-            Dim Ycor As Double()
+            Dim rawIntensities() As Double
+            Dim newIntensities() As Double
+            Dim originalAngles() As Double = Nothing
+            Dim newAngles() As Double = Nothing
+            Dim newCount As Integer
+            Dim lpOld As Double()
+            Dim lpNew As Double()
             SetValues(Alpha1, Alpha2, Ratio, DefaultAlpha1, DefaultAlpha2, DefaultRatio)
             Dim sw As StreamWriter = Nothing
             Try
@@ -28,17 +28,17 @@ Partial Public Class PowderFileTypes
                 ' The angles are stepped in Decimal, so a start of 5 with a step of 0.02 gives
                 ' exactly 5.02, 5.04 and so on, with no binary drift; they are converted to Double
                 ' only when stored.
-                Dim Ttmp As Decimal = tstart
+                Dim angle As Decimal = tstart
                 For j = 0 To cnt Step 1
                     ReDim Preserve X(j)
-                    ' XX keeps the angles from before the anode change, because X is recalculated
+                    ' originalAngles keeps the angles from before the anode change, because X is recalculated
                     ' later and the intensity correction needs both.
-                    ReDim Preserve XX(j)
-                    X(j) = CDbl(Ttmp)
-                    XX(j) = CDbl(Ttmp)
-                    Ttmp = Ttmp + tdelta
-                    ReDim Preserve XRaw(j)
-                    XRaw(j) = CDbl(Me.Y(j))
+                    ReDim Preserve originalAngles(j)
+                    X(j) = CDbl(angle)
+                    originalAngles(j) = CDbl(angle)
+                    angle = angle + tdelta
+                    ReDim Preserve rawIntensities(j)
+                    rawIntensities(j) = CDbl(Me.Y(j))
                 Next
                 If Transform Then
                     ' A zero or negative xmin, xmax or DeltaX means that bound keeps its original
@@ -60,31 +60,31 @@ Partial Public Class PowderFileTypes
 
                     End If
 
-                    ' createX0data returns the new uniform angle grid and sets IndXNew to its
+                    ' createX0data returns the new uniform angle grid and sets newCount to its
                     ' point count; the intensities are then interpolated onto that grid.
-                    YNew = dataLib.createX0data(CDbl(Me.LStart), CDbl(Me.LStop), CDbl(Me.LStep), IndXNew)
-                    ZZ = dataLib.CSplineAFunc(X, XRaw, cnt + 1, YNew, IndXNew)
-                    For j = 0 To IndXNew - 1
+                    newAngles = dataLib.createX0data(CDbl(Me.LStart), CDbl(Me.LStop), CDbl(Me.LStep), newCount)
+                    newIntensities = dataLib.CSplineAFunc(X, rawIntensities, cnt + 1, newAngles, newCount)
+                    For j = 0 To newCount - 1
                         If itype = 2 Then
-                            ZZ(j) = Log10(ZZ(j))
+                            newIntensities(j) = Log10(newIntensities(j))
                         ElseIf itype = 3 Then
-                            ZZ(j) = Sqrt(ZZ(j))
+                            newIntensities(j) = Sqrt(newIntensities(j))
                         Else
-                            ZZ(j) = ZZ(j)
+                            newIntensities(j) = newIntensities(j)
                         End If
                     Next
-                    ReDim X(IndXNew - 1)
-                    For j = 0 To IndXNew - 1
-                        X(j) = YNew(j)
+                    ReDim X(newCount - 1)
+                    For j = 0 To newCount - 1
+                        X(j) = newAngles(j)
                     Next
-                    ReDim Me.Y(IndXNew - 1)
-                    For j = 0 To IndXNew - 1
-                        Me.Y(j) = CDec(ZZ(j))
+                    ReDim Me.Y(newCount - 1)
+                    For j = 0 To newCount - 1
+                        Me.Y(j) = CDec(newIntensities(j))
                     Next
                     ' The anode change below starts from the resampled pattern.
-                    cnt = IndXNew - 1
-                    XRaw = ZZ
-                    XX = YNew
+                    cnt = newCount - 1
+                    rawIntensities = newIntensities
+                    originalAngles = newAngles
                 End If
                 ' Nothing happens unless DoChangeAnode is set and the two anode types differ; a
                 ' pair not listed below leaves X unchanged, but the resampling that follows still
@@ -202,31 +202,31 @@ Partial Public Class PowderFileTypes
                         difX(j - 1) = difX(j)
                     Next
                     ReDim Preserve difX(UBound(difX) - 1)
-                    Dim te As Decimal = 0.0
+                    Dim sum As Decimal = 0.0
                     For j = 0 To difX.Length - 1 Step 1
-                        te = te + difX(j)
+                        sum = sum + difX(j)
                     Next
-                    Me.LStep = te / difX.Length
-                    YNew = dataLib.createX0data(CDbl(Me.LStart), CDbl(Me.LStop), CDbl(Me.LStep), IndXNew)
-                    ZZ = dataLib.CSplineAFunc(X, XRaw, cnt + 1, YNew, IndXNew)
-                    ' From here on the pattern has the IndXNew points of the new grid.
-                    cnt = IndXNew - 1
+                    Me.LStep = sum / difX.Length
+                    newAngles = dataLib.createX0data(CDbl(Me.LStart), CDbl(Me.LStop), CDbl(Me.LStep), newCount)
+                    newIntensities = dataLib.CSplineAFunc(X, rawIntensities, cnt + 1, newAngles, newCount)
+                    ' From here on the pattern has the newCount points of the new grid.
+                    cnt = newCount - 1
                     If LPCorrection Then
                         For j = 0 To cnt Step 1
-                            ReDim Preserve dcalc(j)
-                            ReDim Preserve Ycor(j)
+                            ReDim Preserve lpOld(j)
+                            ReDim Preserve lpNew(j)
                             ' The intensity is scaled by the factor at the new angle divided by
                             ' the factor at the original angle. An angle of 0 makes the factor
                             ' infinite, and the CDec below then throws.
-                            dcalc(j) = (1.0 + Cos(XX(j) * Math.PI / 180.0) ^ 2.0) / Sin(XX(j) * 2.0 * Math.PI / 360.0) / Sin(XX(j) * Math.PI / 360.0)
-                            Ycor(j) = (1.0 + Cos(YNew(j) * Math.PI / 180.0) ^ 2.0) / Sin(YNew(j) * 2.0 * Math.PI / 360.0) / Sin(YNew(j) * Math.PI / 360.0)
-                            ZZ(j) = ZZ(j) * (Ycor(j) / dcalc(j))
+                            lpOld(j) = (1.0 + Cos(originalAngles(j) * Math.PI / 180.0) ^ 2.0) / Sin(originalAngles(j) * 2.0 * Math.PI / 360.0) / Sin(originalAngles(j) * Math.PI / 360.0)
+                            lpNew(j) = (1.0 + Cos(newAngles(j) * Math.PI / 180.0) ^ 2.0) / Sin(newAngles(j) * 2.0 * Math.PI / 360.0) / Sin(newAngles(j) * Math.PI / 360.0)
+                            newIntensities(j) = newIntensities(j) * (lpNew(j) / lpOld(j))
                         Next
                     End If
 
                     ReDim Me.Y(cnt)
                     For j = 0 To cnt Step 1
-                        Me.Y(j) = CDec(ZZ(j))
+                        Me.Y(j) = CDec(newIntensities(j))
                     Next
 
                 End If
@@ -268,9 +268,9 @@ Partial Public Class PowderFileTypes
                 OneLine(13) = Y.Length.ToString()
                 OneLine(14) = "loop_"
 
-                Dim kk As String = String.Concat(OneLine)
-                sw.WriteLine(kk)
-                kk = ""
+                Dim lineText As String = String.Concat(OneLine)
+                sw.WriteLine(lineText)
+                lineText = ""
                 Dim finish As Boolean = False
                 Dim last As Integer = Me.Y.GetUpperBound(0)
                 Dim i As Integer
@@ -287,16 +287,16 @@ Partial Public Class PowderFileTypes
                             finish = True
                             Exit Do
                         Else
-                            kk = kk & Y(i).ToString() & " "
+                            lineText = lineText & Y(i).ToString() & " "
                         End If
                         i = i + 1
                         m = m + 1
                     Loop Until m > 5
-                    If kk.Length = 0 Then
+                    If lineText.Length = 0 Then
                         Exit While
                     Else
-                        sw.Write(Left(kk, kk.Length - 1) & vbCrLf)
-                        kk = ""
+                        sw.Write(Left(lineText, lineText.Length - 1) & vbCrLf)
+                        lineText = ""
                     End If
                 End While
                 sw.WriteLine("_end")
