@@ -14,7 +14,7 @@ Partial Public Class PowderFileTypes
             Try
                 sw = IO.File.CreateText(Fname)
 
-                Dim l_vote As String, i As Integer, j As Integer, k As Integer
+                Dim headerText As String, i As Integer, j As Integer, k As Integer
                 ' The original start, stop and step are kept because LStart, LStop and LStep are
                 ' overwritten by the resampling and anode steps. They build the source grid and
                 ' are the fallback bounds.
@@ -29,19 +29,19 @@ Partial Public Class PowderFileTypes
                 ' correction loops below use it as their upper bound.
                 j = UBound(YValues)
 
-                Dim arrtmp() As Decimal
-                Dim ldoubletmp As Decimal
+                Dim steps() As Decimal
+                Dim sum As Decimal
 
                 'Genero i 2theta originali
-                Dim dtmp As Decimal = oldStart
+                Dim angle As Decimal = oldStart
                 ' The original angles are built as oldStart + i·oldStep, summed in Decimal so they
                 ' do not drift. For example, start 10 and step 0.02 give 10.00, 10.02, 10.04.
                 For i = 0 To j
                     ReDim Preserve vtwothetatmp(i)
                     ReDim Preserve vtwotheta_ori(i)
-                    vtwothetatmp(i) = CDbl(dtmp)
-                    vtwotheta_ori(i) = CDbl(dtmp)
-                    dtmp += oldStep
+                    vtwothetatmp(i) = CDbl(angle)
+                    vtwotheta_ori(i) = CDbl(angle)
+                    angle += oldStep
                     ReDim Preserve vcountstmp(i)
                     vcountstmp(i) = CDbl(YValues(i))
                 Next
@@ -208,26 +208,26 @@ Partial Public Class PowderFileTypes
                     LStop = CDec(vtwothetatmp(j))
 
                     'new LStep. I should store a LStep for each point and calculate the average
-                    ReDim arrtmp(j)
+                    ReDim steps(j)
                     ' Differences are stored at indexes 1..j, shifted down to 0..j-1, and the last
                     ' slot is dropped, leaving j steps.
                     For k = j To 1 Step -1
-                        arrtmp(k) = vtwothetatmp(k) - vtwothetatmp(k - 1)
+                        steps(k) = vtwothetatmp(k) - vtwothetatmp(k - 1)
                     Next
-                    For k = 1 To UBound(arrtmp)
-                        arrtmp(k - 1) = arrtmp(k)
+                    For k = 1 To UBound(steps)
+                        steps(k - 1) = steps(k)
                     Next
-                    ReDim Preserve arrtmp(UBound(arrtmp) - 1)
+                    ReDim Preserve steps(UBound(steps) - 1)
 
-                    ldoubletmp = 0
-                    For k = 0 To arrtmp.Length - 1
-                        ldoubletmp += arrtmp(k)
+                    sum = 0
+                    For k = 0 To steps.Length - 1
+                        sum += steps(k)
                     Next
 
                     ' The sum telescopes, so this equals (LStop - LStart) / j. For example, 10,
                     ' 10.5, 11.2 give a step of 0.6. With a single point the array is empty, the
                     ' Decimal division throws, and the Catch returns BMF_IOError.
-                    LStep = ldoubletmp / arrtmp.Length
+                    LStep = sum / steps.Length
 
                     'Preparo le x con step costante
                     vtwotheta = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), numpunti)
@@ -273,23 +273,23 @@ Partial Public Class PowderFileTypes
                 End If
 
 
-                l_vote = PlvMarker & " " & PowderFileTypes.VersionID & vbCrLf & Fname & vbCrLf & "project = " & Chr(34) & "Prefereed Orientation Correction" & Chr(34) & vbCrLf & _
+                headerText = PlvMarker & " " & PowderFileTypes.VersionID & vbCrLf & Fname & vbCrLf & "project = " & Chr(34) & "Prefereed Orientation Correction" & Chr(34) & vbCrLf & _
                          "PreferredOrientationCorrection = " & Chr(34) & Now.ToString("yyyy-MM-dd HH:mm:ss") & Chr(34) & vbCrLf & "FrV = " & Chr(34) & _
                          Now.ToString("yyyy-MM-dd HH:mm:ss") & Chr(34) & vbCrLf & _
                          "start = " & LStart.ToString("0.00000", Globalization.CultureInfo.InvariantCulture) & " eV" & vbCrLf & "stop = " & LStop.ToString("0.00000", Globalization.CultureInfo.InvariantCulture) & " eV" & vbCrLf & "step = " & LStep.ToString("0.00000", Globalization.CultureInfo.InvariantCulture) & " eV" & vbCrLf & _
                          "lambda = " & Alpha1.ToString(Globalization.CultureInfo.InvariantCulture) & vbCrLf & "alpha1 = " & Alpha1.ToString("0.000000", Globalization.CultureInfo.InvariantCulture) & " rad" & vbCrLf & "alpha2 = " & Alpha2.ToString("0.000000", Globalization.CultureInfo.InvariantCulture) & " rad" & vbCrLf & _
                          "ratio = " & Ratio.ToString("0.00000", Globalization.CultureInfo.InvariantCulture) & vbCrLf & "fixed format for xystep"
 
-                sw.WriteLine(l_vote)
-                l_vote = ""
+                sw.WriteLine(headerText)
+                headerText = ""
 
                 ' The written angles are rebuilt from LStart and LStep, not taken from the
                 ' converted arrays. Like the header, they take a point as decimal separator
                 ' whatever the culture.
-                dtmp = LStart
+                angle = LStart
                 For k = 0 To UBound(YValues)
-                    sw.WriteLine(dtmp.ToString(Globalization.CultureInfo.InvariantCulture) & " " & YValues(k).ToString(Globalization.CultureInfo.InvariantCulture))
-                    dtmp = dtmp + LStep
+                    sw.WriteLine(angle.ToString(Globalization.CultureInfo.InvariantCulture) & " " & YValues(k).ToString(Globalization.CultureInfo.InvariantCulture))
+                    angle = angle + LStep
                 Next
 
                 sw.Close()
