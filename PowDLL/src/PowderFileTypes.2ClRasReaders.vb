@@ -153,7 +153,7 @@ Partial Public Class PowderFileTypes
         End Function
     End Structure
     Partial Private Structure filePLV
-        Dim tmpPIN() As Decimal
+        Dim PairValues() As Decimal
         Dim LStart, LStop, LStep As Decimal
         Dim YValues() As Decimal
         Dim Alpha1, Alpha2, Ratio As Single

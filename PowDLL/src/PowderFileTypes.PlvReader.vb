@@ -16,7 +16,7 @@ Partial Public Class PowderFileTypes
             Dim LenF As Integer
             Dim BufferLn As String
             Dim buf As String
-            Dim wasAlpha As Boolean
+            Dim useFileValue As Boolean
             Dim tmpStr As String
             Dim y As Integer
             Try
@@ -24,20 +24,20 @@ Partial Public Class PowderFileTypes
                 LenF = System.IO.File.ReadAllText(Fname).Length
                 BufferLn = String.Empty
                 buf = String.Empty
-                wasAlpha = True
+                useFileValue = True
                 BufferLn = Strm.ReadLine()
 
                 ' A first line holding PlvMarker selects the header layout. Any other file is read
                 ' as start, step and Alpha1 on one line each, followed by the intensities.
                 If InStr(BufferLn, PlvMarker) > 0 Then
-L23_Alpha1:
+FindAlpha1:
                     ' Once LastHeaderLine is reached, BufferLn still holds it, so every later
                     ' search stops at once and its field takes the default.
                     If InStr(BufferLn, LastHeaderLine) > 0 OrElse Strm.EndOfStream Then
                         'не нашли альфа1.
                         Alpha1 = DefaultAlpha1
-                        wasAlpha = False
-                        GoTo L23_Alpha2
+                        useFileValue = False
+                        GoTo PickDefaultAlpha2
                     End If
                     BufferLn = String.Empty
                     ' Appending "" turns the Nothing that ReadLine returns at end of stream into
@@ -45,73 +45,73 @@ L23_Alpha1:
                     BufferLn = Strm.ReadLine() & ""
                     tmpStr = BufferLn
                     If InStr(BufferLn, Alpha1Key) <= 0 Then
-                        GoTo L23_Alpha1
+                        GoTo FindAlpha1
                     End If
-                    If wasAlpha = True Then
+                    If useFileValue = True Then
 
                         Alpha1 = CSng(ReturnFirstValueFromString(tmpStr, ValueMarker, " "c))
                     End If
-L23_Alpha2:
+PickDefaultAlpha2:
                     'Ищем по Alpha1
                     Select Case Alpha1
                         Case 15.7F To 15.9F
                             DefaultAlpha2 = 32000
-                            GoTo L16_Alpha2
+                            GoTo StartAlpha2
                         Case 13.5F To 13.9F
                             DefaultAlpha2 = 16000
-                            GoTo L16_Alpha2
+                            GoTo StartAlpha2
                         Case 11.5F To 11.9F
                             DefaultAlpha2 = 9000
-                            GoTo L16_Alpha2
+                            GoTo StartAlpha2
                         Case 9.5F To 9.9F
                             DefaultAlpha2 = 5500
-                            GoTo L16_Alpha2
+                            GoTo StartAlpha2
                         Case 8.7F To 9.3F
                             DefaultAlpha2 = 4600
-                            GoTo L16_Alpha2
+                            GoTo StartAlpha2
                         Case 7.8F To 8.2F
                             DefaultAlpha2 = 3600
                     End Select
-L16_Alpha2:
-                    wasAlpha = True
-L17_A2:
+StartAlpha2:
+                    useFileValue = True
+FindAlpha2:
                     If InStr(BufferLn, LastHeaderLine) > 0 OrElse Strm.EndOfStream Then
                         'не нашли альфа2.
                         Alpha2 = DefaultAlpha2
-                        wasAlpha = False
-                        GoTo L19_Ratio
+                        useFileValue = False
+                        GoTo StartRatio
                     End If
                     BufferLn = String.Empty
                     BufferLn = Strm.ReadLine() & ""
                     tmpStr = BufferLn
                     buf = BufferLn
                     If InStr(buf, Alpha2Key) <= 0 Then
-                        GoTo L17_A2
+                        GoTo FindAlpha2
                     End If
-                    If wasAlpha = True Then
+                    If useFileValue = True Then
                         Dim tmpalpha2 As Decimal = ReturnFirstValueFromString(tmpStr, ValueMarker, " "c)
                         Alpha2 = CSng(tmpalpha2)
                     End If
-L19_Ratio:
-                    wasAlpha = True
-L21_Ratio:
+StartRatio:
+                    useFileValue = True
+FindRatio:
                     If InStr(BufferLn, LastHeaderLine) > 0 OrElse Strm.EndOfStream Then
                         'не нашли соотношение.
                         Ratio = DefaultRatio
-                        wasAlpha = False
-                        GoTo L23_Manual
+                        useFileValue = False
+                        GoTo FindData
                     End If
                     BufferLn = String.Empty
                     BufferLn = Strm.ReadLine() & ""
                     tmpStr = BufferLn
                     If InStr(BufferLn, RatioKey) <= 0 Then
-                        GoTo L21_Ratio
+                        GoTo FindRatio
                     End If
-                    If wasAlpha = True Then
+                    If useFileValue = True Then
                         Dim tmpRatio As Single = ReturnFirstValueFromString(tmpStr, ValueMarker, " "c)
                         Ratio = tmpRatio
                     End If
-L23_Manual:
+FindData:
                     ' This skips to LastHeaderLine unless the header search already stopped
                     ' there. Everything after it is the data block.
                     If InStr(BufferLn, LastHeaderLine) = 0 Then
@@ -125,22 +125,22 @@ L23_Manual:
                         buf = String.Empty
                     End If
                     BufferLn = Strm.ReadToEnd()
-                    If CutStringIntoIntegers(BufferLn, tmpPIN) = False Then
+                    If CutStringIntoIntegers(BufferLn, PairValues) = False Then
                         Strm.Close()
                         FromFileToObject = ReadErr
                         Exit Function
                     End If
-                    ' tmpPIN holds angle/intensity pairs, with angles at even indices and
+                    ' PairValues holds angle/intensity pairs, with angles at even indices and
                     ' intensities at odd ones.
-                    LStep = Decimal.Subtract(tmpPIN(2), tmpPIN(0))
-                    LStart = tmpPIN(0)
-                    ' For six values (UBound 5), LStop is tmpPIN(4) and YValues gets three
+                    LStep = Decimal.Subtract(PairValues(2), PairValues(0))
+                    LStart = PairValues(0)
+                    ' For six values (UBound 5), LStop is PairValues(4) and YValues gets three
                     ' entries.
-                    LStop = tmpPIN(UBound(tmpPIN) - 1)
-                    ReDim YValues(UBound(tmpPIN) \ 2)
+                    LStop = PairValues(UBound(PairValues) - 1)
+                    ReDim YValues(UBound(PairValues) \ 2)
                     y = 0
-                    For t As Integer = 1 To UBound(tmpPIN) Step 2
-                        YValues(y) = tmpPIN(t)
+                    For t As Integer = 1 To UBound(PairValues) Step 2
+                        YValues(y) = PairValues(t)
                         y += 1
                     Next
                 Else
@@ -161,9 +161,9 @@ L23_Manual:
                     LStop = UBound(YValues) * LStep + LStart
                 End If
                 Strm.Close()
-            Catch eFPln As Exception
+            Catch ex As Exception
                 If sh = ShowErrors.ShowErr Then
-                    MsgBox(eFPln.Message, MsgBoxStyle.OkOnly)
+                    MsgBox(ex.Message, MsgBoxStyle.OkOnly)
                 End If
                 FromFileToObject = WorkErr
                 Exit Function
