@@ -27,24 +27,24 @@ Partial Public Class PowderFileTypes
                 sfile.ReadLine()
                 sfile.ReadLine()
                 tmp = sfile.ReadToEnd()
-                Dim tmpPXA As Decimal() = Nothing
+                Dim numbers As Decimal() = Nothing
                 ' A failed split closes the reader and returns FileReadingError; an exception
                 ' instead returns ConstructorError.
-                If CutStringIntoIntegers(tmp, tmpPXA) = False Then
+                If CutStringIntoIntegers(tmp, numbers) = False Then
                     sfile.Close()
                     Return ReturnTypes.FileReadingError
                 Else
                     ' Values alternate angle, count, so indices 0 and 2 are the first two angles;
                     ' e.g. 10, 5, 10.02, 7 gives a step of 0.02.
-                    LStep = CDec(tmpPXA(2) - tmpPXA(0))
-                    LStart = tmpPXA(0)
+                    LStep = CDec(numbers(2) - numbers(0))
+                    LStart = numbers(0)
                     ' With an even value count, the second-to-last value is the last angle.
-                    LStop = tmpPXA(UBound(tmpPXA) - 1)
+                    LStop = numbers(UBound(numbers) - 1)
                     ' UBound\2 + 1 slots: six values (UBound 5) give three counts.
-                    ReDim Y(UBound(tmpPXA) \ 2)
+                    ReDim Y(UBound(numbers) \ 2)
                     Dim yIndex As Integer = 0
-                    For i As Integer = 1 To UBound(tmpPXA) Step 2
-                        Y(yIndex) = tmpPXA(i)
+                    For i As Integer = 1 To UBound(numbers) Step 2
+                        Y(yIndex) = numbers(i)
                         yIndex += 1
                     Next
                 End If
@@ -103,36 +103,36 @@ Partial Public Class PowderFileTypes
                         dump = dump & tmp & " "
                         tmp = sfile.ReadLine()
                     End While
-                    Dim tmpPXA As Decimal() = Nothing
-                    If CutStringIntoIntegers(dump, tmpPXA) = False Then
+                    Dim numbers As Decimal() = Nothing
+                    If CutStringIntoIntegers(dump, numbers) = False Then
                         sfile.Close()
                         Return ReturnTypes.FileReadingError
                     Else
-                        Dim tmpESD As New ArrayList
-                        For k As Long = 1 To UBound(tmpPXA) Step 2
-                            tmpPIN_ESD_list.Add(tmpPXA(k))
+                        Dim pairList As New ArrayList
+                        For k As Long = 1 To UBound(numbers) Step 2
+                            tmpPIN_ESD_list.Add(numbers(k))
                             For j As Long = k - 1 To k - 0
-                                tmpESD.Add(tmpPXA(j))
+                                pairList.Add(numbers(j))
                             Next
                         Next
                         ' These overwrite the LINEAR, STEP and STOP header values with ones taken
                         ' from the data pairs.
-                        LStep = CDec(tmpESD(2) - tmpESD(0))
-                        LStart = CDec(tmpESD(0))
-                        LStop = CDec(tmpESD(tmpESD.Count - 2))
-                        ReDim Y(tmpESD.Count \ 2 - 1)
+                        LStep = CDec(pairList(2) - pairList(0))
+                        LStart = CDec(pairList(0))
+                        LStop = CDec(pairList(pairList.Count - 2))
+                        ReDim Y(pairList.Count \ 2 - 1)
                         Dim yIndex As Integer = 0
-                        For i As Integer = 1 To tmpESD.Count Step 2
+                        For i As Integer = 1 To pairList.Count Step 2
                             ' With Correct0to1counts set, a zero count becomes 1; e.g. counts 0, 5
                             ' give Y = 1, 5.
                             If Correct0to1counts Then
-                                If tmpESD(i) = 0 Then
+                                If pairList(i) = 0 Then
                                     Y(yIndex) = 1D
                                 Else
-                                    Y(yIndex) = CDec(tmpESD(i))
+                                    Y(yIndex) = CDec(pairList(i))
                                 End If
                             Else
-                                Y(yIndex) = CDec(tmpESD(i))
+                                Y(yIndex) = CDec(pairList(i))
                             End If
                             yIndex += 1
                         Next
