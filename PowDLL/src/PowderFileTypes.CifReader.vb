@@ -62,31 +62,31 @@ Partial Public Class PowderFileTypes
                      Return CByte(PowFileErr.UnSpecifiedError)
                   End If
                   Dim i As Int64, k As Int64
-                  Dim count As New ArrayList
+                  Dim pairList As New ArrayList
                   Dim j As Integer, pos As Integer
 
                   ' Rows are taken as triples and only the first two values are kept, e.g. "10.00
                   ' 120 11 10.02 135 12" gives 10.00, 120, 10.02, 135.
                   For i = 0 To UBound(numbers) Step 3
                      For k = i To i + 1
-                        count.Add(numbers(CInt(k)))
+                        pairList.Add(numbers(CInt(k)))
                      Next
                   Next
-                  ReDim YValues(count.Count \ 2 - 1)
+                  ReDim YValues(pairList.Count \ 2 - 1)
 
                   pos = 0
                   ' Odd indices pick the second value of each pair, so the example yields
                   ' intensities 120 and 135.
-                  For j = 1 To count.Count Step 2
+                  For j = 1 To pairList.Count Step 2
                      ' Zero or negative counts become 1 only when Correct0to1counts is set.
                      If Correct0to1counts Then
-                        If count(j) <= 0 Then
+                        If pairList(j) <= 0 Then
                            YValues(pos) = 1.0D
                         Else
-                           YValues(pos) = CDec(count(j))
+                           YValues(pos) = CDec(pairList(j))
                         End If
                      Else
-                        YValues(pos) = CDec(count(j))
+                        YValues(pos) = CDec(pairList(j))
                      End If
 
                      pos += 1
