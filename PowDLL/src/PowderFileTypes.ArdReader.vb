@@ -66,7 +66,7 @@ Partial Public Class PowderFileTypes
                 Ratio = NumericBlobReader.ReadSingle(29188)
                 ' These five lines are read and skipped before the intensity block.
                 Dim s As String = rd.ReadLine()
-                Dim s_ok As String = rd.ReadLine()
+                Dim dateLine As String = rd.ReadLine()
                 rd.ReadLine()
                 rd.ReadLine()
                 s = rd.ReadLine()
