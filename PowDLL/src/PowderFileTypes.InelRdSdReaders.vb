@@ -25,16 +25,16 @@ Partial Public Class PowderFileTypes
                 Dim fs As New FileStream(Fname, FileMode.Open, FileAccess.Read)
                 Dim binR As New BinaryReader(fs)
                 'считывание заголовка
-                Dim buf1 = binR.ReadChars(Len(SignINL))
-                Dim HeaderStr As String = buf1
+                Dim signatureChars = binR.ReadChars(Len(SignINL))
+                Dim HeaderStr As String = signatureChars
                 ' The last character of the signature is not compared. ReadChars decodes with
                 ' UTF-8, so the byte offsets that follow hold only when the header characters are
                 ' single bytes.
                 If HeaderStr.Substring(0, Len(SignINL) - 1) = SignINL.Substring(0, Len(SignINL) - 1) Then
                     'считывание коэффициентов
                     binR.ReadBytes(Len(SignINL) + 1)
-                    Dim buf2 = binR.ReadDouble
-                    Me.Alpha1 = buf2
+                    Dim alpha1Value = binR.ReadDouble
+                    Me.Alpha1 = alpha1Value
                     'считывание шага
                     Dim buf3 = binR.ReadBytes(4)
                     ' This format stores no angle range, so the axis is the point index from 1 to
@@ -43,8 +43,8 @@ Partial Public Class PowderFileTypes
                     Me.LStart = 1
                     Me.LStop = CDec(binR.ReadUInt32)
                     Me.Alpha2 = binR.ReadSingle
-                    Dim buf5 = binR.ReadSingle
-                    Me.Ratio = buf5
+                    Dim ratioValue = binR.ReadSingle
+                    Me.Ratio = ratioValue
                     Dim i, j As Integer
                     Dim buf As New StringBuilder("")
                     For j = 0 To 0
@@ -93,26 +93,26 @@ Partial Public Class PowderFileTypes
                 Dim fs As New FileStream(Fname, FileMode.Open, FileAccess.Read)
                 Dim binR As New BinaryReader(fs)
                 'считывание заголовка
-                Dim buf1 = binR.ReadChars(Len(SignRD))
-                Dim HeaderStr As String = buf1
+                Dim signatureChars = binR.ReadChars(Len(SignRD))
+                Dim HeaderStr As String = signatureChars
                 If HeaderStr.Substring(0, Len(SignRD) - 1) = SignRD.Substring(0, Len(SignRD) - 1) Then
                     'считывание коэффициентов
                     binR.ReadBytes(Len(SignRD) + 1)
 
-                    Dim buf2 = binR.ReadDouble
-                    Me.Alpha1 = CSng(buf2)
-                    Dim buf3 = binR.ReadDouble
-                    Me.Alpha2 = CSng(buf3)
-                    Dim buf4 = binR.ReadDouble
-                    Me.Ratio = CSng(buf4)
+                    Dim alpha1Value = binR.ReadDouble
+                    Me.Alpha1 = CSng(alpha1Value)
+                    Dim alpha2Value = binR.ReadDouble
+                    Me.Alpha2 = CSng(alpha2Value)
+                    Dim ratioValue = binR.ReadDouble
+                    Me.Ratio = CSng(ratioValue)
                     'считывание шага
                     Dim buf5 = binR.ReadBytes(4)
                     'считывание статистики
-                    Dim buf6 = binR.ReadDouble
-                    Me.LStep = CDec(buf6)
+                    Dim stepValue = binR.ReadDouble
+                    Me.LStep = CDec(stepValue)
                     Me.LStart = CDec(binR.ReadDouble)
-                    Dim buf7 = binR.ReadDouble
-                    Me.LStop = CDec(buf7)
+                    Dim stopValue = binR.ReadDouble
+                    Me.LStop = CDec(stopValue)
                     Dim N As Integer
                     ' Loop 0 To N reads N + 1 values. Example: start 10, stop 20, step 0.02 gives
                     ' N = 500 and 501 points. A zero LStep throws here and ends as ErrorInFileErr.
@@ -124,14 +124,14 @@ Partial Public Class PowderFileTypes
                     For j = 0 To N
                         ' Intensities are stored as unsigned integers in thousandths. Values above
                         ' 2^24 lose precision in Single.
-                        Dim buf9 = CSng(binR.ReadUInt32) / 1000
-                        buf.Append(CStr(CStr(buf9) & ValueSeparator))
+                        Dim intensity = CSng(binR.ReadUInt32) / 1000
+                        buf.Append(CStr(CStr(intensity) & ValueSeparator))
                     Next j
                     ' One more value may follow the scan. If the stream ends first, the exception
                     ' is swallowed and the points already read are kept.
                     Try
-                        Dim buf10 = (CSng(binR.ReadUInt32) / 1000)
-                        buf.Append(CStr(CStr(buf10) & ValueSeparator))
+                        Dim intensity = (CSng(binR.ReadUInt32) / 1000)
+                        buf.Append(CStr(CStr(intensity) & ValueSeparator))
                     Catch
                     End Try
                     If CutStringIntoIntegers(buf.ToString, Me.Points) = False Then
@@ -152,12 +152,12 @@ Partial Public Class PowderFileTypes
                     ' CInt rounds 1600 / ((LStop - LStart) * 1000 + 1) to the nearest integer.
                     ' Example: start 10, stop 10.1 gives 1600 / 101 = 15.84, so 16 pairs are read
                     ' and LStep = 1 / 16 = 0.0625.
-                    Dim tempStep As Integer = CInt((1601 - 1) / ((CSng(Me.LStop) - CSng(Me.LStart)) * 1000 + 1))
-                    Me.LStep = CDec(1 / CDec(tempStep))
+                    Dim pairCount As Integer = CInt((1601 - 1) / ((CSng(Me.LStop) - CSng(Me.LStart)) * 1000 + 1))
+                    Me.LStep = CDec(1 / CDec(pairCount))
                     Dim buf12 As New StringBuilder("")
-                    For j = 1 To tempStep
-                        Dim buf10 = (CSng(binR.ReadUInt32) / 1000)
-                        buf12.Append(CStr(CStr(buf10) & ValueSeparator))
+                    For j = 1 To pairCount
+                        Dim intensity = (CSng(binR.ReadUInt32) / 1000)
+                        buf12.Append(CStr(CStr(intensity) & ValueSeparator))
                         ' Each pair is an intensity followed by a step time, both in thousandths.
                         ' Only the last step time stays in DefaultCommonStepTime.
                         DefaultCommonStepTime = CSng(binR.ReadUInt32) / 1000
@@ -193,26 +193,26 @@ Partial Public Class PowderFileTypes
                 Dim fs As New FileStream(Fname, FileMode.Open, FileAccess.Read)
                 Dim binR As New BinaryReader(fs)
                 'считывание заголовка
-                Dim buf1 = binR.ReadChars(Len(SignSD))
-                Dim HeaderStr As String = buf1
+                Dim signatureChars = binR.ReadChars(Len(SignSD))
+                Dim HeaderStr As String = signatureChars
                 If HeaderStr.Substring(0, Len(SignSD) - 1) = SignSD.Substring(0, Len(SignSD) - 1) Then
                     'считывание коэффициентов
                     binR.ReadBytes(Len(SignSD) + 1)
-                    Dim buf2 = binR.ReadDouble
-                    Me.Alpha1 = CSng(buf2)
-                    Dim buf3 = binR.ReadDouble
-                    Me.Alpha2 = CSng(buf3)
-                    Dim buf4 = binR.ReadDouble
-                    Me.Ratio = CSng(buf4)
+                    Dim alpha1Value = binR.ReadDouble
+                    Me.Alpha1 = CSng(alpha1Value)
+                    Dim alpha2Value = binR.ReadDouble
+                    Me.Alpha2 = CSng(alpha2Value)
+                    Dim ratioValue = binR.ReadDouble
+                    Me.Ratio = CSng(ratioValue)
                     'считывание шага
                     Dim buf5 = binR.ReadBytes(4)
                     'считывание статистики
-                    Dim buf6 = binR.ReadDouble
-                    Me.LStep = CDec(buf6)
-                    Dim buf7 = binR.ReadDouble
-                    Me.LStart = CDec(buf7)
-                    Dim buf8 = binR.ReadDouble
-                    Me.LStop = CDec(buf8)
+                    Dim stepValue = binR.ReadDouble
+                    Me.LStep = CDec(stepValue)
+                    Dim startValue = binR.ReadDouble
+                    Me.LStart = CDec(startValue)
+                    Dim stopValue = binR.ReadDouble
+                    Me.LStop = CDec(stopValue)
                     Dim N As Integer
                     ' N already includes the +1, so Loop 1 To N reads the scan's N values. Example:
                     ' start 10, stop 20, step 0.02 gives N = 501 values.
@@ -224,8 +224,8 @@ Partial Public Class PowderFileTypes
                     For i = 1 To N
                         ' Multiplying and dividing by 1000 leaves the raw count, so SD points are
                         ' not scaled the way RD points are.
-                        Dim buf10 = (CSng(binR.ReadUInt32) * (1000)) / 1000
-                        buf.Append(CStr(CStr(buf10) & ValueSeparator))
+                        Dim intensity = (CSng(binR.ReadUInt32) * (1000)) / 1000
+                        buf.Append(CStr(CStr(intensity) & ValueSeparator))
                     Next i
                     If CutStringIntoIntegers(buf.ToString, Me.Points) = False Then
                         binR.Close()
