@@ -115,7 +115,7 @@ Partial Public Class PowderFileTypes
                                         ' When f*sin(x) exceeds 1, Math.Asin returns NaN. With f =
                                         ' 1.09, for example, only angles below about 66.6 degrees
                                         ' give a number.
-                                        x(i) = 0.73 * Math.Asin(0.73 * Math.Sin(CDbl(x(i) / 180 * Math.PI))) * (180 / Math.PI)
+                                        x(i) = 0.73 * Math.Asin(0.73 * Math.Sin(x(i) / 180 * Math.PI)) * RTD
                                     Next i
                                     ' These values are written to the header as Alpha1. Ratio is
                                     ' set to 0.5 only when the target type is 0.
@@ -123,7 +123,7 @@ Partial Public Class PowderFileTypes
                                     Alpha2 = 1.93998
                                 ElseIf iAnodeTypeTo = 4 Then
                                     For i = 0 To n
-                                        x(i) = 0.92 * Math.Asin(0.92 * Math.Sin(CDbl(x(i) / 180 * Math.PI))) * (180 / Math.PI)
+                                        x(i) = 0.92 * Math.Asin(0.92 * Math.Sin(x(i) / 180 * Math.PI)) * RTD
                                     Next i
                                     Alpha1 = 1.78892
                                     Alpha2 = 1.79283
@@ -131,14 +131,14 @@ Partial Public Class PowderFileTypes
                             Case 1 'from Co to something
                                 If iAnodeTypeTo = 0 Then
                                     For i = 0 To n
-                                        x(i) = 1.09 * Math.Asin(1.09 * Math.Sin(CDbl(x(i) / 180 * Math.PI))) * (180 / Math.PI)
+                                        x(i) = 1.09 * Math.Asin(1.09 * Math.Sin(x(i) / 180 * Math.PI)) * RTD
                                     Next i
-                                    Alpha1 = 1.54056
-                                    Alpha2 = 1.54439
-                                    Ratio = 0.5
+                                    Alpha1 = CuKa1
+                                    Alpha2 = CuKa2
+                                    Ratio = KaRatio
                                 ElseIf iAnodeTypeTo = 3 Then
                                     For i = 0 To n
-                                        x(i) = 0.79 * Math.Asin(0.79 * Math.Sin(CDbl(x(i) / 180 * Math.PI))) * (180 / Math.PI)
+                                        x(i) = 0.79 * Math.Asin(0.79 * Math.Sin(x(i) / 180 * Math.PI)) * RTD
                                     Next i
                                     Alpha1 = 1.93638
                                     Alpha2 = 1.93998
@@ -146,14 +146,14 @@ Partial Public Class PowderFileTypes
                             Case 2 'from Fe to something
                                 If iAnodeTypeTo = 0 Then
                                     For i = 0 To n
-                                        x(i) = 1.33 * Math.Asin(1.33 * Math.Sin(CDbl(x(i) / 180 * Math.PI))) * (180 / Math.PI)
+                                        x(i) = 1.33 * Math.Asin(1.33 * Math.Sin(x(i) / 180 * Math.PI)) * RTD
                                     Next i
-                                    Alpha1 = 1.54056
-                                    Alpha2 = 1.54439
-                                    Ratio = 0.5
+                                    Alpha1 = CuKa1
+                                    Alpha2 = CuKa2
+                                    Ratio = KaRatio
                                 ElseIf iAnodeTypeTo = 3 Then
                                     For i = 0 To n
-                                        x(i) = 0.96 * Math.Asin(0.96 * Math.Sin(CDbl(x(i) / 180 * Math.PI))) * (180 / Math.PI)
+                                        x(i) = 0.96 * Math.Asin(0.96 * Math.Sin(x(i) / 180 * Math.PI)) * RTD
                                     Next i
                                     Alpha1 = 1.78892
                                     Alpha2 = 1.79283
@@ -161,20 +161,20 @@ Partial Public Class PowderFileTypes
                             Case 3 'from Ni to something
                                 If iAnodeTypeTo = 0 Then
                                     For i = 0 To n
-                                        x(i) = 1.65 * Math.Asin(1.65 * Math.Sin(CDbl(x(i) / 180 * Math.PI))) * (180 / Math.PI)
+                                        x(i) = 1.65 * Math.Asin(1.65 * Math.Sin(x(i) / 180 * Math.PI)) * RTD
                                     Next i
-                                    Alpha1 = 1.54056
-                                    Alpha2 = 1.54439
-                                    Ratio = 0.5
+                                    Alpha1 = CuKa1
+                                    Alpha2 = CuKa2
+                                    Ratio = KaRatio
                                 ElseIf iAnodeTypeTo = 4 Then
                                     For i = 0 To n
-                                        x(i) = 1.14 * Math.Asin(1.14 * Math.Sin(CDbl(x(i) / 180 * Math.PI))) * (180 / Math.PI)
+                                        x(i) = 1.14 * Math.Asin(1.14 * Math.Sin(x(i) / 180 * Math.PI)) * RTD
                                     Next i
                                     Alpha1 = 1.78892
                                     Alpha2 = 1.79283
                                 ElseIf iAnodeTypeTo = 3 Then
                                     For i = 0 To n
-                                        x(i) = 1 * Math.Asin(1 * Math.Sin(CDbl(x(i) / 180 * Math.PI))) * (180 / Math.PI)
+                                        x(i) = 1 * Math.Asin(1 * Math.Sin(x(i) / 180 * Math.PI)) * RTD
                                     Next i
                                     Alpha1 = 1.93638
                                     Alpha2 = 1.93998
@@ -184,20 +184,20 @@ Partial Public Class PowderFileTypes
                                     For i = 0 To n
                                         ' lAnodeTypeFromOther divides the sine term, so it must be
                                         ' nonzero.
-                                        x(i) = 0.73 * Math.Asin(0.73 / CDbl(lAnodeTypeFromOther) * Math.Sin(CDbl(x(i) / 180 * Math.PI))) * (180 / Math.PI)
+                                        x(i) = 0.73 * Math.Asin(0.73 / CDbl(lAnodeTypeFromOther) * Math.Sin(x(i) / 180 * Math.PI)) * RTD
                                     Next i
-                                    Alpha1 = 1.54056
-                                    Alpha2 = 1.54439
-                                    Ratio = 0.5
+                                    Alpha1 = CuKa1
+                                    Alpha2 = CuKa2
+                                    Ratio = KaRatio
                                 ElseIf iAnodeTypeTo = 3 Then
                                     For i = 0 To n
-                                        x(i) = 1.4 * Math.Asin(1.4 / CDbl(lAnodeTypeFromOther) * Math.Sin(CDbl(x(i) / 180 * Math.PI))) * (180 / Math.PI)
+                                        x(i) = 1.4 * Math.Asin(1.4 / CDbl(lAnodeTypeFromOther) * Math.Sin(x(i) / 180 * Math.PI)) * RTD
                                     Next i
                                     Alpha1 = 1.93638
                                     Alpha2 = 1.93998
                                 ElseIf iAnodeTypeTo = 4 Then
                                     For i = 0 To n
-                                        x(i) = 0.95 * Math.Asin(0.95 / CDbl(lAnodeTypeFromOther) * Math.Sin(CDbl(x(i) / 180 * Math.PI))) * (180 / Math.PI)
+                                        x(i) = 0.95 * Math.Asin(0.95 / CDbl(lAnodeTypeFromOther) * Math.Sin(x(i) / 180 * Math.PI)) * RTD
                                     Next i
                                     Alpha1 = 1.78892
                                     Alpha2 = 1.79283
@@ -252,8 +252,8 @@ Partial Public Class PowderFileTypes
                 'Transform counts to cps
                 If TimePerStep <> 0 Then
                     For j = 0 To UBound(Points)
-                        If COUNTS2CPS Then Points(j) = CDec(Points(j)) / TimePerStep
-                        If CPS2COUNTS Then Points(j) = CDec(Points(j)) * TimePerStep
+                        If COUNTS2CPS Then Points(j) = Points(j) / TimePerStep
+                        If CPS2COUNTS Then Points(j) = Points(j) * TimePerStep
                     Next j
                 End If
 
