@@ -113,14 +113,14 @@ Partial Public Class PowderFileTypes
                                     ' (λ'/λ)·sin(θ). For a wavelength ratio of 1.16, 2θ = 30°
                                     ' becomes about 34.9°. If the ratio times the sine goes above
                                     ' 1, Math.Asin returns NaN.
-                                    vtwothetatmp(i) = 2.0 * Math.Asin(CoKa1 / CuKa1 * Math.Sin(vtwothetatmp(i) / 2.0 * (Math.PI / 180.0))) * (180.0 / Math.PI)
+                                    vtwothetatmp(i) = 2.0 * Math.Asin(CoKa1 / CuKa1 * Math.Sin(vtwothetatmp(i) / 2.0 * DTR)) * RTD
                                 Next
                                 Alpha1 = CoKa1
                                 Alpha2 = CoKa2
 
                             ElseIf iAnodeTypeTo = PowderFileTypes.cAnodeId.Fe Then
                                 For i = 0 To j
-                                    vtwothetatmp(i) = 2.0 * Math.Asin(FeKa1 / CuKa1 * Math.Sin(vtwothetatmp(i) / 2.0 * (Math.PI / 180.0))) * (180.0 / Math.PI)
+                                    vtwothetatmp(i) = 2.0 * Math.Asin(FeKa1 / CuKa1 * Math.Sin(vtwothetatmp(i) / 2.0 * DTR)) * RTD
                                 Next
                                 Alpha1 = FeKa1
                                 Alpha2 = FeKa2
@@ -128,7 +128,7 @@ Partial Public Class PowderFileTypes
                         Case PowderFileTypes.cAnodeId.Co
                             If iAnodeTypeTo = PowderFileTypes.cAnodeId.Cu Then
                                 For i = 0 To j
-                                    vtwothetatmp(i) = 2.0 * Math.Asin(CuKa1 / CoKa1 * Math.Sin(vtwothetatmp(i) / 2.0 * (Math.PI / 180.0))) * (180.0 / Math.PI)
+                                    vtwothetatmp(i) = 2.0 * Math.Asin(CuKa1 / CoKa1 * Math.Sin(vtwothetatmp(i) / 2.0 * DTR)) * RTD
                                 Next
                                 Alpha1 = CuKa1
                                 Alpha2 = CuKa2
@@ -137,7 +137,7 @@ Partial Public Class PowderFileTypes
                                 Ratio = KaRatio
                             ElseIf iAnodeTypeTo = PowderFileTypes.cAnodeId.Fe Then
                                 For i = 0 To j
-                                    vtwothetatmp(i) = 2.0 * Math.Asin(FeKa1 / CoKa1 * Math.Sin(vtwothetatmp(i) / 2.0 * (Math.PI / 180.0))) * (180.0 / Math.PI)
+                                    vtwothetatmp(i) = 2.0 * Math.Asin(FeKa1 / CoKa1 * Math.Sin(vtwothetatmp(i) / 2.0 * DTR)) * RTD
                                 Next
                                 Alpha1 = FeKa1
                                 Alpha2 = FeKa2
@@ -145,14 +145,14 @@ Partial Public Class PowderFileTypes
                         Case PowderFileTypes.cAnodeId.Fe
                             If iAnodeTypeTo = PowderFileTypes.cAnodeId.Cu Then
                                 For i = 0 To j
-                                    vtwothetatmp(i) = 2.0 * Math.Asin(CuKa1 / FeKa1 * Math.Sin(vtwothetatmp(i) / 2.0 * (Math.PI / 180.0))) * (180.0 / Math.PI)
+                                    vtwothetatmp(i) = 2.0 * Math.Asin(CuKa1 / FeKa1 * Math.Sin(vtwothetatmp(i) / 2.0 * DTR)) * RTD
                                 Next
                                 Alpha1 = CuKa1
                                 Alpha2 = CuKa2
                                 Ratio = KaRatio
                             ElseIf iAnodeTypeTo = PowderFileTypes.cAnodeId.Co Then
                                 For i = 0 To j
-                                    vtwothetatmp(i) = 2.0 * Math.Asin(CoKa1 / FeKa1 * Math.Sin(vtwothetatmp(i) / 2.0 * (Math.PI / 180.0))) * (180.0 / Math.PI)
+                                    vtwothetatmp(i) = 2.0 * Math.Asin(CoKa1 / FeKa1 * Math.Sin(vtwothetatmp(i) / 2.0 * DTR)) * RTD
                                 Next
                                 Alpha1 = CoKa1
                                 Alpha2 = CoKa2
@@ -160,20 +160,20 @@ Partial Public Class PowderFileTypes
                         Case PowderFileTypes.cAnodeId.Mo
                             If iAnodeTypeTo = PowderFileTypes.cAnodeId.Cu Then
                                 For i = 0 To j
-                                    vtwothetatmp(i) = 2.0 * Math.Asin(CuKa1 / MoKa1 * Math.Sin(vtwothetatmp(i) / 2.0 * (Math.PI / 180.0))) * (180.0 / Math.PI)
+                                    vtwothetatmp(i) = 2.0 * Math.Asin(CuKa1 / MoKa1 * Math.Sin(vtwothetatmp(i) / 2.0 * DTR)) * RTD
                                 Next
                                 Alpha1 = CuKa1
                                 Alpha2 = CuKa2
                                 Ratio = KaRatio
                             ElseIf iAnodeTypeTo = PowderFileTypes.cAnodeId.Co Then
                                 For i = 0 To j
-                                    vtwothetatmp(i) = 2.0 * Math.Asin(CoKa1 / MoKa1 * Math.Sin(vtwothetatmp(i) / 2.0 * (Math.PI / 180.0))) * (180.0 / Math.PI)
+                                    vtwothetatmp(i) = 2.0 * Math.Asin(CoKa1 / MoKa1 * Math.Sin(vtwothetatmp(i) / 2.0 * DTR)) * RTD
                                 Next
                                 Alpha1 = CoKa1
                                 Alpha2 = CoKa2
                             ElseIf iAnodeTypeTo = PowderFileTypes.cAnodeId.Fe Then
                                 For i = 0 To j
-                                    vtwothetatmp(i) = 2.0 * Math.Asin(FeKa1 / MoKa1 * Math.Sin(vtwothetatmp(i) / 2.0 * (Math.PI / 180.0))) * (180.0 / Math.PI)
+                                    vtwothetatmp(i) = 2.0 * Math.Asin(FeKa1 / MoKa1 * Math.Sin(vtwothetatmp(i) / 2.0 * DTR)) * RTD
                                 Next
                                 Alpha1 = FeKa1
                                 Alpha2 = FeKa2
@@ -183,20 +183,20 @@ Partial Public Class PowderFileTypes
                                 For i = 0 To j
                                     ' For OtherScat the source wavelength comes from
                                     ' lAnodeTypeFromOther instead of a fixed constant.
-                                    vtwothetatmp(i) = 2.0 * Math.Asin(CuKa1 / CDbl(lAnodeTypeFromOther) * Math.Sin(vtwothetatmp(i) / 2.0 * (Math.PI / 180.0))) * (180.0 / Math.PI)
+                                    vtwothetatmp(i) = 2.0 * Math.Asin(CuKa1 / CDbl(lAnodeTypeFromOther) * Math.Sin(vtwothetatmp(i) / 2.0 * DTR)) * RTD
                                 Next
                                 Alpha1 = CuKa1
                                 Alpha2 = CuKa2
                                 Ratio = KaRatio
                             ElseIf iAnodeTypeTo = PowderFileTypes.cAnodeId.Co Then
                                 For i = 0 To j
-                                    vtwothetatmp(i) = 2.0 * Math.Asin(CoKa1 / CDbl(lAnodeTypeFromOther) * Math.Sin(vtwothetatmp(i) / 2.0 * (Math.PI / 180.0))) * (180.0 / Math.PI)
+                                    vtwothetatmp(i) = 2.0 * Math.Asin(CoKa1 / CDbl(lAnodeTypeFromOther) * Math.Sin(vtwothetatmp(i) / 2.0 * DTR)) * RTD
                                 Next
                                 Alpha1 = CoKa1
                                 Alpha2 = CoKa2
                             ElseIf iAnodeTypeTo = PowderFileTypes.cAnodeId.Fe Then
                                 For i = 0 To j
-                                    vtwothetatmp(i) = 2.0 * Math.Asin(FeKa1 / CDbl(lAnodeTypeFromOther) * Math.Sin(vtwothetatmp(i) / 2.0 * (Math.PI / 180.0))) * (180.0 / Math.PI)
+                                    vtwothetatmp(i) = 2.0 * Math.Asin(FeKa1 / CDbl(lAnodeTypeFromOther) * Math.Sin(vtwothetatmp(i) / 2.0 * DTR)) * RTD
                                 Next
                                 Alpha1 = FeKa1
                                 Alpha2 = FeKa2
