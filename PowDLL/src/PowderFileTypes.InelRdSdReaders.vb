@@ -52,7 +52,7 @@ Partial Public Class PowderFileTypes
                         For i = 1 To 1801 - 1
                             ' ValueSeparator separates the values so that CutStringIntoIntegers can
                             ' split them into Points.
-                            buf.Append(CStr(CStr(binR.ReadSingle) & ValueSeparator))
+                            buf.Append(CStr(binR.ReadSingle) & ValueSeparator)
                         Next i
                         If i = 1801 And j = 0 Then
                             Exit For
@@ -125,13 +125,13 @@ Partial Public Class PowderFileTypes
                         ' Intensities are stored as unsigned integers in thousandths. Values above
                         ' 2^24 lose precision in Single.
                         Dim intensity = CSng(binR.ReadUInt32) / 1000
-                        buf.Append(CStr(CStr(intensity) & ValueSeparator))
+                        buf.Append(CStr(intensity) & ValueSeparator)
                     Next j
                     ' One more value may follow the scan. If the stream ends first, the exception
                     ' is swallowed and the points already read are kept.
                     Try
                         Dim intensity = (CSng(binR.ReadUInt32) / 1000)
-                        buf.Append(CStr(CStr(intensity) & ValueSeparator))
+                        buf.Append(CStr(intensity) & ValueSeparator)
                     Catch
                     End Try
                     If CutStringIntoIntegers(buf.ToString, Me.Points) = False Then
@@ -157,7 +157,7 @@ Partial Public Class PowderFileTypes
                     Dim buf12 As New StringBuilder("")
                     For j = 1 To pairCount
                         Dim intensity = (CSng(binR.ReadUInt32) / 1000)
-                        buf12.Append(CStr(CStr(intensity) & ValueSeparator))
+                        buf12.Append(CStr(intensity) & ValueSeparator)
                         ' Each pair is an intensity followed by a step time, both in thousandths.
                         ' Only the last step time stays in DefaultCommonStepTime.
                         DefaultCommonStepTime = CSng(binR.ReadUInt32) / 1000
@@ -225,7 +225,7 @@ Partial Public Class PowderFileTypes
                         ' Multiplying and dividing by 1000 leaves the raw count, so SD points are
                         ' not scaled the way RD points are.
                         Dim intensity = (CSng(binR.ReadUInt32) * (1000)) / 1000
-                        buf.Append(CStr(CStr(intensity) & ValueSeparator))
+                        buf.Append(CStr(intensity) & ValueSeparator)
                     Next i
                     If CutStringIntoIntegers(buf.ToString, Me.Points) = False Then
                         binR.Close()
