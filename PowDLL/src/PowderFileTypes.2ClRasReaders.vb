@@ -36,7 +36,7 @@ Partial Public Class PowderFileTypes
                 Else
                     ' Values alternate angle, count, so indices 0 and 2 are the first two angles;
                     ' e.g. 10, 5, 10.02, 7 gives a step of 0.02.
-                    LStep = CDec(numbers(2) - numbers(0))
+                    LStep = numbers(2) - numbers(0)
                     LStart = numbers(0)
                     ' With an even value count, the second-to-last value is the last angle.
                     LStop = numbers(UBound(numbers) - 1)
@@ -79,19 +79,19 @@ Partial Public Class PowderFileTypes
                         ' Each line sets at most one field, and the ElseIf order decides which key
                         ' wins.
                         If InStr(tmp, "LIMCO " & Chr(1)) > 0 Then
-                            Dim rv As Decimal = CDec(ReturnFirstValueFromString(tmp, "LIMCO " & Chr(1), Chr(1)))
+                            Dim rv As Decimal = ReturnFirstValueFromString(tmp, "LIMCO " & Chr(1), Chr(1))
                             Alpha1 = CSng(rv)
                         ElseIf InStr(tmp, "LIMCO" & Chr(2)) > 0 Then
                             Dim rv As Single = CSng(ReturnFirstValueFromString(tmp, "LIMCO" & Chr(2), Chr(1)))
                             Alpha2 = rv
                         ElseIf InStr(tmp, "LINEAR" & Chr(4)) > 0 Then
-                            Dim rv As Decimal = CDec(ReturnFirstValueFromString(tmp, "LINEAR" & Chr(4), Chr(1)))
+                            Dim rv As Decimal = ReturnFirstValueFromString(tmp, "LINEAR" & Chr(4), Chr(1))
                             LStart = rv
                         ElseIf InStr(tmp, "STEP" & Chr(3)) > 0 Then
-                            Dim rv As Decimal = CDec(ReturnFirstValueFromString(tmp, "STEP" & Chr(3), Chr(1)))
+                            Dim rv As Decimal = ReturnFirstValueFromString(tmp, "STEP" & Chr(3), Chr(1))
                             LStep = rv
                         ElseIf InStr(tmp, "STOP" & Chr(3)) > 0 Then
-                            Dim rv As Decimal = CDec(ReturnFirstValueFromString(tmp, "STOP" & Chr(3), Chr(1)))
+                            Dim rv As Decimal = ReturnFirstValueFromString(tmp, "STOP" & Chr(3), Chr(1))
                             LStop = rv
                         End If
                     Loop While InStr(tmp, "DATA_START") <= 0 AndAlso Not sfile.EndOfStream

@@ -36,9 +36,9 @@ Partial Public Class PowderFileTypes
             Loop
 
             ' Only header lines before the wavelength tag are searched.
-            LStep = CDec(ReturnFirstValueFromString(RawData, "_pd_proc_2theta_range_increment", HeaderLineEnd))
-            LStart = CDec(ReturnFirstValueFromString(RawData, "_pd_proc_2theta_range_min", HeaderLineEnd))
-            LStop = CDec(ReturnFirstValueFromString(RawData, "_pd_proc_2theta_range_max", HeaderLineEnd))
+            LStep = ReturnFirstValueFromString(RawData, "_pd_proc_2theta_range_increment", HeaderLineEnd)
+            LStart = ReturnFirstValueFromString(RawData, "_pd_proc_2theta_range_min", HeaderLineEnd)
+            LStop = ReturnFirstValueFromString(RawData, "_pd_proc_2theta_range_max", HeaderLineEnd)
             Alpha1 = CSng(ReturnFirstValueFromString(RawData, "_pd_meas_wavelength_ka1", HeaderLineEnd))
             ' Fixed, not read from the file.
             Alpha2 = 1.54429F
