@@ -34,20 +34,20 @@ Partial Public Class PowderFileTypes
                 Dim n As Integer = UBound(Points)
 
                 l = startOrig
-                Dim lambda(), Y1a() As Double, x(), Y2a() As Double, xx(), buf() As Double
-                Dim n1 As Integer
+                Dim intensities(), newIntensities() As Double, x(), originalAngles() As Double, lpOld(), newAngles() As Double
+                Dim newCount As Integer
 
                 Dim i As Integer
-                ' The original grid is LStart + i*LStep for i = 0..n. Y2a keeps these original
+                ' The original grid is LStart + i*LStep for i = 0..n. originalAngles keeps these original
                 ' angles because x is replaced later, and the LP correction needs the angles from
                 ' before the change.
                 For i = 0 To n
-                    ReDim Preserve x(i), Y2a(i)
+                    ReDim Preserve x(i), originalAngles(i)
                     x(i) = CDbl(l)
-                    Y2a(i) = CDbl(l)
+                    originalAngles(i) = CDbl(l)
                     l += stepOrig
-                    ReDim Preserve lambda(i)
-                    lambda(i) = CDbl(Points(i))
+                    ReDim Preserve intensities(i)
+                    intensities(i) = CDbl(Points(i))
                 Next i
 
                 'transform needed
@@ -73,34 +73,34 @@ Partial Public Class PowderFileTypes
                         Case Else
                             LStep = stepOrig
                     End Select
-                    ' From here on, n1 is used as the number of points in the new grid buf.
-                    buf = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), n1)
-                    Y1a = dataLib.CSplineAFunc(x, lambda, n + 1, buf, n1)
+                    ' From here on, newCount is used as the number of points in the new grid newAngles.
+                    newAngles = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), newCount)
+                    newIntensities = dataLib.CSplineAFunc(x, intensities, n + 1, newAngles, newCount)
 
-                    For i = 0 To n1 - 1
+                    For i = 0 To newCount - 1
                         If itype = 2 Then
-                            Y1a(i) = Math.Log10(Y1a(i))
+                            newIntensities(i) = Math.Log10(newIntensities(i))
                         ElseIf itype = 1 Then
-                            Y1a(i) = Math.Sqrt(Y1a(i))
+                            newIntensities(i) = Math.Sqrt(newIntensities(i))
                         Else
-                            Y1a(i) = Y1a(i)
+                            newIntensities(i) = newIntensities(i)
                         End If
                     Next i
                     ' x now holds the resampled angles, so the anode conversion below works on the
                     ' new grid.
-                    ReDim x(n1 - 1)
-                    For i = 0 To n1 - 1
-                        x(i) = buf(i)
+                    ReDim x(newCount - 1)
+                    For i = 0 To newCount - 1
+                        x(i) = newAngles(i)
                     Next i
                     'now write to ARD and UXD file
-                    ReDim Points(n1 - 1)
-                    For i = 0 To n1 - 1
-                        Points(i) = CDec(Y1a(i))
+                    ReDim Points(newCount - 1)
+                    For i = 0 To newCount - 1
+                        Points(i) = CDec(newIntensities(i))
                     Next i
                     ' The anode change below starts from the resampled pattern.
-                    n = n1 - 1
-                    lambda = Y1a
-                    Y2a = buf
+                    n = newCount - 1
+                    intensities = newIntensities
+                    originalAngles = newAngles
                 End If
 
                 Select Case True
@@ -115,7 +115,7 @@ Partial Public Class PowderFileTypes
                                         ' When f*sin(x) exceeds 1, Math.Asin returns NaN. With f =
                                         ' 1.09, for example, only angles below about 66.6 degrees
                                         ' give a number.
-                                        x(i) = 0.73 * Math.Asin(0.73 * Math.Sin(CDbl(x(i) / 180 * Math.PI))) * (180 / Math.PI)
+                                        x(i) = 0.73 * Math.Asin(0.73 * Math.Sin(x(i) / 180 * Math.PI)) * RTD
                                     Next i
                                     ' These values are written to the header as Alpha1. Ratio is
                                     ' set to 0.5 only when the target type is 0.
@@ -123,7 +123,7 @@ Partial Public Class PowderFileTypes
                                     Alpha2 = 1.93998
                                 ElseIf iAnodeTypeTo = 4 Then
                                     For i = 0 To n
-                                        x(i) = 0.92 * Math.Asin(0.92 * Math.Sin(CDbl(x(i) / 180 * Math.PI))) * (180 / Math.PI)
+                                        x(i) = 0.92 * Math.Asin(0.92 * Math.Sin(x(i) / 180 * Math.PI)) * RTD
                                     Next i
                                     Alpha1 = 1.78892
                                     Alpha2 = 1.79283
@@ -131,14 +131,14 @@ Partial Public Class PowderFileTypes
                             Case 1 'from Co to something
                                 If iAnodeTypeTo = 0 Then
                                     For i = 0 To n
-                                        x(i) = 1.09 * Math.Asin(1.09 * Math.Sin(CDbl(x(i) / 180 * Math.PI))) * (180 / Math.PI)
+                                        x(i) = 1.09 * Math.Asin(1.09 * Math.Sin(x(i) / 180 * Math.PI)) * RTD
                                     Next i
-                                    Alpha1 = 1.54056
-                                    Alpha2 = 1.54439
-                                    Ratio = 0.5
+                                    Alpha1 = CuKa1
+                                    Alpha2 = CuKa2
+                                    Ratio = KaRatio
                                 ElseIf iAnodeTypeTo = 3 Then
                                     For i = 0 To n
-                                        x(i) = 0.79 * Math.Asin(0.79 * Math.Sin(CDbl(x(i) / 180 * Math.PI))) * (180 / Math.PI)
+                                        x(i) = 0.79 * Math.Asin(0.79 * Math.Sin(x(i) / 180 * Math.PI)) * RTD
                                     Next i
                                     Alpha1 = 1.93638
                                     Alpha2 = 1.93998
@@ -146,14 +146,14 @@ Partial Public Class PowderFileTypes
                             Case 2 'from Fe to something
                                 If iAnodeTypeTo = 0 Then
                                     For i = 0 To n
-                                        x(i) = 1.33 * Math.Asin(1.33 * Math.Sin(CDbl(x(i) / 180 * Math.PI))) * (180 / Math.PI)
+                                        x(i) = 1.33 * Math.Asin(1.33 * Math.Sin(x(i) / 180 * Math.PI)) * RTD
                                     Next i
-                                    Alpha1 = 1.54056
-                                    Alpha2 = 1.54439
-                                    Ratio = 0.5
+                                    Alpha1 = CuKa1
+                                    Alpha2 = CuKa2
+                                    Ratio = KaRatio
                                 ElseIf iAnodeTypeTo = 3 Then
                                     For i = 0 To n
-                                        x(i) = 0.96 * Math.Asin(0.96 * Math.Sin(CDbl(x(i) / 180 * Math.PI))) * (180 / Math.PI)
+                                        x(i) = 0.96 * Math.Asin(0.96 * Math.Sin(x(i) / 180 * Math.PI)) * RTD
                                     Next i
                                     Alpha1 = 1.78892
                                     Alpha2 = 1.79283
@@ -161,20 +161,20 @@ Partial Public Class PowderFileTypes
                             Case 3 'from Ni to something
                                 If iAnodeTypeTo = 0 Then
                                     For i = 0 To n
-                                        x(i) = 1.65 * Math.Asin(1.65 * Math.Sin(CDbl(x(i) / 180 * Math.PI))) * (180 / Math.PI)
+                                        x(i) = 1.65 * Math.Asin(1.65 * Math.Sin(x(i) / 180 * Math.PI)) * RTD
                                     Next i
-                                    Alpha1 = 1.54056
-                                    Alpha2 = 1.54439
-                                    Ratio = 0.5
+                                    Alpha1 = CuKa1
+                                    Alpha2 = CuKa2
+                                    Ratio = KaRatio
                                 ElseIf iAnodeTypeTo = 4 Then
                                     For i = 0 To n
-                                        x(i) = 1.14 * Math.Asin(1.14 * Math.Sin(CDbl(x(i) / 180 * Math.PI))) * (180 / Math.PI)
+                                        x(i) = 1.14 * Math.Asin(1.14 * Math.Sin(x(i) / 180 * Math.PI)) * RTD
                                     Next i
                                     Alpha1 = 1.78892
                                     Alpha2 = 1.79283
                                 ElseIf iAnodeTypeTo = 3 Then
                                     For i = 0 To n
-                                        x(i) = 1 * Math.Asin(1 * Math.Sin(CDbl(x(i) / 180 * Math.PI))) * (180 / Math.PI)
+                                        x(i) = 1 * Math.Asin(1 * Math.Sin(x(i) / 180 * Math.PI)) * RTD
                                     Next i
                                     Alpha1 = 1.93638
                                     Alpha2 = 1.93998
@@ -184,20 +184,20 @@ Partial Public Class PowderFileTypes
                                     For i = 0 To n
                                         ' lAnodeTypeFromOther divides the sine term, so it must be
                                         ' nonzero.
-                                        x(i) = 0.73 * Math.Asin(0.73 / CDbl(lAnodeTypeFromOther) * Math.Sin(CDbl(x(i) / 180 * Math.PI))) * (180 / Math.PI)
+                                        x(i) = 0.73 * Math.Asin(0.73 / CDbl(lAnodeTypeFromOther) * Math.Sin(x(i) / 180 * Math.PI)) * RTD
                                     Next i
-                                    Alpha1 = 1.54056
-                                    Alpha2 = 1.54439
-                                    Ratio = 0.5
+                                    Alpha1 = CuKa1
+                                    Alpha2 = CuKa2
+                                    Ratio = KaRatio
                                 ElseIf iAnodeTypeTo = 3 Then
                                     For i = 0 To n
-                                        x(i) = 1.4 * Math.Asin(1.4 / CDbl(lAnodeTypeFromOther) * Math.Sin(CDbl(x(i) / 180 * Math.PI))) * (180 / Math.PI)
+                                        x(i) = 1.4 * Math.Asin(1.4 / CDbl(lAnodeTypeFromOther) * Math.Sin(x(i) / 180 * Math.PI)) * RTD
                                     Next i
                                     Alpha1 = 1.93638
                                     Alpha2 = 1.93998
                                 ElseIf iAnodeTypeTo = 4 Then
                                     For i = 0 To n
-                                        x(i) = 0.95 * Math.Asin(0.95 / CDbl(lAnodeTypeFromOther) * Math.Sin(CDbl(x(i) / 180 * Math.PI))) * (180 / Math.PI)
+                                        x(i) = 0.95 * Math.Asin(0.95 / CDbl(lAnodeTypeFromOther) * Math.Sin(x(i) / 180 * Math.PI)) * RTD
                                     Next i
                                     Alpha1 = 1.78892
                                     Alpha2 = 1.79283
@@ -228,52 +228,52 @@ Partial Public Class PowderFileTypes
                         ' With a single point there are no gaps. The Decimal division then throws
                         ' and the function returns 1.
                         LStep = sum / step_ar.Length
-                        buf = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), n1)
-                        Y1a = dataLib.CSplineAFunc(x, lambda, n + 1, buf, n1)
-                        ' From here on the pattern has the n1 points of the new grid.
-                        n = n1 - 1
+                        newAngles = dataLib.createX0data(CDbl(LStart), CDbl(LStop), CDbl(LStep), newCount)
+                        newIntensities = dataLib.CSplineAFunc(x, intensities, n + 1, newAngles, newCount)
+                        ' From here on the pattern has the newCount points of the new grid.
+                        n = newCount - 1
                         If LPCorrection Then
-                            Dim yk() As Double
+                            Dim lpNew() As Double
                             For i = 0 To n
-                                ReDim Preserve xx(i), yk(i)
+                                ReDim Preserve lpOld(i), lpNew(i)
                                 ' Each intensity is scaled by the correction factor at the new
-                                ' angle divided by the factor at the original angle from Y2a.
-                                xx(i) = (1 + Math.Pow(Math.Cos(Y2a(i) * Math.PI / 360), 2)) / Math.Sin(Y2a(i) * 2 * Math.PI / 360) / Math.Sin(Y2a(i) * Math.PI / 360)
-                                yk(i) = (1 + Math.Pow(Math.Cos(buf(i) * Math.PI / 360), 2)) / Math.Sin(buf(i) * 2 * Math.PI / 360) / Math.Sin(buf(i) * Math.PI / 360)
-                                Y1a(i) = Y1a(i) * (yk(i) / xx(i))
+                                ' angle divided by the factor at the original angle from originalAngles.
+                                lpOld(i) = (1 + Math.Pow(Math.Cos(originalAngles(i) * Math.PI / 360), 2)) / Math.Sin(originalAngles(i) * 2 * Math.PI / 360) / Math.Sin(originalAngles(i) * Math.PI / 360)
+                                lpNew(i) = (1 + Math.Pow(Math.Cos(newAngles(i) * Math.PI / 360), 2)) / Math.Sin(newAngles(i) * 2 * Math.PI / 360) / Math.Sin(newAngles(i) * Math.PI / 360)
+                                newIntensities(i) = newIntensities(i) * (lpNew(i) / lpOld(i))
                             Next i
                         End If
                         ReDim Points(n)
                         For i = 0 To n
-                            Points(i) = CDec(Y1a(i))
+                            Points(i) = CDec(newIntensities(i))
                         Next i
                 End Select
 
                 'Transform counts to cps
                 If TimePerStep <> 0 Then
                     For j = 0 To UBound(Points)
-                        If COUNTS2CPS Then Points(j) = CDec(Points(j)) / TimePerStep
-                        If CPS2COUNTS Then Points(j) = CDec(Points(j)) * TimePerStep
+                        If COUNTS2CPS Then Points(j) = Points(j) / TimePerStep
+                        If CPS2COUNTS Then Points(j) = Points(j) * TimePerStep
                     Next j
                 End If
 
                 With sw
-                    .WriteLine(C0100000)
-                    .WriteLine(FormHeader(C1036, C4040, New Decimal() {LStart, LStop, LStep, LStart, CDec(Alpha1)}))
+                    .WriteLine(TitleLine)
+                    .WriteLine(FormHeader(HeaderFieldWidth, DecimalPlaces, New Decimal() {LStart, LStop, LStep, LStart, CDec(Alpha1)}))
                     ' The point count in the header comes from the final length of Points.
-                    .WriteLine(C1037 & CStr(Points.Length) & C40)
-                    .WriteLine(C8 & Format(PowderFileTypes.FileDateTime, ""))
-                    .WriteLine(C8 & Format(PowderFileTypes.FileDateTime, ""))
-                    .WriteLine(C0000000)
-                    .WriteLine(C00000FF)
+                    .WriteLine(ScanPrefix & CStr(Points.Length) & PointsSuffix)
+                    .WriteLine(DatePrefix & Format(PowderFileTypes.FileDateTime, ""))
+                    .WriteLine(DatePrefix & Format(PowderFileTypes.FileDateTime, ""))
+                    .WriteLine(ColumnsLine)
+                    .WriteLine(DataLine)
                 End With
 
-                ' The angle column is rebuilt as LStart + k*LStep, not read from buf.
+                ' The angle column is rebuilt as LStart + k*LStep, not read from newAngles.
                 l = LStart
 
                 For k As Integer = 0 To UBound(Points)
                     ' Each row holds the angle, the intensity and a fixed zero column.
-                    sw.WriteLine(FormHeader(C1038, C4040, New Decimal() {l}) & FormHeader(C1039, C4040, New Decimal() {Points(k)}) & C0X00M1699 & FormHeader(C1039, C4040, New Decimal() {0}) & C0X00M1699)
+                    sw.WriteLine(FormHeader(AngleFieldWidth, DecimalPlaces, New Decimal() {l}) & FormHeader(IntensityFieldWidth, DecimalPlaces, New Decimal() {Points(k)}) & ColumnSeparator & FormHeader(IntensityFieldWidth, DecimalPlaces, New Decimal() {0}) & ColumnSeparator)
                     l = l + LStep
                 Next k
 
