@@ -5,14 +5,14 @@ Partial Public Class Form1
     ''' Field initializers run before the constructor body, so these objects already exist when
     ''' InitializeComponent runs.
     ''' </summary>
-    Dim objec As New PowDLL.PowderFileTypes
+    Dim powderFiles As New PowDLL.PowderFileTypes
     Dim _dataLibrary As New PowDLL.dataLib
 
     ''' <summary>
     ''' Only builds the path under the user's temp directory; CombinePath does not create the
     ''' folder.
     ''' </summary>
-    Dim mytempfodler As String = My.Computer.FileSystem.CombinePath(My.Computer.FileSystem.SpecialDirectories.Temp, "PowDLL_temp")
+    Dim tempFolder As String = My.Computer.FileSystem.CombinePath(My.Computer.FileSystem.SpecialDirectories.Temp, "PowDLL_temp")
     Dim _settings As New CSettings(True)
     ''' <summary>
     ''' Starting folder value is the root of drive C until changed.

@@ -58,7 +58,7 @@ Partial Public Class Form1
 
                 ' Failures are reported by the library through ShowErrors.ShowErr. Only the success
                 ' message depends on suppressMsg.
-                If objec.DoFileConversion(txtSource.Text, TargetFile, PowDLL.PowderFileTypes.ShowErrors.ShowErr) Then
+                If powderFiles.DoFileConversion(txtSource.Text, TargetFile, PowDLL.PowderFileTypes.ShowErrors.ShowErr) Then
                     If PowDLL.PowderFileTypes.suppressMsg = False Then MsgBox("Conversion was successful!")
                 End If
 
@@ -80,7 +80,7 @@ Partial Public Class Form1
             PowDLL.PowderFileTypes.YHdfPath = yHDF
         End If
 
-        If objec.LoadDataFromFile(txtSource.Text, fids, PowDLL.PowderFileTypes.ShowErrors.ShowErr) Then
+        If powderFiles.LoadDataFromFile(txtSource.Text, fids, PowDLL.PowderFileTypes.ShowErrors.ShowErr) Then
             ' Inel data has no start, stop or step, so those labels show "PSD". Alpha2 and Ratio
             ' are not updated here and keep whatever was shown before.
             If PowDLL.PowderFileTypes.ExtractFileExtention(txtSource.Text) = "inel" Then
@@ -153,7 +153,7 @@ Partial Public Class Form1
             ' Set before any SaveSetting so every value goes to the per-user file.
             .AlternatePath = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\PowDLL\" & "Pow.xml"
             .SaveSetting("Pow", "Settings", "TAB", Me.Tab.SelectedTab.Name.ToString())
-            .SaveSetting("Pow", "Settings", "Times", runfortimes.ToString())
+            .SaveSetting("Pow", "Settings", "Times", launchCount.ToString())
 
             ' A window with either coordinate at zero or below, such as a minimized one, is
             ' restored at 100,100 instead.
@@ -234,7 +234,7 @@ Partial Public Class Form1
                 .SaveSetting("Pow", "Settings", "WideWindow", False)
             End If
 
-            DeteleAllfromTemp()
+            DeleteTempFolder()
 
         End With
     End Sub
@@ -409,11 +409,11 @@ Partial Public Class Form1
                     End If
                     ' Counts launches. The incremented value is written back as "Times" when the
                     ' form closes.
-                    runfortimes = .GetSetting("Pow", "Settings", "Times", "Y") + 1
+                    launchCount = .GetSetting("Pow", "Settings", "Times", "Y") + 1
 
-                    If runfortimes = 300 Or runfortimes = 800 Or runfortimes = 1500 Or runfortimes = 2500 Then
+                    If launchCount = 300 Or launchCount = 800 Or launchCount = 1500 Or launchCount = 2500 Then
                         Dim tm As New Timer
-                        Dim msg As [String] = "It seems that you have used PowDLL for " & runfortimes & " times." & vbCrLf & "Consider donating to our lab." & vbCrLf & "Go to: Help->About->Details->Donate"
+                        Dim msg As [String] = "It seems that you have used PowDLL for " & launchCount & " times." & vbCrLf & "Consider donating to our lab." & vbCrLf & "Go to: Help->About->Details->Donate"
                         Dim style As MsgBoxStyle = MsgBoxStyle.Information
 
                         ' MsgBox runs its own message loop, so this timer still ticks while the

@@ -108,7 +108,7 @@ Partial Public Class Form1
 
         ' Varpad is late-bound (Object) and filled by reference, so its fields are resolved only
         ' at run time.
-        If objec.LoadDataFromFile(txtDestination.Text, Varpad, PowderFileTypes.ShowErrors.DontShowErr) = True Then
+        If powderFiles.LoadDataFromFile(txtDestination.Text, Varpad, PowderFileTypes.ShowErrors.DontShowErr) = True Then
 
             lblStart.Text = Format(Varpad.Lstart, "0.000")
             lblStop.Text = Format(Varpad.Lstop, "0.000")
@@ -328,18 +328,18 @@ Partial Public Class Form1
 
                     'Added so that specific format can be selected
                     If RadioButtonXY.Checked = True Then
-                        If Not Directory.Exists(mytempfodler) Then Directory.CreateDirectory(mytempfodler)
+                        If Not Directory.Exists(tempFolder) Then Directory.CreateDirectory(tempFolder)
                         ' The original extension is glued before the new one: "scan.dat" becomes
                         ' "scandat.xy" in the temp folder. File.Copy does not overwrite, so an
                         ' existing copy of that name throws and the Catch ends the batch.
-                        temppath = Path.Combine(mytempfodler, System.IO.Path.GetFileNameWithoutExtension(NewFileName) & FileExt & ".xy")
+                        temppath = Path.Combine(tempFolder, System.IO.Path.GetFileNameWithoutExtension(NewFileName) & FileExt & ".xy")
                         File.Copy(NewFileName, temppath)
                         NewFileName = temppath
                     End If
 
                     If RadioButtonRaw.Checked = True Then
-                        If Not Directory.Exists(mytempfodler) Then Directory.CreateDirectory(mytempfodler)
-                        temppath = Path.Combine(mytempfodler, System.IO.Path.GetFileNameWithoutExtension(NewFileName) & FileExt & ".raw")
+                        If Not Directory.Exists(tempFolder) Then Directory.CreateDirectory(tempFolder)
+                        temppath = Path.Combine(tempFolder, System.IO.Path.GetFileNameWithoutExtension(NewFileName) & FileExt & ".raw")
                         File.Copy(NewFileName, temppath)
                         NewFileName = temppath
                     End If
@@ -407,7 +407,7 @@ Partial Public Class Form1
                     'globally set it to know which file on the list saves "(1 of X)" ,ect.
                     PowderFileTypes.HowManyExcelFiles = i2
 
-                    objec.DoFileConversion(NewFileName, FullPath, PowderFileTypes.ShowErrors.ShowErr)
+                    powderFiles.DoFileConversion(NewFileName, FullPath, PowderFileTypes.ShowErrors.ShowErr)
 
                     ToolStripProgressBar1.Step = 1
                     ToolStripProgressBar1.PerformStep()
@@ -678,7 +678,7 @@ Partial Public Class Form1
                         PowderFileTypes.YHdfPath = yHDF
                     End If
 
-                    If objec.LoadDataFromFile((lstMultiSelect.SelectedItems.Item(i2)), Variant1, PowderFileTypes.ShowErrors.DontShowErr) Then
+                    If powderFiles.LoadDataFromFile((lstMultiSelect.SelectedItems.Item(i2)), Variant1, PowderFileTypes.ShowErrors.DontShowErr) Then
 
                         SetUpChart(Variant1.y.GetUpperbound(0), Variant1.LStart, _
                                             Variant1.LStep, Variant1.LStop, lstMultiSelect.SelectedItems.Item(i2), Variant1.y)

@@ -760,8 +760,8 @@ Partial Public Class Form1
     ''' unset folder does nothing. The first file that cannot be deleted stops the remaining
     ''' deletions, and the error goes only to the console.
     ''' </summary>
-    Private Sub DeteleAllfromTemp()
-        Dim DirPath As String = mytempfodler
+    Private Sub DeleteTempFolder()
+        Dim DirPath As String = tempFolder
         If System.IO.Directory.Exists(DirPath) Then
             Try
                 ' Delete all files in the directory

@@ -22,7 +22,7 @@ Partial Public Class Form1
     ''' Shared and starting at 0, so the count belongs to the class rather than to one form. It
     ''' keeps its value when a form is closed and a new one is created in the same process.
     ''' </summary>
-    Private Shared runfortimes As Integer = 0
+    Private Shared launchCount As Integer = 0
 
 
     ''' <summary>
