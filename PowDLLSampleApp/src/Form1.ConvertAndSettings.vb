@@ -69,7 +69,7 @@ Partial Public Class Form1
 
     Private Sub btnLoadValuesSource_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnLoadValuesSource.Click
         Dim n As Integer
-        Dim fids As Object = Nothing
+        Dim sourceData As Object = Nothing
         If PowDLL.PowderFileTypes.ExtractFileExtention(txtSource.Text) = "cin" Or PowDLL.PowderFileTypes.ExtractFileExtention(txtSource.Text) = "edx" Then
             MessageBox.Show("This conversion cannot be done here. Please use 'Convert Multiple Files'", Me.Text)
             Exit Sub
@@ -80,55 +80,55 @@ Partial Public Class Form1
             PowDLL.PowderFileTypes.YHdfPath = yHDF
         End If
 
-        If powderFiles.LoadDataFromFile(txtSource.Text, fids, PowDLL.PowderFileTypes.ShowErrors.ShowErr) Then
+        If powderFiles.LoadDataFromFile(txtSource.Text, sourceData, PowDLL.PowderFileTypes.ShowErrors.ShowErr) Then
             ' Inel data has no start, stop or step, so those labels show "PSD". Alpha2 and Ratio
             ' are not updated here and keep whatever was shown before.
             If PowDLL.PowderFileTypes.ExtractFileExtention(txtSource.Text) = "inel" Then
-                lblAlpha1.Text = Format(fids.Alpha1, "0.000000")
+                lblAlpha1.Text = Format(sourceData.Alpha1, "0.000000")
                 lblStart.Text = "PSD"
                 lblStop.Text = "PSD"
                 lblStep.Text = "PSD"
                 lstValues.Items.Clear()
                 Dim s As Integer
-                For s = 0 To fids.y.GetUpperbound(0)
-                    lstValues.Items.Add(fids.y(s).ToString())
+                For s = 0 To sourceData.y.GetUpperbound(0)
+                    lstValues.Items.Add(sourceData.y(s).ToString())
                 Next
             Else
-                lblStart.Text = Format(fids.Lstart, "0.000")
-                lblStop.Text = Format(fids.Lstop, "0.000")
-                lblStep.Text = Format(fids.Lstep, "0.000")
-                lblAlpha1.Text = Format(fids.Alpha1, "0.000000")
-                lblAlpha2.Text = Format(fids.Alpha2, "0.000000")
-                lblRatio.Text = Format(fids.Ratio, "0.000000")
+                lblStart.Text = Format(sourceData.Lstart, "0.000")
+                lblStop.Text = Format(sourceData.Lstop, "0.000")
+                lblStep.Text = Format(sourceData.Lstep, "0.000")
+                lblAlpha1.Text = Format(sourceData.Alpha1, "0.000000")
+                lblAlpha2.Text = Format(sourceData.Alpha2, "0.000000")
+                lblRatio.Text = Format(sourceData.Ratio, "0.000000")
                 lstValues.Items.Clear()
-                For n = 0 To fids.y.GetUpperbound(0)
-                    lstValues.Items.Add(fids.y(n).ToString())
+                For n = 0 To sourceData.y.GetUpperbound(0)
+                    lstValues.Items.Add(sourceData.y(n).ToString())
                 Next
             End If
             ' The chart is drawn only after a load that succeeded and while the chart form is open.
-            If Form2.GlobalForm.Visible = True And txtSource.Text.Length > 0 Then SetUpChart(fids.y.GetUpperbound(0), fids.LStart, fids.LStep, fids.LStop, txtSource.Text, fids.y)
+            If Form2.GlobalForm.Visible = True And txtSource.Text.Length > 0 Then SetUpChart(sourceData.y.GetUpperbound(0), sourceData.LStart, sourceData.LStep, sourceData.LStop, txtSource.Text, sourceData.y)
         End If
 
 
     End Sub
 
     ''' <summary>
-    ''' Arr_lenght is the upper bound, so Arr_lenght + 1 points are plotted.
+    ''' lastIndex is the upper bound, so lastIndex + 1 points are plotted.
     ''' </summary>
-    Private Sub SetUpChart(ByVal Arr_lenght As Double, ByVal Sta As Double, ByVal Ste As Double, ByVal Sto As Double, ByVal chart_header As String, ByVal NoPoints As System.Array)
+    Private Sub SetUpChart(ByVal lastIndex As Double, ByVal Sta As Double, ByVal Ste As Double, ByVal Sto As Double, ByVal chart_header As String, ByVal intensities As System.Array)
         Dim P As Integer
-        Dim X1(Arr_lenght) As Double
-        Dim Y1(Arr_lenght) As Double
+        Dim X1(lastIndex) As Double
+        Dim Y1(lastIndex) As Double
 
         ' X values are built by adding the step to the previous value. For example, Sta 10, Ste
-        ' 0.02 and Arr_lenght 3 give 10, 10.02, 10.04 and 10.06.
-        For P = 0 To Arr_lenght
+        ' 0.02 and lastIndex 3 give 10, 10.02, 10.04 and 10.06.
+        For P = 0 To lastIndex
             If P = 0 Then
                 X1(P) = Sta
             Else
                 X1(P) = X1(P - 1) + Ste
             End If
-            Y1(P) = NoPoints(P)
+            Y1(P) = intensities(P)
         Next
 
 

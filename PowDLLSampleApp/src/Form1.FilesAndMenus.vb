@@ -104,31 +104,31 @@ Partial Public Class Form1
 
         End If
 
-        Dim Varpad As Object
+        Dim destinationData As Object
 
-        ' Varpad is late-bound (Object) and filled by reference, so its fields are resolved only
+        ' destinationData is late-bound (Object) and filled by reference, so its fields are resolved only
         ' at run time.
-        If powderFiles.LoadDataFromFile(txtDestination.Text, Varpad, PowderFileTypes.ShowErrors.DontShowErr) = True Then
+        If powderFiles.LoadDataFromFile(txtDestination.Text, destinationData, PowderFileTypes.ShowErrors.DontShowErr) = True Then
 
-            lblStart.Text = Format(Varpad.Lstart, "0.000")
-            lblStop.Text = Format(Varpad.Lstop, "0.000")
-            lblStep.Text = Format(Varpad.Lstep, "0.000")
-            lblAlpha1.Text = Format(Varpad.Alpha1, "0.000000")
-            lblAlpha2.Text = Format(Varpad.Alpha2, "0.000000")
-            lblRatio.Text = Format(Varpad.Ratio, "0.000000")
+            lblStart.Text = Format(destinationData.Lstart, "0.000")
+            lblStop.Text = Format(destinationData.Lstop, "0.000")
+            lblStep.Text = Format(destinationData.Lstep, "0.000")
+            lblAlpha1.Text = Format(destinationData.Alpha1, "0.000000")
+            lblAlpha2.Text = Format(destinationData.Alpha2, "0.000000")
+            lblRatio.Text = Format(destinationData.Ratio, "0.000000")
 
             lstValues.Items.Clear()
             ' y is zero-based, so the loop runs up to the upper bound inclusive.
-            For iTwo As Integer = 0 To Varpad.y.GetUpperbound(0)
-                lstValues.Items.Add((Varpad.y(iTwo)).ToString)
+            For iTwo As Integer = 0 To destinationData.y.GetUpperbound(0)
+                lstValues.Items.Add((destinationData.y(iTwo)).ToString)
             Next
 
             'added to load the drawing in the window used as preview
             If Form2.GlobalForm.Visible = True And txtDestination.Text.Length > 0 Then
 
                 ' The first argument is the last index of y, not the point count.
-                SetUpChart(Varpad.y.GetUpperbound(0), Varpad.LStart, Varpad.LStep, _
-                   Varpad.LStop, txtDestination.Text, Varpad.y)
+                SetUpChart(destinationData.y.GetUpperbound(0), destinationData.LStart, destinationData.LStep, _
+                   destinationData.LStop, txtDestination.Text, destinationData.y)
 
             End If
 
@@ -649,7 +649,7 @@ Partial Public Class Form1
 
         Dim i2 As Integer = 0
 
-        Dim Variant1 As Object
+        Dim selectedData As Object
 
         Try
 
@@ -678,10 +678,10 @@ Partial Public Class Form1
                         PowderFileTypes.YHdfPath = yHDF
                     End If
 
-                    If powderFiles.LoadDataFromFile((lstMultiSelect.SelectedItems.Item(i2)), Variant1, PowderFileTypes.ShowErrors.DontShowErr) Then
+                    If powderFiles.LoadDataFromFile((lstMultiSelect.SelectedItems.Item(i2)), selectedData, PowderFileTypes.ShowErrors.DontShowErr) Then
 
-                        SetUpChart(Variant1.y.GetUpperbound(0), Variant1.LStart, _
-                                            Variant1.LStep, Variant1.LStop, lstMultiSelect.SelectedItems.Item(i2), Variant1.y)
+                        SetUpChart(selectedData.y.GetUpperbound(0), selectedData.LStart, _
+                                            selectedData.LStep, selectedData.LStop, lstMultiSelect.SelectedItems.Item(i2), selectedData.y)
                     End If
                 Next
 
