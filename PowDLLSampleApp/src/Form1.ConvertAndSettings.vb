@@ -48,13 +48,13 @@ Partial Public Class Form1
                 End If
 
                 Dim FilenameNoPath As String = System.IO.Path.GetFileNameWithoutExtension(txtDestination.Text)
-                Dim Path As String = System.IO.Path.GetDirectoryName(txtDestination.Text)
+                Dim TargetFolder As String = System.IO.Path.GetDirectoryName(txtDestination.Text)
                 Dim Extension As String = GetFileExtension(txtDestination.Text)
 
                 ' Builds the output name from the prefix, the destination's base name and the
                 ' suffix. For example, destination "C:\out\scan.xy", prefix "a_" and suffix "_b"
                 ' give "C:\out\a_scan_b.xy" when GetFileExtension returns "xy".
-                TargetFile = Path & "\" & txtPrefix.Text & FilenameNoPath & txtSuffix.Text & "." & Extension
+                TargetFile = TargetFolder & "\" & txtPrefix.Text & FilenameNoPath & txtSuffix.Text & "." & Extension
 
                 ' Failures are reported by the library through ShowErrors.ShowErr. Only the success
                 ' message depends on suppressMsg.
@@ -377,8 +377,8 @@ Partial Public Class Form1
                         Me.TabOptions.SelectedIndex = CInt(.GetSetting("Pow", "Settings", "TabOptionsTab", "Y"))
                     End If
 
-                    Dim xmsg As Boolean = .GetSetting("Pow", "Settings", "Overwrite", False)
-                    MenuItem15.Checked = xmsg
+                    Dim protectOverwrite As Boolean = .GetSetting("Pow", "Settings", "Overwrite", False)
+                    MenuItem15.Checked = protectOverwrite
 
                     ' The stored value drives both the menu check and the shared library flag, so
                     ' the two start out in agreement.

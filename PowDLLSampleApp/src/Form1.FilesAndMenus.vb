@@ -141,8 +141,8 @@ Partial Public Class Form1
 
         ' Browse starts in the current source's folder, or else in the last folder used.
         If Len(txtSource.Text) > 0 Then
-            Dim InitDir As New System.IO.FileInfo(txtSource.Text)
-            Dim OldFileName As String = InitDir.DirectoryName
+            Dim sourceInfo As New System.IO.FileInfo(txtSource.Text)
+            Dim OldFileName As String = sourceInfo.DirectoryName
             OPD.InitialDirectory = OldFileName
         Else
             OPD.InitialDirectory = OPDInitialDir
@@ -283,8 +283,8 @@ Partial Public Class Form1
 
                 For i2 = 0 To lstMultiSelect.Items.Count - 1 ' step 1
 
-                    Dim NewFileName As String = lstMultiSelect.Items.Item(i2)
-                    Dim FileExt As String = GetFileExtension(NewFileName)
+                    Dim SourceFileName As String = lstMultiSelect.Items.Item(i2)
+                    Dim FileExt As String = GetFileExtension(SourceFileName)
 
                     ' Each check runs per file, and Exit Sub abandons the whole batch. Files
                     ' earlier in the list are already converted, and the progress bar is not
@@ -332,16 +332,16 @@ Partial Public Class Form1
                         ' The original extension is glued before the new one: "scan.dat" becomes
                         ' "scandat.xy" in the temp folder. File.Copy does not overwrite, so an
                         ' existing copy of that name throws and the Catch ends the batch.
-                        temppath = Path.Combine(tempFolder, System.IO.Path.GetFileNameWithoutExtension(NewFileName) & FileExt & ".xy")
-                        File.Copy(NewFileName, temppath)
-                        NewFileName = temppath
+                        temppath = Path.Combine(tempFolder, System.IO.Path.GetFileNameWithoutExtension(SourceFileName) & FileExt & ".xy")
+                        File.Copy(SourceFileName, temppath)
+                        SourceFileName = temppath
                     End If
 
                     If RadioButtonRaw.Checked = True Then
                         If Not Directory.Exists(tempFolder) Then Directory.CreateDirectory(tempFolder)
-                        temppath = Path.Combine(tempFolder, System.IO.Path.GetFileNameWithoutExtension(NewFileName) & FileExt & ".raw")
-                        File.Copy(NewFileName, temppath)
-                        NewFileName = temppath
+                        temppath = Path.Combine(tempFolder, System.IO.Path.GetFileNameWithoutExtension(SourceFileName) & FileExt & ".raw")
+                        File.Copy(SourceFileName, temppath)
+                        SourceFileName = temppath
                     End If
 
                     'Added so that what's displayed in the MultiSelect list is what is actually used for conversion
@@ -407,7 +407,7 @@ Partial Public Class Form1
                     'globally set it to know which file on the list saves "(1 of X)" ,ect.
                     PowderFileTypes.HowManyExcelFiles = i2
 
-                    powderFiles.DoFileConversion(NewFileName, FullPath, PowderFileTypes.ShowErrors.ShowErr)
+                    powderFiles.DoFileConversion(SourceFileName, FullPath, PowderFileTypes.ShowErrors.ShowErr)
 
                     ToolStripProgressBar1.Step = 1
                     ToolStripProgressBar1.PerformStep()

@@ -65,7 +65,7 @@ Partial Public Class Form1
         'Method is useful for listboxes that are too small to show all of the items
         Static _currentToolTip As String = ""
         'Create Point for mouse
-        Dim MousAt As Point
+        Dim MouseAt As Point
         Dim itmIdx As Integer
         Dim itmStr As String
         Dim MouseLoc As Point
@@ -73,9 +73,9 @@ Partial Public Class Form1
 
         Try
             'Find the mouse's position
-            MousAt = MousePosition
+            MouseAt = MousePosition
             'Convert to local (to applicable control) coordinates
-            MouseLoc = LBox.PointToClient(MousAt)
+            MouseLoc = LBox.PointToClient(MouseAt)
             'Get index number of entry on the list box at mouse location
             itmIdx = LBox.IndexFromPoint(MouseLoc)
             ' IndexFromPoint returns -1 when the point is below the last item or outside the list.
@@ -437,11 +437,11 @@ Partial Public Class Form1
     ''' sends the selection back to 0. Both branches end the loop on the first pass.
     ''' </summary>
     Private Sub comboAnodeFrom_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles comboAnodeFrom.SelectedIndexChanged
-        Dim enderror As Boolean
+        Dim valueEntered As Boolean
         If comboAnodeFrom.SelectedIndex = 4 Then
             Dim tmpLambda As String
 
-            Do While enderror = False
+            Do While valueEntered = False
                 tmpLambda = InputBox("Enter wavelength:")
                 If IsNumeric(tmpLambda) Then
                     ' This relies on exactly five fixed entries, so that Add places the custom
@@ -456,9 +456,9 @@ Partial Public Class Form1
                     comboAnodeFrom.SelectedIndex = 5
                     PowderFileTypes.iAnodeTypeFrom = comboAnodeFrom.SelectedIndex
                     PowderFileTypes.lAnodeTypeFromOther = comboAnodeFrom.SelectedItem
-                    enderror = True
+                    valueEntered = True
                 Else
-                    enderror = False
+                    valueEntered = False
                     ' This re-enters the handler with index 0, which stores iAnodeTypeFrom = 0.
                     comboAnodeFrom.SelectedIndex = 0
 
