@@ -152,7 +152,7 @@ Partial Public Class Form1
         With _settings
             ' Set before any SaveSetting so every value goes to the per-user file.
             .AlternatePath = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\PowDLL\" & "Pow.xml"
-            .SaveSetting("Pow", "Settings", "TAB", Me.Tab.SelectedTab.Name.ToString())
+            .SaveSetting("Pow", "Settings", "TAB", Me.Tab.SelectedTab.Name)
             .SaveSetting("Pow", "Settings", "Times", launchCount.ToString())
 
             ' A window with either coordinate at zero or below, such as a minimized one, is
@@ -179,9 +179,9 @@ Partial Public Class Form1
 
             ' When unchecked, the library defaults are stored instead of the typed wavelengths.
             If CheckBoxDefaultWL.Checked = True Then
-                .SaveSetting("Pow", "Settings", "KAlpha1", txtalpha1.Text.Trim().ToString())
-                .SaveSetting("Pow", "Settings", "KAlpha2", txtalpha2.Text.Trim().ToString())
-                .SaveSetting("Pow", "Settings", "Ratio", txtRatio.Text.Trim().ToString())
+                .SaveSetting("Pow", "Settings", "KAlpha1", txtalpha1.Text.Trim())
+                .SaveSetting("Pow", "Settings", "KAlpha2", txtalpha2.Text.Trim())
+                .SaveSetting("Pow", "Settings", "Ratio", txtRatio.Text.Trim())
             Else
                 .SaveSetting("Pow", "Settings", "KAlpha1", PowDLL.PowderFileTypes.DefaultAlpha1.ToString())
                 .SaveSetting("Pow", "Settings", "KAlpha2", PowDLL.PowderFileTypes.DefaultAlpha2.ToString())
@@ -350,7 +350,7 @@ Partial Public Class Form1
                     ' The saved TAB value is a tab name. Only its last character is used, as a
                     ' 1-based digit: "TabPage2" selects index 1. Tab names must therefore end in a
                     ' single digit from 1 to 9.
-                    Me.Tab.SelectTab(CInt(Microsoft.VisualBasic.Right(CStr(.GetSetting("Pow", "Settings", "TAB", "Y")), 1)) - 1)
+                    Me.Tab.SelectTab(CInt(Microsoft.VisualBasic.Right(.GetSetting("Pow", "Settings", "TAB", "Y"), 1)) - 1)
                     Me.Left = CInt(.GetSetting("Pow", "Settings", "LocX", "Y"))
                     Me.Top = CInt(.GetSetting("Pow", "Settings", "LocY", "Y"))
 

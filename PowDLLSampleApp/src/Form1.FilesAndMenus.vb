@@ -142,8 +142,7 @@ Partial Public Class Form1
         ' Browse starts in the current source's folder, or else in the last folder used.
         If Len(txtSource.Text) > 0 Then
             Dim sourceInfo As New System.IO.FileInfo(txtSource.Text)
-            Dim OldFileName As String = sourceInfo.DirectoryName
-            OPD.InitialDirectory = OldFileName
+            OPD.InitialDirectory = sourceInfo.DirectoryName
         Else
             OPD.InitialDirectory = OPDInitialDir
         End If
