@@ -151,7 +151,7 @@ Partial Public Class Form1
     Private Sub Form1_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         With _settings
             ' Set before any SaveSetting so every value goes to the per-user file.
-            .AlternatePath = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\PowDLL\" & "Pow.xml"
+            .AlternatePath = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\PowDLL\Pow.xml"
             .SaveSetting("Pow", "Settings", "TAB", Me.Tab.SelectedTab.Name)
             .SaveSetting("Pow", "Settings", "Times", launchCount.ToString())
 
@@ -345,7 +345,7 @@ Partial Public Class Form1
         Try
             If IO.File.Exists(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\PowDLL\Pow.xml") = True Then
                 With _settings
-                    .AlternatePath = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\PowDLL\" & "Pow.xml"
+                    .AlternatePath = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\PowDLL\Pow.xml"
 
                     ' The saved TAB value is a tab name. Only its last character is used, as a
                     ' 1-based digit: "TabPage2" selects index 1. Tab names must therefore end in a

@@ -114,7 +114,7 @@ Partial Public Class Form1
     ''' </summary>
     Private Sub btnHide_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnHide.Click
         LoadDefaultWL()
-        lblShowDefaultWL.Text = "Current Ka: " & Mid(PowderFileTypes.DefaultAlpha1.ToString(), 1, 5) & " Å" & " (" & PowderFileTypes.WriteAnodeType(CSng(Mid(PowderFileTypes.DefaultAlpha1.ToString(), 1, 3))) & ")"
+        lblShowDefaultWL.Text = "Current Ka: " & Mid(PowderFileTypes.DefaultAlpha1.ToString(), 1, 5) & " Å (" & PowderFileTypes.WriteAnodeType(CSng(Mid(PowderFileTypes.DefaultAlpha1.ToString(), 1, 3))) & ")"
         CheckBoxDefaultWL.Checked = True
     End Sub
 
@@ -135,7 +135,7 @@ Partial Public Class Form1
             PowderFileTypes.DefaultAlpha1 = txtalpha1.Text.Trim
             PowderFileTypes.DefaultAlpha2 = txtalpha2.Text.Trim
             PowderFileTypes.DefaultRatio = txtRatio.Text.Trim
-            lblShowDefaultWL.Text = "Current Ka: " & Mid(PowderFileTypes.DefaultAlpha1.ToString(), 1, 5) & " Å" & " (" & PowderFileTypes.WriteAnodeType(CSng(Mid(PowderFileTypes.DefaultAlpha1.ToString(), 1, 3))) & ")"
+            lblShowDefaultWL.Text = "Current Ka: " & Mid(PowderFileTypes.DefaultAlpha1.ToString(), 1, 5) & " Å (" & PowderFileTypes.WriteAnodeType(CSng(Mid(PowderFileTypes.DefaultAlpha1.ToString(), 1, 3))) & ")"
             ' Collapsing to MainFormWidth hides the options tab, so every menu item that opens a
             ' tab is unchecked together.
             Me.Width = MainFormWidth
