@@ -12,7 +12,7 @@ Public Class Form2
     ''' <summary>
     ''' The starting anode must agree with mnuCu, which the designer checks.
     ''' </summary>
-    Dim AnodeWL As Single = 1.54056
+    Dim AnodeWL As Single = PowDLL.PowderDFile.CuKa1
     Dim AnodeSymbol As String = "Cu"
     Dim selectedIndex As Integer = -1
     ''' <summary>
@@ -147,7 +147,7 @@ Public Class Form2
             Me.Cursor = Cursors.Cross
             ' Turns the 2-theta reading in degrees into theta in radians: halve it, then multiply
             ' by pi/180.
-            Dim halftheta As Single = X / 2 * 0.017453292519943295
+            Dim halftheta As Single = X / 2 * PowDLL.PowderDFile.DTR
 
             ' Panel order is 0 = d, 1 = 2-theta, 2 = counts, 3 = anode symbol, 4 = label of the
             ' highlighted series.
@@ -350,7 +350,7 @@ Public Class Form2
     Private Sub mnuCu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuCu.Click
         UncheckAnode()
         mnuCu.Checked = True
-        AnodeWL = 1.54056
+        AnodeWL = PowDLL.PowderDFile.CuKa1
         AnodeSymbol = "Cu"
         StatusBar1.Panels.Item(3).Text = AnodeSymbol
     End Sub
