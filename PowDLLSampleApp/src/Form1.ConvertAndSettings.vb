@@ -48,17 +48,17 @@ Partial Public Class Form1
                 End If
 
                 Dim FilenameNoPath As String = System.IO.Path.GetFileNameWithoutExtension(txtDestination.Text)
-                Dim Path As String = System.IO.Path.GetDirectoryName(txtDestination.Text)
+                Dim TargetFolder As String = System.IO.Path.GetDirectoryName(txtDestination.Text)
                 Dim Extension As String = GetFileExtension(txtDestination.Text)
 
                 ' Builds the output name from the prefix, the destination's base name and the
                 ' suffix. For example, destination "C:\out\scan.xy", prefix "a_" and suffix "_b"
                 ' give "C:\out\a_scan_b.xy" when GetFileExtension returns "xy".
-                TargetFile = Path & "\" & txtPrefix.Text & FilenameNoPath & txtSuffix.Text & "." & Extension
+                TargetFile = TargetFolder & "\" & txtPrefix.Text & FilenameNoPath & txtSuffix.Text & "." & Extension
 
                 ' Failures are reported by the library through ShowErrors.ShowErr. Only the success
                 ' message depends on suppressMsg.
-                If objec.DoFileConversion(txtSource.Text, TargetFile, PowDLL.PowderFileTypes.ShowErrors.ShowErr) Then
+                If powderFiles.DoFileConversion(txtSource.Text, TargetFile, PowDLL.PowderFileTypes.ShowErrors.ShowErr) Then
                     If PowDLL.PowderFileTypes.suppressMsg = False Then MsgBox("Conversion was successful!")
                 End If
 
@@ -69,7 +69,7 @@ Partial Public Class Form1
 
     Private Sub btnLoadValuesSource_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnLoadValuesSource.Click
         Dim n As Integer
-        Dim fids As Object = Nothing
+        Dim sourceData As Object = Nothing
         If PowDLL.PowderFileTypes.ExtractFileExtention(txtSource.Text) = "cin" Or PowDLL.PowderFileTypes.ExtractFileExtention(txtSource.Text) = "edx" Then
             MessageBox.Show("This conversion cannot be done here. Please use 'Convert Multiple Files'", Me.Text)
             Exit Sub
@@ -80,55 +80,55 @@ Partial Public Class Form1
             PowDLL.PowderFileTypes.YHdfPath = yHDF
         End If
 
-        If objec.LoadDataFromFile(txtSource.Text, fids, PowDLL.PowderFileTypes.ShowErrors.ShowErr) Then
+        If powderFiles.LoadDataFromFile(txtSource.Text, sourceData, PowDLL.PowderFileTypes.ShowErrors.ShowErr) Then
             ' Inel data has no start, stop or step, so those labels show "PSD". Alpha2 and Ratio
             ' are not updated here and keep whatever was shown before.
             If PowDLL.PowderFileTypes.ExtractFileExtention(txtSource.Text) = "inel" Then
-                lblAlpha1.Text = Format(fids.Alpha1, "0.000000")
+                lblAlpha1.Text = Format(sourceData.Alpha1, "0.000000")
                 lblStart.Text = "PSD"
                 lblStop.Text = "PSD"
                 lblStep.Text = "PSD"
                 lstValues.Items.Clear()
                 Dim s As Integer
-                For s = 0 To fids.y.GetUpperbound(0)
-                    lstValues.Items.Add(fids.y(s).ToString())
+                For s = 0 To sourceData.y.GetUpperbound(0)
+                    lstValues.Items.Add(sourceData.y(s).ToString())
                 Next
             Else
-                lblStart.Text = Format(fids.Lstart, "0.000")
-                lblStop.Text = Format(fids.Lstop, "0.000")
-                lblStep.Text = Format(fids.Lstep, "0.000")
-                lblAlpha1.Text = Format(fids.Alpha1, "0.000000")
-                lblAlpha2.Text = Format(fids.Alpha2, "0.000000")
-                lblRatio.Text = Format(fids.Ratio, "0.000000")
+                lblStart.Text = Format(sourceData.Lstart, "0.000")
+                lblStop.Text = Format(sourceData.Lstop, "0.000")
+                lblStep.Text = Format(sourceData.Lstep, "0.000")
+                lblAlpha1.Text = Format(sourceData.Alpha1, "0.000000")
+                lblAlpha2.Text = Format(sourceData.Alpha2, "0.000000")
+                lblRatio.Text = Format(sourceData.Ratio, "0.000000")
                 lstValues.Items.Clear()
-                For n = 0 To fids.y.GetUpperbound(0)
-                    lstValues.Items.Add(fids.y(n).ToString())
+                For n = 0 To sourceData.y.GetUpperbound(0)
+                    lstValues.Items.Add(sourceData.y(n).ToString())
                 Next
             End If
             ' The chart is drawn only after a load that succeeded and while the chart form is open.
-            If Form2.GlobalForm.Visible = True And txtSource.Text.Length > 0 Then SetUpChart(fids.y.GetUpperbound(0), fids.LStart, fids.LStep, fids.LStop, txtSource.Text, fids.y)
+            If Form2.GlobalForm.Visible = True And txtSource.Text.Length > 0 Then SetUpChart(sourceData.y.GetUpperbound(0), sourceData.LStart, sourceData.LStep, sourceData.LStop, txtSource.Text, sourceData.y)
         End If
 
 
     End Sub
 
     ''' <summary>
-    ''' Arr_lenght is the upper bound, so Arr_lenght + 1 points are plotted.
+    ''' lastIndex is the upper bound, so lastIndex + 1 points are plotted.
     ''' </summary>
-    Private Sub SetUpChart(ByVal Arr_lenght As Double, ByVal Sta As Double, ByVal Ste As Double, ByVal Sto As Double, ByVal chart_header As String, ByVal NoPoints As System.Array)
+    Private Sub SetUpChart(ByVal lastIndex As Double, ByVal Sta As Double, ByVal Ste As Double, ByVal Sto As Double, ByVal chart_header As String, ByVal intensities As System.Array)
         Dim P As Integer
-        Dim X1(Arr_lenght) As Double
-        Dim Y1(Arr_lenght) As Double
+        Dim X1(lastIndex) As Double
+        Dim Y1(lastIndex) As Double
 
         ' X values are built by adding the step to the previous value. For example, Sta 10, Ste
-        ' 0.02 and Arr_lenght 3 give 10, 10.02, 10.04 and 10.06.
-        For P = 0 To Arr_lenght
+        ' 0.02 and lastIndex 3 give 10, 10.02, 10.04 and 10.06.
+        For P = 0 To lastIndex
             If P = 0 Then
                 X1(P) = Sta
             Else
                 X1(P) = X1(P - 1) + Ste
             End If
-            Y1(P) = NoPoints(P)
+            Y1(P) = intensities(P)
         Next
 
 
@@ -151,9 +151,9 @@ Partial Public Class Form1
     Private Sub Form1_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         With _settings
             ' Set before any SaveSetting so every value goes to the per-user file.
-            .AlternatePath = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\PowDLL\" & "Pow.xml"
-            .SaveSetting("Pow", "Settings", "TAB", Me.Tab.SelectedTab.Name.ToString())
-            .SaveSetting("Pow", "Settings", "Times", runfortimes.ToString())
+            .AlternatePath = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\PowDLL\Pow.xml"
+            .SaveSetting("Pow", "Settings", "TAB", Me.Tab.SelectedTab.Name)
+            .SaveSetting("Pow", "Settings", "Times", launchCount.ToString())
 
             ' A window with either coordinate at zero or below, such as a minimized one, is
             ' restored at 100,100 instead.
@@ -179,9 +179,9 @@ Partial Public Class Form1
 
             ' When unchecked, the library defaults are stored instead of the typed wavelengths.
             If CheckBoxDefaultWL.Checked = True Then
-                .SaveSetting("Pow", "Settings", "KAlpha1", txtalpha1.Text.Trim().ToString())
-                .SaveSetting("Pow", "Settings", "KAlpha2", txtalpha2.Text.Trim().ToString())
-                .SaveSetting("Pow", "Settings", "Ratio", txtRatio.Text.Trim().ToString())
+                .SaveSetting("Pow", "Settings", "KAlpha1", txtalpha1.Text.Trim())
+                .SaveSetting("Pow", "Settings", "KAlpha2", txtalpha2.Text.Trim())
+                .SaveSetting("Pow", "Settings", "Ratio", txtRatio.Text.Trim())
             Else
                 .SaveSetting("Pow", "Settings", "KAlpha1", PowDLL.PowderFileTypes.DefaultAlpha1.ToString())
                 .SaveSetting("Pow", "Settings", "KAlpha2", PowDLL.PowderFileTypes.DefaultAlpha2.ToString())
@@ -234,7 +234,7 @@ Partial Public Class Form1
                 .SaveSetting("Pow", "Settings", "WideWindow", False)
             End If
 
-            DeteleAllfromTemp()
+            DeleteTempFolder()
 
         End With
     End Sub
@@ -345,12 +345,12 @@ Partial Public Class Form1
         Try
             If IO.File.Exists(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\PowDLL\Pow.xml") = True Then
                 With _settings
-                    .AlternatePath = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\PowDLL\" & "Pow.xml"
+                    .AlternatePath = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\PowDLL\Pow.xml"
 
                     ' The saved TAB value is a tab name. Only its last character is used, as a
                     ' 1-based digit: "TabPage2" selects index 1. Tab names must therefore end in a
                     ' single digit from 1 to 9.
-                    Me.Tab.SelectTab(CInt(Microsoft.VisualBasic.Right(CStr(.GetSetting("Pow", "Settings", "TAB", "Y")), 1)) - 1)
+                    Me.Tab.SelectTab(CInt(Microsoft.VisualBasic.Right(.GetSetting("Pow", "Settings", "TAB", "Y"), 1)) - 1)
                     Me.Left = CInt(.GetSetting("Pow", "Settings", "LocX", "Y"))
                     Me.Top = CInt(.GetSetting("Pow", "Settings", "LocY", "Y"))
 
@@ -377,8 +377,8 @@ Partial Public Class Form1
                         Me.TabOptions.SelectedIndex = CInt(.GetSetting("Pow", "Settings", "TabOptionsTab", "Y"))
                     End If
 
-                    Dim xmsg As Boolean = .GetSetting("Pow", "Settings", "Overwrite", False)
-                    MenuItem15.Checked = xmsg
+                    Dim protectOverwrite As Boolean = .GetSetting("Pow", "Settings", "Overwrite", False)
+                    MenuItem15.Checked = protectOverwrite
 
                     ' The stored value drives both the menu check and the shared library flag, so
                     ' the two start out in agreement.
@@ -409,11 +409,11 @@ Partial Public Class Form1
                     End If
                     ' Counts launches. The incremented value is written back as "Times" when the
                     ' form closes.
-                    runfortimes = .GetSetting("Pow", "Settings", "Times", "Y") + 1
+                    launchCount = .GetSetting("Pow", "Settings", "Times", "Y") + 1
 
-                    If runfortimes = 300 Or runfortimes = 800 Or runfortimes = 1500 Or runfortimes = 2500 Then
+                    If launchCount = 300 Or launchCount = 800 Or launchCount = 1500 Or launchCount = 2500 Then
                         Dim tm As New Timer
-                        Dim msg As [String] = "It seems that you have used PowDLL for " & runfortimes & " times." & vbCrLf & "Consider donating to our lab." & vbCrLf & "Go to: Help->About->Details->Donate"
+                        Dim msg As [String] = "It seems that you have used PowDLL for " & launchCount & " times." & vbCrLf & "Consider donating to our lab." & vbCrLf & "Go to: Help->About->Details->Donate"
                         Dim style As MsgBoxStyle = MsgBoxStyle.Information
 
                         ' MsgBox runs its own message loop, so this timer still ticks while the

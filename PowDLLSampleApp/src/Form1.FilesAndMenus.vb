@@ -104,31 +104,31 @@ Partial Public Class Form1
 
         End If
 
-        Dim Varpad As Object
+        Dim destinationData As Object
 
-        ' Varpad is late-bound (Object) and filled by reference, so its fields are resolved only
+        ' destinationData is late-bound (Object) and filled by reference, so its fields are resolved only
         ' at run time.
-        If objec.LoadDataFromFile(txtDestination.Text, Varpad, PowderFileTypes.ShowErrors.DontShowErr) = True Then
+        If powderFiles.LoadDataFromFile(txtDestination.Text, destinationData, PowderFileTypes.ShowErrors.DontShowErr) = True Then
 
-            lblStart.Text = Format(Varpad.Lstart, "0.000")
-            lblStop.Text = Format(Varpad.Lstop, "0.000")
-            lblStep.Text = Format(Varpad.Lstep, "0.000")
-            lblAlpha1.Text = Format(Varpad.Alpha1, "0.000000")
-            lblAlpha2.Text = Format(Varpad.Alpha2, "0.000000")
-            lblRatio.Text = Format(Varpad.Ratio, "0.000000")
+            lblStart.Text = Format(destinationData.Lstart, "0.000")
+            lblStop.Text = Format(destinationData.Lstop, "0.000")
+            lblStep.Text = Format(destinationData.Lstep, "0.000")
+            lblAlpha1.Text = Format(destinationData.Alpha1, "0.000000")
+            lblAlpha2.Text = Format(destinationData.Alpha2, "0.000000")
+            lblRatio.Text = Format(destinationData.Ratio, "0.000000")
 
             lstValues.Items.Clear()
             ' y is zero-based, so the loop runs up to the upper bound inclusive.
-            For iTwo As Integer = 0 To Varpad.y.GetUpperbound(0)
-                lstValues.Items.Add((Varpad.y(iTwo)).ToString)
+            For iTwo As Integer = 0 To destinationData.y.GetUpperbound(0)
+                lstValues.Items.Add((destinationData.y(iTwo)).ToString)
             Next
 
             'added to load the drawing in the window used as preview
             If Form2.GlobalForm.Visible = True And txtDestination.Text.Length > 0 Then
 
                 ' The first argument is the last index of y, not the point count.
-                SetUpChart(Varpad.y.GetUpperbound(0), Varpad.LStart, Varpad.LStep, _
-                   Varpad.LStop, txtDestination.Text, Varpad.y)
+                SetUpChart(destinationData.y.GetUpperbound(0), destinationData.LStart, destinationData.LStep, _
+                   destinationData.LStop, txtDestination.Text, destinationData.y)
 
             End If
 
@@ -141,9 +141,8 @@ Partial Public Class Form1
 
         ' Browse starts in the current source's folder, or else in the last folder used.
         If Len(txtSource.Text) > 0 Then
-            Dim InitDir As New System.IO.FileInfo(txtSource.Text)
-            Dim OldFileName As String = InitDir.DirectoryName
-            OPD.InitialDirectory = OldFileName
+            Dim sourceInfo As New System.IO.FileInfo(txtSource.Text)
+            OPD.InitialDirectory = sourceInfo.DirectoryName
         Else
             OPD.InitialDirectory = OPDInitialDir
         End If
@@ -283,8 +282,8 @@ Partial Public Class Form1
 
                 For i2 = 0 To lstMultiSelect.Items.Count - 1 ' step 1
 
-                    Dim NewFileName As String = lstMultiSelect.Items.Item(i2)
-                    Dim FileExt As String = GetFileExtension(NewFileName)
+                    Dim SourceFileName As String = lstMultiSelect.Items.Item(i2)
+                    Dim FileExt As String = GetFileExtension(SourceFileName)
 
                     ' Each check runs per file, and Exit Sub abandons the whole batch. Files
                     ' earlier in the list are already converted, and the progress bar is not
@@ -328,20 +327,20 @@ Partial Public Class Form1
 
                     'Added so that specific format can be selected
                     If RadioButtonXY.Checked = True Then
-                        If Not Directory.Exists(mytempfodler) Then Directory.CreateDirectory(mytempfodler)
+                        If Not Directory.Exists(tempFolder) Then Directory.CreateDirectory(tempFolder)
                         ' The original extension is glued before the new one: "scan.dat" becomes
                         ' "scandat.xy" in the temp folder. File.Copy does not overwrite, so an
                         ' existing copy of that name throws and the Catch ends the batch.
-                        temppath = Path.Combine(mytempfodler, System.IO.Path.GetFileNameWithoutExtension(NewFileName) & FileExt & ".xy")
-                        File.Copy(NewFileName, temppath)
-                        NewFileName = temppath
+                        temppath = Path.Combine(tempFolder, System.IO.Path.GetFileNameWithoutExtension(SourceFileName) & FileExt & ".xy")
+                        File.Copy(SourceFileName, temppath)
+                        SourceFileName = temppath
                     End If
 
                     If RadioButtonRaw.Checked = True Then
-                        If Not Directory.Exists(mytempfodler) Then Directory.CreateDirectory(mytempfodler)
-                        temppath = Path.Combine(mytempfodler, System.IO.Path.GetFileNameWithoutExtension(NewFileName) & FileExt & ".raw")
-                        File.Copy(NewFileName, temppath)
-                        NewFileName = temppath
+                        If Not Directory.Exists(tempFolder) Then Directory.CreateDirectory(tempFolder)
+                        temppath = Path.Combine(tempFolder, System.IO.Path.GetFileNameWithoutExtension(SourceFileName) & FileExt & ".raw")
+                        File.Copy(SourceFileName, temppath)
+                        SourceFileName = temppath
                     End If
 
                     'Added so that what's displayed in the MultiSelect list is what is actually used for conversion
@@ -407,7 +406,7 @@ Partial Public Class Form1
                     'globally set it to know which file on the list saves "(1 of X)" ,ect.
                     PowderFileTypes.HowManyExcelFiles = i2
 
-                    objec.DoFileConversion(NewFileName, FullPath, PowderFileTypes.ShowErrors.ShowErr)
+                    powderFiles.DoFileConversion(SourceFileName, FullPath, PowderFileTypes.ShowErrors.ShowErr)
 
                     ToolStripProgressBar1.Step = 1
                     ToolStripProgressBar1.PerformStep()
@@ -649,7 +648,7 @@ Partial Public Class Form1
 
         Dim i2 As Integer = 0
 
-        Dim Variant1 As Object
+        Dim selectedData As Object
 
         Try
 
@@ -678,10 +677,10 @@ Partial Public Class Form1
                         PowderFileTypes.YHdfPath = yHDF
                     End If
 
-                    If objec.LoadDataFromFile((lstMultiSelect.SelectedItems.Item(i2)), Variant1, PowderFileTypes.ShowErrors.DontShowErr) Then
+                    If powderFiles.LoadDataFromFile((lstMultiSelect.SelectedItems.Item(i2)), selectedData, PowderFileTypes.ShowErrors.DontShowErr) Then
 
-                        SetUpChart(Variant1.y.GetUpperbound(0), Variant1.LStart, _
-                                            Variant1.LStep, Variant1.LStop, lstMultiSelect.SelectedItems.Item(i2), Variant1.y)
+                        SetUpChart(selectedData.y.GetUpperbound(0), selectedData.LStart, _
+                                            selectedData.LStep, selectedData.LStop, lstMultiSelect.SelectedItems.Item(i2), selectedData.y)
                     End If
                 Next
 
