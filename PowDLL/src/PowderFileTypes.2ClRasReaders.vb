@@ -30,7 +30,7 @@ Partial Public Class PowderFileTypes
                 Dim numbers As Decimal() = Nothing
                 ' A failed split closes the reader and returns FileReadingError; an exception
                 ' instead returns ConstructorError.
-                If CutStringIntoIntegers(tmp, numbers) = False Then
+                If CutStringIntoDecimals(tmp, numbers) = False Then
                     sfile.Close()
                     Return ReturnTypes.FileReadingError
                 Else
@@ -104,13 +104,13 @@ Partial Public Class PowderFileTypes
                         tmp = sfile.ReadLine()
                     End While
                     Dim numbers As Decimal() = Nothing
-                    If CutStringIntoIntegers(dump, numbers) = False Then
+                    If CutStringIntoDecimals(dump, numbers) = False Then
                         sfile.Close()
                         Return ReturnTypes.FileReadingError
                     Else
                         Dim pairList As New ArrayList
                         For k As Long = 1 To UBound(numbers) Step 2
-                            tmpPIN_ESD_list.Add(numbers(k))
+                            EsdList.Add(numbers(k))
                             For j As Long = k - 1 To k - 0
                                 pairList.Add(numbers(j))
                             Next

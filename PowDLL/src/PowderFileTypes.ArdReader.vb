@@ -51,7 +51,7 @@ Partial Public Class PowderFileTypes
                 ' The first header line is skipped. Only the second one is parsed for numbers.
                 Dim s1 As String = rd.ReadLine() '1-е чтение заголовка
                 Dim arr1() As Decimal
-                If Not CutStringIntoIntegers(rd.ReadLine(), arr1) Then '2-е чтение заголовка
+                If Not CutStringIntoDecimals(rd.ReadLine(), arr1) Then '2-е чтение заголовка
                     rd.Close()
                     Return CByte(NumericBlobReader.ReadInt32(29164))
                 End If
@@ -72,7 +72,7 @@ Partial Public Class PowderFileTypes
                 s = rd.ReadLine()
                 Dim arr2() As Decimal
                 ' The rest of the file is parsed as one block of numbers.
-                If Not CutStringIntoIntegers(rd.ReadToEnd(), arr2) Then
+                If Not CutStringIntoDecimals(rd.ReadToEnd(), arr2) Then
                     rd.Close()
                     Return CByte(NumericBlobReader.ReadInt32(29192))
                 End If

@@ -213,7 +213,7 @@ Partial Public Class PowderFileTypes
                 ElseIf New String(signatureChars) = StringBlobReader.ReadString(4360) Then
                     binrd.Close()
                     fs.Close()
-                    Dim partCount As Integer = ERROROcTypes.ocSumationError(Fname, Fname, xmlTemp)
+                    Dim partCount As Integer = ArchiveParts.ExtractAll(Fname, Fname, xmlTemp)
                     Dim dateText As String = DateString
                     Dim partDoc As Xml.XmlDocument = New Xml.XmlDocument
                     Dim doc As Xml.XmlDocument = New Xml.XmlDocument

@@ -57,7 +57,7 @@ Partial Public Class PowderFileTypes
                Else
                   ll = lastPt
                   lin = lin & fr.ReadToEnd()
-                  If Not CutStringIntoIntegers(lin, numbers) Then
+                  If Not CutStringIntoDecimals(lin, numbers) Then
                      fr.Close()
                      Return CByte(PowFileErr.UnSpecifiedError)
                   End If
@@ -96,7 +96,7 @@ Partial Public Class PowderFileTypes
                End If
             Next
 
-            If Not CutStringIntoIntegers(sbST.ToString, YValues) Then fr.Close() : Return CByte(PowFileErr.IDsetButNoArrayWrittenErr)
+            If Not CutStringIntoDecimals(sbST.ToString, YValues) Then fr.Close() : Return CByte(PowFileErr.IDsetButNoArrayWrittenErr)
 
             fr.Close()
 

@@ -21,7 +21,7 @@ Partial Public Class PowderFileTypes
                 ' The whole file is read as one flat list of alternating x, y values. Fewer than
                 ' three values makes the index below throw, which is reported as
                 ' ExceptionInGeneral.
-                If Not CutStringIntoIntegers(sIn.ReadToEnd(), xyValues) Then
+                If Not CutStringIntoDecimals(sIn.ReadToEnd(), xyValues) Then
                     sIn.Close()
                     Return PowderError.SinCouldNotReadNextLineAsSingle
                 End If
@@ -89,7 +89,7 @@ Partial Public Class PowderFileTypes
             Dim xyValues() As Decimal
             Try
                 sIn = New StreamReader(Fname)
-                If Not CutStringIntoIntegers(sIn.ReadToEnd(), xyValues) Then
+                If Not CutStringIntoDecimals(sIn.ReadToEnd(), xyValues) Then
                     sIn.Close()
                     Return PowderError.SinCouldNotReadNextLineAsSingle
                 End If
@@ -153,7 +153,7 @@ Partial Public Class PowderFileTypes
                 ' The first line must hold start, step and stop in that order. Unlike CIN and EDX,
                 ' the step is read here, not derived.
                 Dim headerValues(2) As Decimal
-                If Not CutStringIntoIntegers(sIn.ReadLine(), headerValues) Then
+                If Not CutStringIntoDecimals(sIn.ReadLine(), headerValues) Then
                     sIn.Close()
                     Return PowderError.SinCouldNotReadNextLineAsSingle
                 End If
@@ -166,7 +166,7 @@ Partial Public Class PowderFileTypes
                 Ratio = 1.0F
                 ' Everything after the header line is read as sample values only, with no x
                 ' column.
-                If Not CutStringIntoIntegers(sIn.ReadToEnd(), Samples) Then
+                If Not CutStringIntoDecimals(sIn.ReadToEnd(), Samples) Then
                     sIn.Close()
                     Return PowderError.SinCouldNotReadNextLineAsSingle
                 End If

@@ -60,12 +60,12 @@ Partial Public Class PowderFileTypes
                             Dim x As Integer
                             If LstartTest > LStop Then Exit For
                             ' Intensities are stored as 4 byte integers and joined with spaces so
-                            ' CutStringIntoIntegers can parse them.
+                            ' CutStringIntoDecimals can parse them.
                             x = BR.ReadInt32()
                             intensityText.Append(x.ToString & " ")
                             LstartTest = LstartTest + LStep
                         Next
-                        If Not CutStringIntoIntegers(intensityText.ToString, Y) Then
+                        If Not CutStringIntoDecimals(intensityText.ToString, Y) Then
                             BR.Close()
                             Return 5
                         End If
@@ -93,7 +93,7 @@ Partial Public Class PowderFileTypes
                         temp = String.Empty
                         temp = tReader.ReadToEnd
                         Dim tempArray() As Decimal
-                        If Not CutStringIntoIntegers(temp, tempArray) Then tReader.Close() : Return 6
+                        If Not CutStringIntoDecimals(temp, tempArray) Then tReader.Close() : Return 6
                         LStep = (tempArray(2) - tempArray(0))
                         LStart = tempArray(0)
                         LStop = tempArray(tempArray.GetUpperBound(0) - 1)
@@ -125,12 +125,12 @@ Partial Public Class PowderFileTypes
                         temp = tReader.ReadLine
                         ' Reads the 11th line, which holds start, step, stop and the wavelength
                         ' settings at fixed positions.
-                        If Not CutStringIntoIntegers(temp, tempArray) Then tReader.Close() : Return 3
+                        If Not CutStringIntoDecimals(temp, tempArray) Then tReader.Close() : Return 3
                         LStart = tempArray(1) : LStep = tempArray(3)
                         LStop = tempArray(7) : Alpha1 = tempArray(10)
                         Alpha2 = tempArray(9) : Ratio = tempArray(11)
                         temp = tReader.ReadToEnd
-                        If Not CutStringIntoIntegers(temp, Y) Then tReader.Close() : Return 4
+                        If Not CutStringIntoDecimals(temp, Y) Then tReader.Close() : Return 4
 
                         tReader.Close()
                 End Select

@@ -30,7 +30,7 @@ Partial Public Class PowderFileTypes
         ' Intensities are read starting from the line after the header.
         s = myReader.ReadLine
         'Read the array values one per line  (eg 13.12800)
-        If Not CutStringIntoIntegers(s, Y) Then
+        If Not CutStringIntoDecimals(s, Y) Then
           myReader.Close()
           FromFileToObject = LoadResults.FailedSelf
           Return FromFileToObject

@@ -240,7 +240,7 @@ Partial Public Class PowderFileTypes
                 maxi = Me.Y.GetUpperBound(0)
                 a = 0
                 st = String.Empty
-                ' Each pass appends up to nine intensity/ESD pairs. tmpPIN_ESD_list must have at
+                ' Each pass appends up to nine intensity/ESD pairs. EsdList must have at
                 ' least as many entries as Me.Y.
                 While (done = False)
                     For c = 0 To 8
@@ -249,7 +249,7 @@ Partial Public Class PowderFileTypes
                             Exit For
                         End If
 
-                        st = st & FormHeader(5, 4, Me.Y(a)) & FormHeader(5, 4, CDec(tmpPIN_ESD_list(a)))
+                        st = st & FormHeader(5, 4, Me.Y(a)) & FormHeader(5, 4, CDec(EsdList(a)))
                         a = a + 1
                     Next
                     If (a > maxi) Then
@@ -270,7 +270,7 @@ Partial Public Class PowderFileTypes
                 sd.Close()
                 ' The ESD list is emptied after every write, so it must be refilled before the
                 ' next call.
-                tmpPIN_ESD_list.Clear()
+                EsdList.Clear()
 
             Catch ex As Exception
                 If sd IsNot Nothing Then sd.Close()

@@ -44,7 +44,7 @@ Partial Public Class PowderFileTypes
                 Ratio = KaRatio
 
                 Buff = reader.ReadToEnd()
-                If Not CutStringIntoIntegers(Buff, Y) Then
+                If Not CutStringIntoDecimals(Buff, Y) Then
                     ' This early return must close the reader itself.
                     reader.Close()
                     Return 3

@@ -210,7 +210,7 @@ Partial Public Class PowderFileTypes
         End Select
     End Function
 
-    Private Shared Function CutStringIntoIntegers(ByVal StringToCut As String, ByRef retArr() As Decimal) As Boolean
+    Private Shared Function CutStringIntoDecimals(ByVal StringToCut As String, ByRef retArr() As Decimal) As Boolean
 
         Try
             Dim splitVals() As String

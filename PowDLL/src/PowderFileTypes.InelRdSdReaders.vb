@@ -50,7 +50,7 @@ Partial Public Class PowderFileTypes
                     For j = 0 To 0
                         ' Exactly 1800 singles are read, whatever LStop holds.
                         For i = 1 To 1801 - 1
-                            ' ValueSeparator separates the values so that CutStringIntoIntegers can
+                            ' ValueSeparator separates the values so that CutStringIntoDecimals can
                             ' split them into Points.
                             buf.Append(CStr(binR.ReadSingle) & ValueSeparator)
                         Next i
@@ -59,7 +59,7 @@ Partial Public Class PowderFileTypes
                         End If
                         binR.ReadInt32()
                     Next
-                    If CutStringIntoIntegers(buf.ToString, Me.Points) = False Then
+                    If CutStringIntoDecimals(buf.ToString, Me.Points) = False Then
                         binR.Close()
                         Return ReadErrors.NoDatasetEnteredErr
                     End If
@@ -134,7 +134,7 @@ Partial Public Class PowderFileTypes
                         buf.Append(CStr(intensity) & ValueSeparator)
                     Catch
                     End Try
-                    If CutStringIntoIntegers(buf.ToString, Me.Points) = False Then
+                    If CutStringIntoDecimals(buf.ToString, Me.Points) = False Then
                         binR.Close()
                         Return ReadErrors.ThereIsNotCooefficientInFileErr
                     End If
@@ -162,7 +162,7 @@ Partial Public Class PowderFileTypes
                         ' Only the last step time stays in DefaultCommonStepTime.
                         DefaultCommonStepTime = CSng(binR.ReadUInt32) / 1000
                     Next j
-                    If CutStringIntoIntegers(buf12.ToString, Me.Points) = False Then
+                    If CutStringIntoDecimals(buf12.ToString, Me.Points) = False Then
                         binR.Close()
                         Return ReadErrors.ThereIsNotCooefficientInFileErr
                     End If
@@ -227,7 +227,7 @@ Partial Public Class PowderFileTypes
                         Dim intensity = (CSng(binR.ReadUInt32) * (1000)) / 1000
                         buf.Append(CStr(intensity) & ValueSeparator)
                     Next i
-                    If CutStringIntoIntegers(buf.ToString, Me.Points) = False Then
+                    If CutStringIntoDecimals(buf.ToString, Me.Points) = False Then
                         binR.Close()
                         Return ReadErrors.ThereIsNotCooefficientInFileErr
                     End If

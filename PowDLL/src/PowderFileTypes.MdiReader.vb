@@ -37,7 +37,7 @@ Partial Public Class PowderFileTypes
                 ' line.
                 line = s.ReadLine() 'Angles
                 ' Each early return closes the reader first.
-                If Not PowderFileTypes.CutStringIntoIntegers(s.ReadLine(), res) Then
+                If Not PowderFileTypes.CutStringIntoDecimals(s.ReadLine(), res) Then
                     s.Close()
                     Return CByte(NumericBlobReader.ReadInt32(13900))
                 End If
@@ -55,7 +55,7 @@ Partial Public Class PowderFileTypes
                 line = s.ReadLine() 'Data points start here
                 'Now, read in the data.
                 ReDim Me.Y(numpoints - NumericBlobReader.ReadInt32(13932) + NumericBlobReader.ReadInt32(13936) - 1)
-                If Not PowderFileTypes.CutStringIntoIntegers(line, Me.Y) Then
+                If Not PowderFileTypes.CutStringIntoDecimals(line, Me.Y) Then
                     s.Close()
                     Return CByte(NumericBlobReader.ReadInt32(13940))
                 End If

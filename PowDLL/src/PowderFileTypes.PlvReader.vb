@@ -125,7 +125,7 @@ FindData:
                         buf = String.Empty
                     End If
                     BufferLn = Strm.ReadToEnd()
-                    If CutStringIntoIntegers(BufferLn, PairValues) = False Then
+                    If CutStringIntoDecimals(BufferLn, PairValues) = False Then
                         Strm.Close()
                         FromFileToObject = ReadErr
                         Exit Function
@@ -151,7 +151,7 @@ FindData:
                     Alpha2 = 0
                     Ratio = 0
                     BufferLn = Strm.ReadToEnd()
-                    If CutStringIntoIntegers(BufferLn, YValues) = False Then
+                    If CutStringIntoDecimals(BufferLn, YValues) = False Then
                         Strm.Close()
                         FromFileToObject = ReadErr
                         Exit Function

@@ -118,7 +118,7 @@ Partial Public Class PowderFileTypes
                             End If
 
                             Dim Xarray As Decimal()
-                            If Not CutStringIntoIntegers(tr.ReadToEnd, Xarray) Then
+                            If Not CutStringIntoDecimals(tr.ReadToEnd, Xarray) Then
                                 tr.Close()
                                 Return 52
                             End If
@@ -128,7 +128,7 @@ Partial Public Class PowderFileTypes
                             ' This walks the flat value array in strides of ColumnsToIgnoreXY,
                             ' one row per stride.
                             For ii = NumericBlobReader.ReadInt32(4088) To UBound(Xarray) Step PowderFileTypes.ColumnsToIgnoreXY
-                                tmpPIN_ESD_list.Add(Xarray(ii))
+                                EsdList.Add(Xarray(ii))
                                 For j = ii - 1 To ii - NumericBlobReader.ReadInt32(4096)
                                     Xvalues.Add(Xarray(j))
                                 Next

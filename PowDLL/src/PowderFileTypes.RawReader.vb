@@ -13,7 +13,7 @@ Partial Public Class PowderFileTypes
         ''' <summary>
         ''' Compares the leading identifier of the file with a sequence of signatures, and reads the
         ''' header and intensities of the matching layout. Values are joined into text with a
-        ''' separator and handed to CutStringIntoIntegers. A True result jumps to Bye and the shared final
+        ''' separator and handed to CutStringIntoDecimals. A True result jumps to Bye and the shared final
         ''' code, while False returns the branch's own code. Any exception is caught and returned as
         ''' a code, never rethrown.
         ''' </summary>
@@ -58,7 +58,7 @@ Partial Public Class PowderFileTypes
                     For i As Integer = NumericBlobReader.ReadInt32(25008) To dl - NumericBlobReader.ReadInt32(25004) Step NumericBlobReader.ReadInt32(25012)
                         dt.Append(br.ReadSingle.ToString & StringBlobReader.ReadString(1802))
                     Next i
-                    If CutStringIntoIntegers(dt.ToString, YValues) Then GoTo Bye
+                    If CutStringIntoDecimals(dt.ToString, YValues) Then GoTo Bye
                     br.Close()
                     Return CByte(NumericBlobReader.ReadInt32(25016))
 
@@ -84,7 +84,7 @@ Partial Public Class PowderFileTypes
                         If LstartTest > CSng(LStop) Then Exit For
                         Data.Append(br.ReadInt32.ToString & StringBlobReader.ReadString(1802))
                     Next k
-                    If CutStringIntoIntegers(Data.ToString, YValues) Then GoTo Bye
+                    If CutStringIntoDecimals(Data.ToString, YValues) Then GoTo Bye
                     br.Close()
                     Return CByte(NumericBlobReader.ReadInt32(25064))
 
@@ -164,7 +164,7 @@ Partial Public Class PowderFileTypes
                                 End If
                             End If
                         Next iCount
-                        If CutStringIntoIntegers(PointData.ToString, YValues) Then GoTo Bye
+                        If CutStringIntoDecimals(PointData.ToString, YValues) Then GoTo Bye
                         br.Close()
                         Return CByte(NumericBlobReader.ReadInt32(25208))
                     End If
@@ -227,7 +227,7 @@ Partial Public Class PowderFileTypes
                         ' The sense is reversed from the single-scan branches. Here a False result
                         ' ends the whole read with this branch's code, while True goes on to write
                         ' the scan file.
-                        If Not CutStringIntoIntegers(ScanData.ToString, YValues) Then
+                        If Not CutStringIntoDecimals(ScanData.ToString, YValues) Then
                             br.Close()
                             Return CByte(NumericBlobReader.ReadInt32(25296))
                         End If
@@ -272,7 +272,7 @@ Partial Public Class PowderFileTypes
                     For k As Integer = NumericBlobReader.ReadInt32(25392) To NumPoints Step NumericBlobReader.ReadInt32(25396)
                         PointData.Append(br.ReadSingle.ToString & StringBlobReader.ReadString(1802))
                     Next k
-                    If CutStringIntoIntegers(PointData.ToString, YValues) Then GoTo Bye
+                    If CutStringIntoDecimals(PointData.ToString, YValues) Then GoTo Bye
                     br.Close()
                     Return CByte(NumericBlobReader.ReadInt32(25400))
 
@@ -322,7 +322,7 @@ Partial Public Class PowderFileTypes
                             If LstartTest > CSng(LStop) Then Exit For
                             PointData.Append(br.ReadSingle.ToString & StringBlobReader.ReadString(1802))
                         Next iCount
-                        If CutStringIntoIntegers(PointData.ToString, YValues) Then GoTo Bye
+                        If CutStringIntoDecimals(PointData.ToString, YValues) Then GoTo Bye
                         br.Close()
                         Return CByte(NumericBlobReader.ReadInt32(25468))
                     ElseIf subLayout >= NumericBlobReader.ReadInt32(25472) AndAlso subLayout <= NumericBlobReader.ReadInt32(25476) Then
@@ -342,7 +342,7 @@ Partial Public Class PowderFileTypes
                             If LstartTest > CSng(LStop) Then Exit For
                             PointData.Append(br.ReadSingle.ToString & StringBlobReader.ReadString(1802))
                         Next iCount
-                        If CutStringIntoIntegers(PointData.ToString, YValues) Then GoTo Bye
+                        If CutStringIntoDecimals(PointData.ToString, YValues) Then GoTo Bye
                         br.Close()
                         Return CByte(NumericBlobReader.ReadInt32(25500))
                     End If
@@ -362,7 +362,7 @@ Partial Public Class PowderFileTypes
                     For k As Integer = NumericBlobReader.ReadInt32(25528) To NumPoints Step NumericBlobReader.ReadInt32(25532)
                         PointData.Append(br.ReadSingle.ToString & StringBlobReader.ReadString(1802))
                     Next k
-                    If CutStringIntoIntegers(PointData.ToString, YValues) Then GoTo Bye
+                    If CutStringIntoDecimals(PointData.ToString, YValues) Then GoTo Bye
                     br.Close()
                     Return CByte(NumericBlobReader.ReadInt32(25536))
 
@@ -480,7 +480,7 @@ Partial Public Class PowderFileTypes
                             For iCount As Integer = NumericBlobReader.ReadInt32(25684) To NumPoints Step NumericBlobReader.ReadInt32(25688)
                                 ScanData.Append(br.ReadSingle.ToString & StringBlobReader.ReadString(1802))
                             Next iCount
-                            If Not CutStringIntoIntegers(ScanData.ToString, YValues) Then
+                            If Not CutStringIntoDecimals(ScanData.ToString, YValues) Then
                                 br.Close()
                                 Return CByte(NumericBlobReader.ReadInt32(25692))
                             End If
@@ -595,7 +595,7 @@ Partial Public Class PowderFileTypes
                                 fr.Position = fr.Position + NumericBlobReader.ReadInt32(25952)
                             Next iCount
                         End If
-                        If CutStringIntoIntegers(ScanData.ToString, YValues) Then GoTo Bye
+                        If CutStringIntoDecimals(ScanData.ToString, YValues) Then GoTo Bye
                         br.Close()
                         Return CByte(NumericBlobReader.ReadInt32(25960))
                     End If
@@ -701,7 +701,7 @@ Partial Public Class PowderFileTypes
                                 PointData.Append(br.ReadInt32.ToString & StringBlobReader.ReadString(1802))
                                 DefaultCommonStepTime = br.ReadInt32 / NumericBlobReader.ReadSingle(26128)
                             Next iCount
-                            If CutStringIntoIntegers(PointData.ToString, YValues) Then GoTo Bye
+                            If CutStringIntoDecimals(PointData.ToString, YValues) Then GoTo Bye
                             br.Close()
                             Return CByte(NumericBlobReader.ReadInt32(26136))
                         ElseIf subLayout = NumericBlobReader.ReadInt32(26140) Then
@@ -728,7 +728,7 @@ Partial Public Class PowderFileTypes
                                 PointData.Append(br.ReadInt32.ToString & StringBlobReader.ReadString(1802))
                                 junk = br.ReadBytes(NumericBlobReader.ReadInt32(26180))
                             Next iCount
-                            If CutStringIntoIntegers(PointData.ToString, YValues) Then GoTo Bye
+                            If CutStringIntoDecimals(PointData.ToString, YValues) Then GoTo Bye
                             br.Close()
                             Return CByte(NumericBlobReader.ReadInt32(26188))
                         End If
@@ -761,7 +761,7 @@ Partial Public Class PowderFileTypes
                             If LstartTest > CSng(LStop) Then Exit For
                             PointData.Append((br.ReadSingle / NumericBlobReader.ReadSingle(26256)).ToString & StringBlobReader.ReadString(1802))
                         Next iCount
-                        If CutStringIntoIntegers(PointData.ToString, YValues) Then GoTo Bye
+                        If CutStringIntoDecimals(PointData.ToString, YValues) Then GoTo Bye
                         br.Close()
                         Return CByte(NumericBlobReader.ReadInt32(26264))
                     End If
@@ -811,10 +811,10 @@ Partial Public Class PowderFileTypes
                         For k As Integer = NumericBlobReader.ReadInt32(26340) To NumPoints Step NumericBlobReader.ReadInt32(26344)
                             ' This branch formats each intensity with a format string. The others
                             ' use the current culture's default ToString, so the parser behind
-                            ' CutStringIntoIntegers has to accept both.
+                            ' CutStringIntoDecimals has to accept both.
                             PointData.Append(br.ReadSingle.ToString(StringBlobReader.ReadString(21619)) & StringBlobReader.ReadString(1802))
                         Next k
-                        If CutStringIntoIntegers(PointData.ToString, YValues) Then GoTo Bye
+                        If CutStringIntoDecimals(PointData.ToString, YValues) Then GoTo Bye
                         br.Close()
                         Return CByte(NumericBlobReader.ReadInt32(26348))
                     End If
@@ -854,7 +854,7 @@ Partial Public Class PowderFileTypes
                         For iCount As Integer = NumericBlobReader.ReadInt32(26392) To NumPoints Step NumericBlobReader.ReadInt32(26396)
                             ScanData.Append(br.ReadSingle.ToString & StringBlobReader.ReadString(1802))
                         Next iCount
-                        If Not CutStringIntoIntegers(ScanData.ToString, YValues) Then
+                        If Not CutStringIntoDecimals(ScanData.ToString, YValues) Then
                             br.Close()
                             Return CByte(NumericBlobReader.ReadInt32(26400))
                         End If

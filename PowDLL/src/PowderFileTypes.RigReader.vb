@@ -45,7 +45,7 @@ Partial Public Class PowderFileTypes
                 ' Only the one line after the marker is parsed, so all intensities must be on that
                 ' line.
                 Line = objReader.ReadLine
-                If CutStringIntoIntegers(Line, Y) = False Then
+                If CutStringIntoDecimals(Line, Y) = False Then
                     objReader.Close()
                     Return 1
                 End If

@@ -31,7 +31,7 @@ Partial Public Class PowderFileTypes
                 Me.Ratio = CSng(ReturnFirstValueFromString(header, "#Ratio:", "#"c))
                 ' Only the single line after the blank one holds the intensity points.
                 l = sr.ReadLine
-                If CutStringIntoIntegers(l, Me.YValues) = False Then
+                If CutStringIntoDecimals(l, Me.YValues) = False Then
                     sr.Close()
                     Return ERR_READ
                 End If

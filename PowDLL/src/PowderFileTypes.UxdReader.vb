@@ -68,12 +68,12 @@ Partial Public Class PowderFileTypes
                 End If
 
                 ' This parse only checks the line. Y is rebuilt below.
-                If Not CutStringIntoIntegers(line, Y) Then
+                If Not CutStringIntoDecimals(line, Y) Then
                     sr.Close()
                     Return 26
                 End If
                 Dim l() As Decimal
-                CutStringIntoIntegers(line, l)
+                CutStringIntoDecimals(line, l)
                 Dim i, k As Integer
                 ' Keeps every tenth value from index 10. With UBound(l) = 35 it copies l(10),
                 ' l(20) and l(30) into Y(0) to Y(2).

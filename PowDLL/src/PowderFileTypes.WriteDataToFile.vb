@@ -139,7 +139,7 @@ Partial Public Class PowderFileTypes
             Case ".GSA"
                 Fobj = New fileGSA
                 ' The GSA writer takes its ESDs from the list the readers fill.
-                If Sobj.Sigma IsNot Nothing Then tmpPIN_ESD_list = New ArrayList(CType(Sobj.Sigma, Decimal()))
+                If Sobj.Sigma IsNot Nothing Then EsdList = New ArrayList(CType(Sobj.Sigma, Decimal()))
                 Fobj.Y = Sobj.YValues
                 okCode = FileFormat.ReadStates.Success
             Case ".UDF"

@@ -24,7 +24,7 @@ Partial Public Class PowderFileTypes
                 ' The first line after the header is parsed into this fixed-size array, which
                 ' supplies the start, stop and step angles.
                 Dim d(NumericBlobReader.ReadInt32(12676) - 1) As Decimal
-                If Not CutStringIntoIntegers(inf.ReadLine, d) Then
+                If Not CutStringIntoDecimals(inf.ReadLine, d) Then
                     inf.Close()
                     Return CByte(NumericBlobReader.ReadInt32(12680))
                 End If
@@ -37,7 +37,7 @@ Partial Public Class PowderFileTypes
                 Ratio = NumericBlobReader.ReadSingle(12704)
                 ' The angle and wavelength fields are already set, so a failure here returns with
                 ' them changed while Y is not filled.
-                If Not CutStringIntoIntegers(inf.ReadToEnd, Y) Then
+                If Not CutStringIntoDecimals(inf.ReadToEnd, Y) Then
                     inf.Close()
                     Return CByte(NumericBlobReader.ReadInt32(12708))
                 End If

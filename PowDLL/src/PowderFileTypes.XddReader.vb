@@ -37,7 +37,7 @@ Partial Public Class PowderFileTypes
                 s = vbNullString
                 s = sr.ReadLine
                 ' The line right after the header holds the start, step and stop angles.
-                If CutStringIntoIntegers(s, Vals) = False Then
+                If CutStringIntoDecimals(s, Vals) = False Then
                     sr.Close()
                     Return CByte(Singletons.NumericBlobReader.ReadInt32(11380))
                 End If
@@ -47,7 +47,7 @@ Partial Public Class PowderFileTypes
 
                 ' The next line holds the intensity values, which go into Y.
                 s = sr.ReadLine
-                If CutStringIntoIntegers(s, Y) = False Then
+                If CutStringIntoDecimals(s, Y) = False Then
                     sr.Close()
                     Return CByte(Singletons.NumericBlobReader.ReadInt32(11396))
                 End If

@@ -131,7 +131,7 @@ Partial Public Class PowderFileTypes
                                 DefaultCommonStepTime = Single.Parse(XRS.ReadString, Globalization.CultureInfo.InvariantCulture)
                                 cp = 0
                             ElseIf cp = 11 Then
-                                If CutStringIntoIntegers(XRS.ReadString, Y) = False Then
+                                If CutStringIntoDecimals(XRS.ReadString, Y) = False Then
                                     FromFileToObject = CByte(ShowErrors.ShowErr)
                                     Exit Function
                                 End If
@@ -146,7 +146,7 @@ Partial Public Class PowderFileTypes
                                 ' The positions go into this local array, not the field Y, so they do not
                                 ' overwrite the intensities. At least two values are needed.
                                 Dim positions As Decimal()
-                                If CutStringIntoIntegers(XRS.ReadString, positions) = False Then
+                                If CutStringIntoDecimals(XRS.ReadString, positions) = False Then
                                     FromFileToObject = CByte(ShowErrors.ShowErr)
                                     Exit Function
                                 End If

@@ -41,7 +41,7 @@ Partial Public Class PowderFileTypes
                 End If
 
                 If FlipXY = False Then
-                    If CutStringIntoIntegers(sr.ReadToEnd, t) = False Then
+                    If CutStringIntoDecimals(sr.ReadToEnd, t) = False Then
                         sr.Close()
                         Return 2
                     End If
@@ -63,7 +63,7 @@ Partial Public Class PowderFileTypes
 
                     'Reads X coordinates in columns
 
-                    If CutStringIntoIntegers(sr.ReadToEnd, flippedValues) = False Then
+                    If CutStringIntoDecimals(sr.ReadToEnd, flippedValues) = False Then
                         sr.Close()
                         Return 4
                     End If

@@ -68,7 +68,7 @@ Partial Public Class PowderFileTypes
                 End If
 
                 Dim s As Decimal()
-                If CutStringIntoIntegers(d.ReadToEnd, s) = False Then
+                If CutStringIntoDecimals(d.ReadToEnd, s) = False Then
                     d.Close()
                     Return False
                 End If
@@ -79,12 +79,12 @@ Partial Public Class PowderFileTypes
                 Dim b As Long = UBound(s)
 
                 ' ColumnsToIgnoreXY is the row width. With 3 (X Y E), k is 1, 4, 7…: s(0), s(3)…
-                ' (X) go to angles and s(2), s(5)… (E) go to tmpPIN_ESD_list; Values takes s(1), s(4)…
+                ' (X) go to angles and s(2), s(5)… (E) go to EsdList; Values takes s(1), s(4)…
                 ' (Y) below.
                 For k As Long = 1 To b Step ColumnsToIgnoreXY
 
                     Dim esdIndex As Integer
-                    esdIndex = tmpPIN_ESD_list.Add(s(k + 1))
+                    esdIndex = EsdList.Add(s(k + 1))
                     Dim f As Long
                     For f = k - 1 To k - 1
                         Dim angleIndex As Integer
@@ -186,7 +186,7 @@ Partial Public Class PowderFileTypes
                 ' Nothing, the split fails and False is returned.
                 If t IsNot Nothing Then t = d.ReadToEnd
 
-                If CutStringIntoIntegers(t, YValues) = False Then
+                If CutStringIntoDecimals(t, YValues) = False Then
 
 
                     d.Close()

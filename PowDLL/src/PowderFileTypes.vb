@@ -31,7 +31,7 @@ Partial Public Class PowderFileTypes
     Public Shared ChannelB As Decimal
     Private Shared _knownState As Integer = NumericBlobReader.ReadInt32(2860)
     Private _statusTimer As System.Windows.Forms.Timer
-    Private Shared tmpPIN_ESD_list As New ArrayList
+    Private Shared EsdList As New ArrayList
     Public Shared XHdfPath As String
     Public Shared YHdfPath As String
 
