@@ -250,8 +250,7 @@ Partial Public Class PowderFileTypes
         ' CStr uses the current culture, so the character after the leading zero is its decimal
         ' separator.
         Dim s As String = CStr(Snum)
-        Dim tempS As String = Mid(s, 2, 1)
-        Return tempS
+        Return Mid(s, 2, 1)
 
     End Function
 

@@ -16,39 +16,39 @@ Partial Public Class PowderFileTypes
     End Structure
     Public Shared Function SplitString(ByVal st As String, ByVal delim() As Char) As String()
         Dim i As Integer
-        Dim MyString() As String
+        Dim tokens() As String
         Dim p As Integer = 2
-        Dim instr As Boolean = False
+        Dim inToken As Boolean = False
         Dim q As Integer
         Dim v As Double
         For i = 0 To st.Length - 1
             ' delim must be sorted ascending for BinarySearch. Space, CR, LF, tab and vertical tab
             ' always split as well, and runs of separators yield no empty tokens.
             If (Array.BinarySearch(delim, st(i)) < 0) = False Or AscW(st(i)) = 32 Or AscW(st(i)) = 13 Or AscW(st(i)) = 10 Or AscW(st(i)) = 9 Or AscW(st(i)) = 11 Then
-                instr = False
+                inToken = False
             Else
-                If (instr = False) Then
+                If (inToken = False) Then
                     ' p starts at 2, so p - 2 is the new token's index and p - 3 is the current
                     ' one.
-                    ReDim Preserve MyString(p - 2)
-                    MyString(p - 2) += st(i)
-                    instr = True
+                    ReDim Preserve tokens(p - 2)
+                    tokens(p - 2) += st(i)
+                    inToken = True
                     p += 1
                 Else
-                    MyString(p - 3) += st(i)
+                    tokens(p - 3) += st(i)
                 End If
             End If
         Next
-        ' If no token was found, MyString stays Nothing and Nothing is returned.
+        ' If no token was found, tokens stays Nothing and Nothing is returned.
         For q = 0 To p - 3
             ' Exponent tokens are parsed with the current culture and rewritten in plain form,
             ' e.g. "1.5E+02" becomes "150".
-            If (MyString(q).Trim.Contains("e+") Or MyString(q).Trim.Contains("E+") Or MyString(q).Trim.Contains("e-") Or MyString(q).Trim.Contains("E-")) Then
-                v = CDbl(MyString(q))
-                MyString(q) = v.ToString
+            If (tokens(q).Trim.Contains("e+") Or tokens(q).Trim.Contains("E+") Or tokens(q).Trim.Contains("e-") Or tokens(q).Trim.Contains("E-")) Then
+                v = CDbl(tokens(q))
+                tokens(q) = v.ToString
             End If
         Next
-        Return MyString
+        Return tokens
     End Function
     Private Shared Sub tmTick(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Process.Start("PcwplusAdmin.exe")
