@@ -175,7 +175,7 @@ Partial Public Class Form1
 
         If Len(txtSource.Text) > 0 Then
             SVD.FileName = txtDestination.Text
-            ' Picking a destination by hand turns folder syncing off; cancelling at 171 turns it
+            ' Picking a destination by hand turns folder syncing off; cancelling the dialog turns it
             ' back on and restores the dotted name.
             chkSyncFolders.Checked = False
         End If
